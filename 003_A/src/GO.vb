@@ -1,0 +1,12 @@
+''' <summary>
+''' Dim in a Structure declares a Public field. Value types use sequential layout by default, so the
+''' field order fixes the offsets.
+''' </summary>
+Public Structure GO
+
+    Dim A As Integer
+    Dim B As Integer
+
+    Public ga As MO
+
+End Structure

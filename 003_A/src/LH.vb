@@ -1,0 +1,12 @@
+''' <summary>
+''' C and E are both 0, and B and D are negative.
+''' </summary>
+Public Enum LH
+
+    A = 1
+    B = -2
+    C = 0
+    D = -1
+    E = 0
+
+End Enum

@@ -1,0 +1,9 @@
+namespace A
+{
+public enum Choice
+{
+    First,
+    Second,
+    Third,
+}
+}

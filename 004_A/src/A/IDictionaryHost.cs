@@ -1,0 +1,11 @@
+namespace A
+{
+public interface IDictionaryHost
+{
+    bool IsLoaded();
+    void Load(object source);
+    void Save(object target);
+
+    WordDictionary Dictionary { get; }
+}
+}

@@ -1,0 +1,7 @@
+namespace A
+{
+public interface ITextProvider
+{
+    string GetText();
+}
+}

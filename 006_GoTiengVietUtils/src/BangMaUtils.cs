@@ -1,0 +1,414 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Text;
+using MineLor;
+using System.IO;
+using System.ComponentModel;
+using GoTiengViet.Core;
+
+namespace GoTiengViet.Utils
+{
+    /// <summary>
+    /// Holds the conversion settings and raises PropertyChanged on each change; CodeMapStorage must
+    /// be set before Convert or DetectCodeMap, which dereference it.
+    /// </summary>
+    public class BangMaUtils : INotifyPropertyChanged
+    {
+        bool tl, th;
+        BangMaMutable bangMaStorage;
+        string nguonBangMa, kieuBangMa;
+        bool tuDongNhanBangMa;
+        double mucDoChinhXac;
+        bool xoaDau;
+
+        public event PropertyChangedEventHandler PropertyChanged;
+        public BangMaUtils()
+        {
+            // Default threshold: DetectCodeMap accepts a table once at least 70% of the letter
+            // runs are valid Vietnamese words.
+            PreciseRatio = 0.7;
+            SoureCodeMap = "Unicode";
+            DestinationCodeMap = "Unicode";
+        }
+
+        public BangMaMutable CodeMapStorage
+        {
+            get { return bangMaStorage; }
+            set
+            {
+                if (!Object.Equals(bangMaStorage, value))
+                {
+                    bangMaStorage = value;
+                    NotifyPropertyChanged("CodeMapStorage");
+                }
+            }
+        }
+        [Config]
+        public string SoureCodeMap
+        {
+            get { return nguonBangMa; }
+            set
+            {
+                if (!Object.Equals(nguonBangMa, value))
+                {
+                    nguonBangMa = value;
+                    NotifyPropertyChanged("SoureCodeMap");
+                }
+            }
+        }
+
+        [Config]
+        public string DestinationCodeMap
+        {
+            get { return kieuBangMa; }
+            set
+            {
+                if (!Object.Equals(kieuBangMa, value))
+                {
+                    kieuBangMa = value;
+                    NotifyPropertyChanged("DestinationCodeMap");
+                }
+            }
+        }
+
+        [Config]
+        public bool AutoDectectSoureCodeMap
+        {
+            get { return tuDongNhanBangMa; }
+            set
+            {
+                if (!Object.Equals(tuDongNhanBangMa, value))
+                {
+                    tuDongNhanBangMa = value;
+                    NotifyPropertyChanged("AutoDectectSoureCodeMap");
+                }
+            }
+        }
+
+        [Config]
+        public double PreciseRatio
+        {
+            get { return mucDoChinhXac; }
+            set
+            {
+                if (!Object.Equals(mucDoChinhXac, value))
+                {
+                    mucDoChinhXac = value;
+                    NotifyPropertyChanged("PreciseRatio");
+                }
+            }
+        }
+        [Config]
+        public bool ToLower
+        {
+            get { return tl; }
+            set
+            {
+                if (!Object.Equals(tl, value))
+                {
+                    tl = value;
+                    // This raises PropertyChanged once here and again below, so listeners see
+                    // ToLower twice per change.
+                    RaisePropertyChanged("ToLower");
+                    // ToLower and ToUpper are kept mutually exclusive; the nested setter stops
+                    // recursing because the equality check skips an unchanged value.
+                    if (tl) ToUpper = false;
+                    NotifyPropertyChanged("ToLower");
+                }
+            }
+        }
+
+        [Config]
+        public bool ToUpper
+        {
+            get { return th; }
+            set
+            {
+                if (!Object.Equals(th, value))
+                {
+                    th = value;
+                    RaisePropertyChanged("ToUpper");
+                    // Mirrors ToLower: turning upper case on clears lower case.
+                    if (th) ToLower = false;
+                    NotifyPropertyChanged("ToUpper");
+                }
+            }
+        }
+
+        [Config]
+        public bool RemoveSigns
+        {
+            get { return xoaDau; }
+            set
+            {
+                if (!Object.Equals(xoaDau, value))
+                {
+                    xoaDau = value;
+                    NotifyPropertyChanged("RemoveSigns");
+                }
+            }
+        }
+        void RaisePropertyChanged(String info)
+        {
+            if (PropertyChanged != null)
+            {
+                PropertyChanged(this, new PropertyChangedEventArgs(info));
+            }
+        }
+        public void ConvertFile(string sourceFile, string destFile)
+        {
+            if (!File.Exists(sourceFile))
+                throw new FileNotFoundException(String.Format("Tập tin {0} không tồn tại", sourceFile));
+
+            string data = File.ReadAllText(sourceFile);
+            // Detection overwrites SoureCodeMap, so the detected table stays in effect for later
+            // conversions.
+            if (AutoDectectSoureCodeMap) SoureCodeMap = DetectCodeMap(data);
+            data = Convert(data);
+            // Only the string overload is null-checked here; when the text converts, the output is
+            // always written as UTF-8.
+            if (data != null)
+                File.WriteAllText(destFile, data, Encoding.UTF8);
+        }
+
+        public string Convert(string text)
+        {
+            // With no case change or sign removal, the text goes straight from source to
+            // destination table without a Unicode pass.
+            bool haveToDo = ToLower || ToUpper || RemoveSigns;
+            if (!haveToDo)
+            {
+                if (SoureCodeMap == DestinationCodeMap)
+                    return text;
+                else if (SoureCodeMap == BangMa.Unicode)
+                    return Convert(text, CodeMapStorage.GetBangMa(DestinationCodeMap));
+                else if (DestinationCodeMap == BangMa.Unicode)
+                    return Convert(ref text, BangMa.GetCodeMap2(CodeMapStorage.GetBangMa(SoureCodeMap)));
+                else return Convert(ref text, BangMa.GetCodeMap2(CodeMapStorage.GetBangMa(SoureCodeMap), CodeMapStorage.GetBangMa(DestinationCodeMap)));
+            }
+            
+            // Case changes and sign removal work only on Unicode text, so the text is decoded
+            // first and re-encoded last.
+            if (SoureCodeMap != BangMa.Unicode)
+                text = Convert(ref text, BangMa.GetCodeMap2(CodeMapStorage.GetBangMa(SoureCodeMap)));
+
+            if (ToLower)
+                text = text.ToLower();
+            else if (ToUpper)
+                text = text.ToUpper();
+            if (RemoveSigns)
+                text = text.BoDau();
+            if (DestinationCodeMap != BangMa.Unicode)
+                text = Convert(text, CodeMapStorage.GetBangMa(DestinationCodeMap));
+
+            return text;
+        }
+
+        public string ConvertClipboardData(string clipboardData)
+        {
+            // Header field names of the Windows CF_HTML clipboard format; each defaults to "0"
+            // when absent.
+            string[] keys = { "Version", "StartHTML", "EndHTML", "StartFragment", "EndFragment", "StartSelection", "EndSelection", "SourceURL" };
+            var infos = new Dictionary<string, string>();
+            foreach (string key in keys)
+                infos.Add(key, 0.ToString());
+
+            StringReader sr = new StringReader(clipboardData);
+            // Reads up to keys.Length + 1 lines and stops at the first line without a colon, which
+            // ends the header.
+            for (int i = 0; i <= keys.Length; i++)
+            {
+                String line = sr.ReadLine();
+                int idx = line.IndexOf(":");
+                if (idx < 0) break;
+                string key = line.Substring(0, idx);
+                if (infos.ContainsKey(key))
+                    infos[key] = line.Substring(idx + 1);
+            }
+            sr.Close();
+
+            int startHTML = int.Parse(infos["StartHTML"]);
+            int endHTML = int.Parse(infos["EndHTML"]);
+            int startFragment = int.Parse(infos["StartFragment"]);
+            int endFragment = int.Parse(infos["EndFragment"]);
+            // Offsets are treated as character indexes into the string; with this HTML format they
+            // count bytes, so this holds only for single-byte text.
+            string startText = clipboardData.Substring(startHTML, startFragment - startHTML);
+            string mainText = clipboardData.Substring(startFragment, endFragment - startFragment);
+            byte[] bytes = Encoding.UTF8.GetBytes(mainText);
+            // Re-encodes the fragment through the system ANSI code page before conversion;
+            // characters outside that code page are lost.
+            bytes = Encoding.Convert(Encoding.UTF8, Encoding.Default, bytes);
+            mainText = Encoding.UTF8.GetString(bytes, 0, bytes.Length);
+            mainText = Convert(mainText);
+            if (CodeMapStorage.IsUnicode(DestinationCodeMap))
+            {
+                bytes = Encoding.Unicode.GetBytes(mainText);
+                bytes = Encoding.Convert(Encoding.Unicode, Encoding.UTF8, bytes);
+            }
+            else
+            {
+                bytes = Encoding.Default.GetBytes(mainText);
+                bytes = Encoding.Convert(Encoding.Default, Encoding.UTF8, bytes);
+            }
+            mainText = Encoding.Default.GetString(bytes);
+            string endText = clipboardData.Substring(endFragment, endHTML - endFragment);
+            // After the fragment is converted, its length can change, so the fragment end and HTML
+            // end are recomputed.
+            startFragment = startHTML + startText.Length;
+            endFragment = startFragment + mainText.Length;
+            endHTML = endFragment + endText.Length;
+
+            StringBuilder sb = new StringBuilder();
+            
+            sb.AppendLine("Version:" + infos["Version"]);                        
+            sb.AppendLine("StartHTML:" + infos["StartHTML"]);
+            // Offsets are zero-padded to eight digits; for example 345 becomes 00000345, as the
+            // header format expects.
+            sb.AppendLine("EndHTML:" + endHTML.ToString().PadLeft(8, '0'));
+            sb.AppendLine("StartFragment:" + infos["StartFragment"]);
+            sb.AppendLine("EndFragment:" + endFragment.ToString().PadLeft(8, '0'));
+            sb.AppendLine("SourceURL:" + infos["SourceURL"]);            
+            sb.Append(startText);
+            sb.Append(mainText);
+            sb.Append(endText);
+
+            return sb.ToString();
+        }
+        
+        /// <summary>
+        /// Encodes Unicode text one character at a time; characters missing from the table are
+        /// copied unchanged.
+        /// </summary>
+        public static string Convert(IEnumerable<char> text, IDictionary<char, string> codeMap)
+        {
+            var outputStr = new StringBuilder();
+            foreach (char c in text)
+            {
+                string s;
+                if (codeMap.TryGetValue(c, out s))
+                    outputStr.Append(s);
+                else
+                    outputStr.Append(c);
+            }
+            return outputStr.ToString();
+        }
+
+        /// <summary>
+        /// Decodes by greedy longest match: at each position it tries the longest key first, so "a"
+        /// plus a mark maps as one unit instead of a bare "a".
+        /// </summary>
+        static string Convert(ref string text, IDictionary<string, string> codeMap)
+        {
+            int maxKeyLength = 0;
+            int minKeyLength = Int32.MaxValue;
+            foreach (string s in codeMap.Keys)
+            {
+                if (maxKeyLength < s.Length) maxKeyLength = s.Length;
+                if (minKeyLength > s.Length) minKeyLength = s.Length;
+            }
+            var outputStr = new StringBuilder();
+            // With an empty map minKeyLength stays Int32.MaxValue, the loop is skipped, and the
+            // tail copy returns the whole text.
+            int maxCharIdx = text.Length - minKeyLength;
+
+            int curCharIdx = 0;
+            while (curCharIdx <= maxCharIdx)
+            {
+                bool found = false;
+                for (int keyLength = Math.Min(maxKeyLength, text.Length - curCharIdx); keyLength >= minKeyLength; keyLength--)
+                {
+                    string key = text.Substring(curCharIdx, keyLength);
+                    string ss;
+                    if (codeMap.TryGetValue(key, out ss))
+                    {
+                        outputStr.Append(ss);
+                        curCharIdx += keyLength;
+                        found = true;
+                        break;
+                    }
+                }
+                if (!found)
+                {
+                    outputStr.Append(text[curCharIdx]);
+                    curCharIdx++;
+                }
+            }
+            // Copies the last characters, which are shorter than the shortest key and so cannot
+            // match.
+            if (curCharIdx < text.Length)
+                outputStr.Append(text.Substring(curCharIdx));
+            return outputStr.ToString();
+        }
+
+        /// <summary>
+        /// Returns Unicode when the text already scores at or above PreciseRatio; otherwise it
+        /// returns the first table that reaches the ratio, or the highest-scoring one.
+        /// </summary>
+        public string DetectCodeMap(string text)
+        {
+            double ratio = GetPrecise(text);
+            if (ratio >= PreciseRatio) return "Unicode";
+
+            string ret = BangMa.Unicode;
+            foreach (string codeMap in CodeMapStorage.GetCodeMapList())
+            {
+                if (codeMap == BangMa.Unicode) continue;
+                var bm = CodeMapStorage.GetBangMa(codeMap);
+                var codeMap2 = BangMa.GetCodeMap2(bm);
+                string convertedText = Convert(ref text, codeMap2);
+                double ratio2 = GetPrecise(convertedText);
+                if (ratio2 >= PreciseRatio)
+                {
+                    ret = codeMap;
+                    break;
+                }
+                // A table is kept only when it beats the best score so far, so a tie keeps the
+                // earlier choice.
+                if (ratio2 > ratio)
+                {
+                    ratio = ratio2;
+                    ret = codeMap;
+                }
+            }
+            return ret;
+        }
+
+        /// <summary>
+        /// Scores the fraction of maximal letter runs that are valid Vietnamese syllables; for
+        /// example 7 of 10 gives 0.7. Text with no letters scores 0.
+        /// </summary>
+        static double GetPrecise(string text)
+        {
+            int foundCount = 0;
+            int wordCount = 0;
+            int curPos = 0;
+            while (curPos < text.Length)
+            {
+                if (Char.IsLetter(text[curPos]))
+                {
+                    int endPos = curPos + 1;
+                    while (endPos < text.Length && Char.IsLetter(text[endPos])) endPos++;
+                    wordCount++;
+                    string t = text.Substring(curPos, endPos - curPos).ToLower();
+                    if (VietnameseWord.Validate(t))
+                        foundCount++;
+                    curPos = endPos;
+                }
+                else
+                    curPos++;
+            }
+            return wordCount == 0 ? 0 : (double)foundCount / wordCount;
+        }
+
+        public virtual void NotifyPropertyChanged(string propertyName)
+        {
+            PropertyChangedEventHandler handler = PropertyChanged;
+            if (handler != null)
+            {
+                handler(this, new PropertyChangedEventArgs(propertyName));
+            }
+        }
+    }
+}

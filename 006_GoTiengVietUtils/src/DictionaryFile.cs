@@ -1,0 +1,63 @@
+using System;
+using MineLor;
+using GoTiengViet.Core;
+
+namespace GoTiengViet.Utils
+{
+    public static class DictionaryFile
+    {
+        public static BoVan Read()
+        {
+            SettingTreeReader treeReader = new SettingTreeReader(SettingTreeReader.SettingFile.CacPhuongAnGhepVan);
+            SettingTree file = treeReader.GetDirectory(CP.GhepVan);
+            return Read(file);
+        }
+
+        public static BoVan Read(SettingTree file)
+        {
+            // The string tables are read first because their row counts size the index tables
+            // PAD_NA and NA_PAC.
+            string[][] CacPAD = GetData(file, "CacPAD");
+            string[][] CacNA = GetData(file, "CacNA");
+            string[][] CacPAC = GetData(file, "CacPAC");
+            int[][] PAD_NA = GetData(file, "PAD_NA", CacPAD.Length);
+            int[][] NA_PAC = GetData(file, "NA_PAC", CacNA.Length);
+            return new BoVan(CacPAD, CacNA, CacPAC, PAD_NA, NA_PAC);
+        }
+
+        private static string[][] GetData(SettingTree file, string section)
+        {
+            // The stored ".Count" is the number of rows; entries are numbered from 0 to Count - 1.
+            int count = int.Parse(file.GetValue(section + ".Count")) - 1;
+            var result = new string[count + 1][];
+            for (int i = 0; i <= count; i++)
+            {
+                result[i] = file.GetValue(section + "." + i).Split(new char[] { ' ' });
+            }
+            return result;
+        }
+
+        private static int[][] GetData(SettingTree file, string section, int count)
+        {
+            int count2 = count - 1;
+            var result = new int[count2 + 1][];
+            for (int i = 0; i <= count2; i++)
+            {
+                string s = file.GetValue(section + "." + i);
+                // An empty value means a row with no indexes; splitting it would give one empty
+                // string, which int.Parse rejects.
+                if (s.Length == 0)
+                    result[i] = new int[0];
+                else
+                {
+                    string[] arr = s.Split(new char[] { ' ' });
+                    var arr2 = new int[arr.Length];
+                    for (int j = 0; j < arr2.Length; j++)
+                        arr2[j] = int.Parse(arr[j]);
+                    result[i] = arr2;
+                }
+            }
+            return result;
+        }
+    }
+}

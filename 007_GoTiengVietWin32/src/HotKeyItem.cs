@@ -1,0 +1,111 @@
+using MineLor;
+using MineLor.Interop.Enums;
+using System;
+using System.ComponentModel;
+
+namespace GoTiengViet.Win32 {
+    /// <summary>
+    /// View model for one hotkey. Each modifier flag edit swaps in a new HotKey built from the old
+    /// one, rather than mutating it.
+    /// </summary>
+    public sealed class HotKeyItem : IEquatable<IHotKeyItem>, IHotKeyItem, IViewModel, INotifyPropertyChanged {
+        public HotKeyItem(HotKey value) {
+            HotKey = value;
+        }
+        private HotKey _hotkey;
+        public HotKey HotKey {
+            get {
+                return _hotkey;
+            }
+            set {
+                _hotkey = value;
+            }
+        }
+        public bool HasControl {
+            get {
+                return IsModifierExist(MOD.MOD_CONTROL);
+            }
+            set {
+                SetModifierExist(value, MOD.MOD_CONTROL, "HasControl");
+            }
+        }
+        public bool HasShift {
+            get {
+                return IsModifierExist(MOD.MOD_SHIFT);
+            }
+            set {
+                SetModifierExist(value, MOD.MOD_SHIFT, "HasShift");
+            }
+        }
+        public bool HasAlt {
+            get {
+                return IsModifierExist(MOD.MOD_ALT);
+            }
+            set {
+                SetModifierExist(value, MOD.MOD_ALT, "HasAlt");
+            }
+        }
+        public bool HasWin {
+            get {
+                return IsModifierExist(MOD.MOD_WIN);
+            }
+            set {
+                SetModifierExist(value, MOD.MOD_WIN, "HasWin");
+            }
+        }
+        /// <summary>
+        /// Only another HotKeyItem can be equal, compared by its HotKey. Any other implementation
+        /// of IHotKeyItem compares unequal, and a null argument throws.
+        /// </summary>
+        public bool Equals(IHotKeyItem other) {
+            if (other.GetType() == typeof(HotKeyItem)) {
+                return HotKey.Equals(((HotKeyItem)other).HotKey);
+            }
+            return false;
+        }
+        public event PropertyChangedEventHandler PropertyChanged;
+        protected void RaisePropertyChanged(string propertyName) {
+            if (PropertyChanged != null) {
+                PropertyChanged(this, new PropertyChangedEventArgs(propertyName));
+            }
+        }
+        /// <summary>
+        /// True only when every bit of m is set, so a combined mask asks for all of its modifiers.
+        /// </summary>
+        private bool IsModifierExist(MOD m) {
+            return (HotKey.Modifier & m) == m;
+        }
+        /// <summary>
+        /// Only the flag's own name is raised, not HotKey or DisplayString, so bindings to those do
+        /// not refresh on a modifier change.
+        /// </summary>
+        private void SetModifierExist(bool exists, MOD mod, string propertyName) {
+            if (exists) {
+                HotKey = new HotKey(HotKey.Modifier | mod, HotKey.Key);
+            } else {
+                HotKey = new HotKey(HotKey.Modifier & ~mod, HotKey.Key);
+            }
+            RaisePropertyChanged(propertyName);
+        }
+        /// <summary>
+        /// Changes the key without raising PropertyChanged.
+        /// </summary>
+        public void SetKey(VK key) {
+            HotKey = new HotKey(HotKey.Modifier, key);
+        }
+        public string GetData() {
+            return HotKey.GetData();
+        }
+        public void UpdateModel(string data) {
+            HotKey = HotKey.Parse(data);
+        }
+        public override string ToString() {
+            return HotKey.ToString();
+        }
+        public string DisplayString {
+            get {
+                return ToString();
+            }
+        }
+    }
+}

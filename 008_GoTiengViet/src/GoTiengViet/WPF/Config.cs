@@ -1,0 +1,78 @@
+using System;
+using System.Linq;
+using System.Security;
+
+namespace GoTiengViet.WPF
+{
+    /// <summary>
+    /// Shorthand list stored as one tab-separated pair per line in GoTat.txt.
+    /// </summary>
+    public sealed class Config : IShortcutStore {
+
+        private readonly AppEnvironment env;
+
+        public Config(AppEnvironment env) {
+            this.env = env;
+        }
+
+        private string GetFilePath() {
+            return System.IO.Path.Combine(env.EnvironmentPath, "GoTat.txt");
+        }
+
+        public ShortcutEntry[] Read()
+        {
+            string path = GetFilePath();
+            if (System.IO.File.Exists(path)) {
+                string[] lines = System.IO.File.ReadAllLines(path);
+                // Lines without a tab, or starting with one, give null and are dropped.
+                var listviews = lines.Select(ParseLine).ToArray();
+                System.Collections.Generic.List<ShortcutEntry> l = new System.Collections.Generic.List<ShortcutEntry>();
+                foreach (var listview in listviews)
+                {
+                    if (listview != null)
+                    {
+                        l.Add(listview);
+                    }
+                }
+                return l.ToArray();
+            }
+            else {
+                return new ShortcutEntry[0];
+            }
+        }
+
+        static ShortcutEntry ParseLine(string line)
+        {
+            int index = line.IndexOf('\t');
+            // Splits at the first tab only; a key must be non-empty, e.g. "vn\tViệt Nam" gives key
+            // "vn".
+            if (index > 0) {
+                return new ShortcutEntry(line.Remove(index), line.Substring(index + 1));
+            }
+            else {
+                return null;
+            }
+        }
+
+        public void Write(ShortcutEntry[] datas) {
+            // A tab inside a key would shift the split point when read back.
+            string[] lines = datas.Select(o => string.Format("{0}\t{1}", o.Replace, o.By)).ToArray();
+
+            string path = GetFilePath();
+			string directoryName = System.IO.Path.GetDirectoryName(path);
+            // Access errors are swallowed, so a failed write loses changes silently.
+            try
+            {
+				if (System.IO.Directory.Exists(directoryName) == false)
+				{
+					System.IO.Directory.CreateDirectory(directoryName);
+				}
+                System.IO.File.WriteAllLines(path, lines);
+            }
+            catch (UnauthorizedAccessException)
+            { }
+			catch (SecurityException)
+			{ }
+        }
+    }
+}

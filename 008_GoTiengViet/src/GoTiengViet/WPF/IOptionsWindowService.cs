@@ -1,0 +1,13 @@
+using System;
+
+namespace GoTiengViet.WPF
+{
+    public interface IOptionsWindowService
+    {
+        /// <summary>
+        /// Takes the owner window, typed as object.
+        /// </summary>
+        void Show(Object viewModel);
+    }
+
+}

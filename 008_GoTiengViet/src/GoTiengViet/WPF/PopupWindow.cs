@@ -1,0 +1,103 @@
+#region
+
+using System.Windows;
+using System.Windows.Data;
+using GoTiengViet.ViewModels;
+using GoTiengViet.Views;
+
+#endregion
+
+namespace GoTiengViet.WPF
+{
+    /// <summary>
+    /// Shows the advanced options in a window that is created once, hidden rather than closed, and
+    /// brought back on the next Show.
+    /// </summary>
+    public sealed class PopupWindow : IToggleableWindow
+    {
+        private SuggestionWindow suggestionWindow;
+        private object dataContext;
+
+        public PopupWindow()
+        {
+        }
+
+        public object DataContext
+        {
+            get { return dataContext; }
+            set { dataContext = value; }
+        }
+
+        public void Show()
+        {
+            if (suggestionWindow == null)
+            {
+                var advanceOptionsView = new AdvanceOptionsView();
+                // The binding has no source of its own and resolves against the window's
+                // DataContext set below.
+                advanceOptionsView.SetBinding(AdvanceOptionsView.IsAdvancedOptionsVisibleProperty, new Binding("IsAdvancedOptionsVisible") { Mode = BindingMode.OneWay });
+
+                suggestionWindow = new SuggestionWindow();
+
+                suggestionWindow.Width = 600;
+                suggestionWindow.SizeToContent = SizeToContent.Height;
+                suggestionWindow.Title = "GoTiengVietFx";
+                suggestionWindow.Content = advanceOptionsView;
+                // DataContext is only read when the window is first created; setting it later does
+                // not reach the window.
+                suggestionWindow.DataContext = DataContext;
+                suggestionWindow.Closing += OnClosing;
+            }
+
+            suggestionWindow.WindowState = WindowState.Normal;
+            suggestionWindow.Show();
+            suggestionWindow.Activate();
+        }
+
+        private void OnClosing(object sender, System.ComponentModel.CancelEventArgs e)
+        {
+            // Closing is cancelled so the window and its bindings live on for the next Show.
+            e.Cancel = true;
+            suggestionWindow.Hide();
+        }
+
+        public void Hide()
+        {
+            if (suggestionWindow != null)
+            {
+                suggestionWindow.Hide();
+            }
+        }
+
+        public void Toggle()
+        {
+            if (IsBusy())
+            {
+                Hide();
+            }
+            else
+            {
+                Show();
+            }
+        }
+
+        public object Content
+        {
+            get { return suggestionWindow; }
+        }
+
+        private void OnDeinitialized(object sender, System.EventArgs e)
+        {
+            suggestionWindow = null;
+        }
+
+        /// <summary>
+        /// A minimized or hidden window counts as not shown, so Toggle brings it back instead of
+        /// hiding it.
+        /// </summary>
+        private bool IsBusy()
+        {
+            return suggestionWindow != null && suggestionWindow.WindowState != WindowState.Minimized && suggestionWindow.IsVisible;
+        }
+    }
+}

@@ -1,0 +1,191 @@
+using System;
+using System.Reflection;
+using System.Security;
+using Microsoft.Practices.Unity;
+using GoTiengViet.Core;
+using GoTiengViet.Platform;
+using GoTiengViet.WPF.Services;
+using MineLor.IniManager;
+
+namespace GoTiengViet.WPF.ViewModels
+{
+    public sealed class OptionsStorage
+    {
+        readonly AppEnvironment env;
+        /// <summary>
+        /// Serializers are tried in order before the IOptionValue and plain-value fallbacks.
+        /// </summary>
+        IValueSerializer[] serializers = new IValueSerializer[] { new IntCollectionSerializer() };
+
+        public OptionsStorage(AppEnvironment env)
+        {
+            this.env = env;
+        }
+
+        /// <summary>
+        /// Writes only the given section; access errors while creating the folder or writing are
+        /// swallowed, so saving can fail silently.
+        /// </summary>
+        public void SaveOptions(object dataContext, string section)
+        {
+            IniSection ini = new IniSection
+            {
+                Name = section
+            };
+            SaveOptions(ini, dataContext);
+            IniFile writer = new IniFile();
+            string filePath = GetOptionsFilePath();
+			string directoryName = System.IO.Path.GetDirectoryName(filePath);
+            try
+            {
+				if (System.IO.Directory.Exists(directoryName) == false)
+				{
+					System.IO.Directory.CreateDirectory(directoryName);
+				}
+                writer.Write(ini, filePath, true);
+            }
+            catch (UnauthorizedAccessException)
+            { }
+			catch (SecurityException)
+			{ }
+        }
+
+        string GetOptionsFilePath()
+        {
+            return System.IO.Path.Combine(env.EnvironmentPath, "LuaChon.ini");
+        }
+
+        /// <summary>
+        /// Walks public instance properties: groups recurse into a child node, readable and
+        /// writable options become key/value pairs.
+        /// </summary>
+        void SaveOptions(IniSection parentNode, object model)
+        {
+            if (model == null) return;
+
+            var type = model.GetType();
+
+            foreach (var property in type.GetProperties(BindingFlags.Public | BindingFlags.Instance))
+            {
+                if (property.IsDefined(typeof(SavedOptionGroupAttribute), false) && property.CanRead)
+                {
+                    var obj = property.GetValue(model, null);
+
+                    // A group with a null value still adds an empty node, because the recursive
+                    // call returns on null.
+                    var node = parentNode.Nodes.AddNode(property.Name);
+
+                    SaveOptions(node, obj);
+                }
+                else if (property.IsDefined(typeof(SavedOptionAttribute), false) && property.CanRead && property.CanWrite)
+                {
+                    var obj = property.GetValue(model, null);
+                    bool isSuccess = false;
+                    foreach (IValueSerializer serializer in serializers)
+                    {
+                        if (serializer.Handles(obj))
+                        {
+                            parentNode.AddPair(property.Name, serializer.ToStringValue(obj));
+                            isSuccess = true;
+                            break;
+                        }
+                    }
+                    if (isSuccess == false)
+                    {
+                        if (obj is IOptionValue)
+                        {
+                            parentNode.AddPair(property.Name, ((IOptionValue)obj).ToPrimitive());
+                        }
+                        else
+                        {
+                            // Plain values are written as-is and rely on the INI writer to turn
+                            // them into text.
+                            parentNode.AddPair(property.Name, obj);
+                        }
+                    }
+                }
+            }
+        }
+
+        /// <summary>
+        /// Returns false when no options file exists, leaving the model at its defaults.
+        /// </summary>
+        public bool RestoreOptions(object dataContext, string section)
+        {
+            IniFile iniFile = new IniFile(IniFile.ParseMode.Sections);
+            string iniDatabasePath = GetOptionsFilePath();
+            if (System.IO.File.Exists(iniDatabasePath))
+            {
+                var node = iniFile.Read(iniDatabasePath).GetSection(section);
+                RestoreOptions(node, dataContext);
+
+                return true;
+            }
+            return false;
+        }
+
+        /// <summary>
+        /// Restore mutates the current object for serializer and IOptionValue cases, so those
+        /// properties must already hold an instance; other types are replaced through the setter.
+        /// </summary>
+        void RestoreOptions(IniSection parentNode, object model)
+        {
+            if (parentNode == null || model == null) return;
+
+            var type = model.GetType();
+
+            foreach (var property in type.GetProperties(BindingFlags.Public | BindingFlags.Instance))
+            {
+                if (property.IsDefined(typeof(SavedOptionGroupAttribute), false))
+                {
+                    if (property.CanRead)
+                    {
+                        var obj = property.GetValue(model, null);
+                        var node = parentNode.GetSection(property.Name);
+                        RestoreOptions(node, obj);
+
+                    }
+                }
+                else if (property.IsDefined(typeof(SavedOptionAttribute), false) && property.CanRead && property.CanWrite)
+                {
+                    var obj = property.GetValue(model, null);
+                    // A key missing from the file yields null and leaves the property unchanged.
+                    var options = (string)parentNode.GetValue(property.Name);
+                    if (options != null)
+                    {
+                        bool isSuccess = false;
+                        foreach (IValueSerializer serializer in serializers)
+                        {
+                            if (serializer.Handles(obj))
+                            {
+                                serializer.FromStringToModel(obj, options);
+                                isSuccess = true;
+                                break;
+                            }
+                        }
+                        if (isSuccess == false)
+                        {
+                            if (obj is IOptionValue)
+                            {
+                                ((IOptionValue)obj).FromString(options);
+                            }
+                            else
+                            {
+                                // ChangeType parses with the current culture and throws for enums
+                                // or text that does not parse.
+                                property.SetValue(model, Convert.ChangeType(options, property.PropertyType), null);
+                            }
+                        }
+                    }
+                }
+            }
+        }
+
+        public void RestoreDefaultOptions()
+        {
+            // Deleting the file makes the next RestoreOptions return false, so defaults apply;
+            // File.Delete does nothing if the file is absent.
+            System.IO.File.Delete(GetOptionsFilePath());
+        }
+    }
+}

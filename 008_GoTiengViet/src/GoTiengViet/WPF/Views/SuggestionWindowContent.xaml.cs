@@ -1,0 +1,89 @@
+#region
+
+using System;
+using System.Windows;
+using System.Windows.Controls;
+using System.Windows.Data;
+using System.Windows.Input;
+using System.Windows.Threading;
+using GoTiengViet.Utils;
+
+#endregion
+
+namespace GoTiengViet.WPF.Views
+{
+    /// <summary>
+    /// Interaction logic for SuggestionWindowContent.xaml
+    /// </summary>
+    public sealed partial class SuggestionWindowContent : UserControl
+    {
+        public SuggestionWindowContent()
+        {
+            InitializeComponent();
+        }
+
+        public event EventHandler<SuggestionItemSelectedEventArgs> SuggestionItemSelected;
+        public event EventHandler<SuggestionItemSelectedEventArgs> SuggestionHotKeySelected;
+
+        private void listBox_TargetUpdated(object sender, DataTransferEventArgs e)
+        {
+            if(e.Property == ItemsControl.ItemsSourceProperty && listBox.Items.Count > 0)
+            {
+                // Selection waits until ContextIdle so the list has built items for the new source
+                // before index 0 is chosen. The count check skips an empty list.
+                Dispatcher.BeginInvoke(DispatcherPriority.ContextIdle, new Action(SelectFirstItem));
+            }
+        }
+
+        private void Label_MouseDown(object sender, MouseButtonEventArgs e)
+        {
+            if(SuggestionItemSelected != null)
+            {
+                // The label's content must be a plain string, or this cast throws.
+                String item = (String)((Label)sender).Content;
+                SuggestionItemSelected.Invoke(this, new SuggestionItemSelectedEventArgs(item));
+            }
+        }
+
+        private void LabelHotKey_MouseDown(object sender, MouseButtonEventArgs e)
+        {
+            if(SuggestionHotKeySelected != null)
+            {
+                String item = (String)((Label)sender).Content;
+                SuggestionHotKeySelected.Invoke(this, new SuggestionItemSelectedEventArgs(item));
+            }
+        }
+
+        private void listBox_SelectionChanged(object sender, SelectionChangedEventArgs e)
+        {
+            if(e.AddedItems.Count > 0)
+            {
+                // Keeps the newly selected suggestion visible when the selection moves past the
+                // visible rows.
+                listBox.ScrollIntoView(e.AddedItems[0]);
+            }
+        }
+
+        private void SelectFirstItem()
+        {
+            listBox.SelectedIndex = 0;
+        }
+
+        public int IncreaseSelection(int step)
+        {
+            // Only computes the target index. It neither applies nor bounds it, so callers pass it
+            // to SetSelectedIndex.
+            return ListBoxUtil.GetSelectedIndex(listBox) + step;
+        }
+
+        public int GetSelectedIndex()
+        {
+            return ListBoxUtil.GetSelectedIndex(listBox);
+        }
+
+        public void SetSelectedIndex(int index)
+        {
+            ListBoxUtil.SetSelectedIndex(listBox, index);
+        }
+    }
+}

@@ -1,0 +1,129 @@
+namespace InputMethod.Presentation
+{
+    using System;
+    using System.Collections.Generic;
+    using System.Globalization;
+    using System.Windows;
+    using System.Windows.Markup;
+    using System.Windows.Threading;
+    using Microsoft.Practices.Unity;
+
+    public sealed partial class App : Application, IActivationHandler
+    {
+        private const string SingleInstanceMutexName = "GoTiengVietFx";
+
+        private IUnityContainer _container;
+
+        public App()
+        {
+        }
+
+        /// <summary>
+        /// Only the process that acquires the named mutex runs. Any later start exits without
+        /// creating an App.
+        /// </summary>
+        [STAThread]
+        public static void Main(string[] args)
+        {
+            if (SingleInstance<App>.Acquire(SingleInstanceMutexName))
+            {
+                var application = new App();
+                application.InitializeComponent();
+                application.Run();
+
+                // Cho phép chạy 1 instance khác nếu trước đó đã thoát...
+                SingleInstance<App>.Release();
+            }
+        }
+
+        /// <summary>
+        /// WPF formats bound values with en-US unless Language is overridden. This makes them
+        /// follow the user's culture. OverrideMetadata may run only once per type.
+        /// </summary>
+        protected override void OnStartup(StartupEventArgs e)
+        {
+            // Đặt lại ngôn ngữ mặc định
+            FrameworkElement.LanguageProperty.OverrideMetadata(
+                typeof(FrameworkElement),
+                new FrameworkPropertyMetadata(XmlLanguage.GetLanguage(CultureInfo.CurrentCulture.IetfLanguageTag)));
+
+            this._container = new UnityContainer();
+            // Everything is registered as a container-wide singleton. SaveState and OnExit rely on
+            // this to resolve the same view model and store that the windows use.
+            this._container.RegisterType<ActivationWindow>(new ContainerControlledLifetimeManager());
+            this._container.RegisterType<IMainWindowController, MainWindow>(new ContainerControlledLifetimeManager());
+            this._container.RegisterType<IMacroEditorLauncher, MacroEditorLauncher>(new ContainerControlledLifetimeManager());
+            this._container.RegisterType<IKeyMapManagerLauncher, KeyMapManagerLauncher>(new ContainerControlledLifetimeManager());
+            this._container.RegisterType<ICodeMapConverterLauncher, CodeMapConverterLauncher>(new ContainerControlledLifetimeManager());
+            this._container.RegisterType<IAboutWindowLauncher, AboutWindowLauncher>(new ContainerControlledLifetimeManager());
+            this._container.RegisterType<IExitService, ExitService>(new ContainerControlledLifetimeManager());
+            this._container.RegisterType<IFileDialog, FileDialog>(new ContainerControlledLifetimeManager());
+            this._container.RegisterType<ISuggestionService, SuggestionService>(new ContainerControlledLifetimeManager());
+            this._container.RegisterType<IKeyboardMonitor, KeyboardMonitor>(new ContainerControlledLifetimeManager());
+            this._container.RegisterType<IAppDataLocator, AppDataLocator>(new ContainerControlledLifetimeManager());
+            this._container.RegisterType<ITextOutput, TextOutput>(new ContainerControlledLifetimeManager());
+            this._container.RegisterType<IKeyMapStore, KeyMapRepository>(new ContainerControlledLifetimeManager());
+            this._container.RegisterType<IMacroStore, MacroRepository>(new ContainerControlledLifetimeManager());
+            this._container.RegisterType<MainViewModel>(new ContainerControlledLifetimeManager());
+            this._container.RegisterInstance(typeof(IIconSource), ApplicationIcon.Load(), new ContainerControlledLifetimeManager());
+            this._container.RegisterType<IDictionaryProvider, DictionaryProvider>(new ContainerControlledLifetimeManager());
+            this._container.RegisterType<IShutdownService, ShutdownService>(new ContainerControlledLifetimeManager());
+            this._container.RegisterType<IHotKeyFactory, HotKeyFactory>(new ContainerControlledLifetimeManager());
+            this._container.RegisterType<IProcessWatcher, ProcessWatcher>(new ContainerControlledLifetimeManager());
+            this._container.RegisterType<IMessageNotifier, ActivationWindow>(new ContainerControlledLifetimeManager());
+            this._container.RegisterType<SettingsStore>(new ContainerControlledLifetimeManager());
+
+            var mainWindows = this._container.Resolve<MainWindow>();
+            var mainWindowViewModel = this._container.Resolve<MainViewModel>();
+            mainWindows.DataContext = mainWindowViewModel;
+            var notificationIcon = this._container.Resolve<ActivationWindow>();
+            notificationIcon.DataContext = mainWindowViewModel;
+
+            if (ArgumentsHelper.Contains(e.Args, "/ShowMainWindow"))
+            {
+                mainWindows.ShowMainWindow();
+            }
+
+            // This constructor starts the timer. Every 10 minutes at idle priority it saves
+            // settings and reloads suggestions.
+            var timer = new DispatcherTimer(new TimeSpan(0, 10, 0), DispatcherPriority.SystemIdle, this.DispatcherTimerTick, this.Dispatcher);
+        }
+
+        private void DispatcherTimerTick(object sender, EventArgs e)
+        {
+            this.SaveState(true);
+        }
+
+        protected override void OnExit(ExitEventArgs e)
+        {
+            // Exit code 1 comes from the reset command. It still reloads suggestions but skips
+            // writing settings.
+            this.SaveState(e.ApplicationExitCode != 1);
+            var inputProcessorService = this._container.Resolve<IShutdownService>();
+            inputProcessorService.Shutdown();
+            base.OnExit(e);
+        }
+
+        private void SaveState(bool saveSettings)
+        {
+            var mainWindowViewModel = this._container.Resolve<MainViewModel>();
+            mainWindowViewModel.SaveState();
+            if (saveSettings)
+            {
+                var objectStorageService = this._container.Resolve<SettingsStore>();
+                // The key must match the one MainViewModel passes to TryRestore.
+                objectStorageService.Save(this._container.Resolve<MainViewModel>(), "MainWindowViewModel");
+            }
+        }
+
+        /// <summary>
+        /// The args are ignored. It always shows the already-running balloon and returns true.
+        /// </summary>
+        public bool Activate(IList<string> args)
+        {
+            var notificationIcon = this._container.Resolve<IMessageNotifier>();
+            notificationIcon.ShowBalloon("Gõ Tiếng Việt đang chạy", "Click đôi vào biểu tượng này để hiện cửa sổ chính", BalloonIcon.Info);
+            return true;
+        }
+    }
+}

@@ -1,0 +1,10 @@
+namespace InputMethod.Presentation
+{
+    /// <summary>
+    /// Receives the shared ConverterViewModel.
+    /// </summary>
+    public interface ICodeMapConverterLauncher
+    {
+        void Launch(object owner);
+    }
+}

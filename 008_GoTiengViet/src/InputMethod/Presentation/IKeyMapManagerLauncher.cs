@@ -1,0 +1,10 @@
+namespace InputMethod.Presentation
+{
+    /// <summary>
+    /// Callers pass the KeyMapManagerWindow to show.
+    /// </summary>
+    public interface IKeyMapManagerLauncher
+    {
+        void Launch(object owner);
+    }
+}

@@ -1,0 +1,18 @@
+namespace InputMethod.Presentation
+{
+    using System.Collections.Generic;
+
+    /// <summary>
+    /// GetKeyMap may return null for an unknown name. MainViewModel checks for this.
+    /// </summary>
+    public interface IKeyMapStore
+    {
+        string[] GetKeyMapNames();
+
+        Dictionary<char, KeyFunction> GetKeyMap(string name);
+
+        void SaveKeyMaps(Dictionary<string, Dictionary<char, KeyFunction>> keyMaps);
+
+        IEnumerable<string> GetKeyMapNamesEnumerable();
+    }
+}

@@ -1,0 +1,73 @@
+namespace InputMethod.Presentation
+{
+    using System;
+    using System.Collections.Generic;
+    using System.IO;
+    using System.Security;
+
+    /// <summary>
+    /// Loads KieuGo.ini from the data directory once, in the constructor. Later calls work on that
+    /// in-memory tree.
+    /// </summary>
+    public sealed class KeyMapRepository : IKeyMapStore
+    {
+        private readonly IAppDataLocator _objectStorageService;
+        private KeyMapTree _keyMapStorage;
+
+        public KeyMapRepository(IAppDataLocator objectStorageService)
+        {
+            this._objectStorageService = objectStorageService;
+            this._keyMapStorage = KeyMapSerializer.Load(this.GetStorageFilePath());
+        }
+
+        private string GetStorageFilePath()
+        {
+            var localPath = Path.Combine(this._objectStorageService.DataDirectory, "KieuGo.ini");
+            return localPath;
+        }
+
+        public string[] GetKeyMapNames()
+        {
+            return this._keyMapStorage.GetKeyMapNames();
+        }
+
+        public Dictionary<char, KeyFunction> GetKeyMap(string name)
+        {
+            return this._keyMapStorage.GetKeyMap(name);
+        }
+
+        public void SaveKeyMaps(Dictionary<string, Dictionary<char, KeyFunction>> keyMaps)
+        {
+            // The in-memory tree is updated before the write. If access is denied, the changes
+            // last for this session but are not persisted. Other IO errors propagate.
+            this._keyMapStorage.SetCustomKeyMaps(keyMaps);
+
+            var path = this.GetStorageFilePath();
+            var directory = Path.GetDirectoryName(path);
+            try
+            {
+                if (!Directory.Exists(directory))
+                {
+                    Directory.CreateDirectory(directory);
+                }
+
+                // Only the custom tree is written to the file.
+                KeyMapSerializer.Save(path, this._keyMapStorage.CustomSettingTree);
+            }
+            catch (UnauthorizedAccessException)
+            {
+            }
+            catch (SecurityException)
+            {
+            }
+        }
+
+        /// <summary>
+        /// Unlike GetKeyMapNames, this returns custom key maps only.
+        /// </summary>
+        public IEnumerable<string> GetKeyMapNamesEnumerable()
+        {
+            return this._keyMapStorage.GetCustomKeyMapNames();
+        }
+    }
+}

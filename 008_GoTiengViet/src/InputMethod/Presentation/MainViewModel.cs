@@ -1,0 +1,547 @@
+namespace InputMethod.Presentation
+{
+    using System;
+    using System.Collections.Generic;
+    using System.Collections.ObjectModel;
+    using System.Linq;
+
+    /// <summary>
+    /// View model bound to both the main window and the tray icon. It pushes every selection
+    /// straight into the input method service.
+    /// </summary>
+    public sealed class MainViewModel : ViewModelBase
+    {
+        private readonly IMainWindowController _windowManager;
+
+        private readonly IMacroEditorLauncher _macroEditorModalDialog;
+        private readonly IAboutWindowLauncher _aboutDialogModalDialog;
+        private readonly ICodeMapConverterLauncher _codeMapConverterModalDialog;
+        private readonly IFileDialog _openFileDialog;
+        private readonly IMessageNotifier _windowService;
+        private readonly IKeyMapStore _keyMapService;
+        private readonly IKeyMapManagerLauncher _keyMapManagementModalDialog;
+        private readonly IMacroStore _macroService;
+        private readonly SettingsStore _objectStorageService;
+
+        /// <summary>
+        /// Built once in the constructor and handed to the converter, so the converter and the
+        /// active code map read the same code maps.
+        /// </summary>
+        private readonly SuggestionFilter _codeMapStorage;
+
+        // ReSharper disable InconsistentNaming
+        private string _activeKeyMap;
+        private string _activeCodeMap;
+        private string _customMiddleFinalSyllables;
+        // ReSharper restore InconsistentNaming
+
+        private string[] _keyMapNames;
+        private string _activeKeyMapDescription;
+
+        private string[] _codeMapNames;
+        public string[] KeyMapNames
+        {
+            get { return this._keyMapNames; }
+            private set
+            {
+                // Equals on arrays compares references, so a newly returned array with the same
+                // names still raises a change.
+                var changed = !Equals(this._keyMapNames, value);
+                if (changed)
+                {
+                    this._keyMapNames = value;
+                    this.OnPropertyChanged("KeyMapNames");
+                }
+            }
+        }
+
+        [CodeBehindProperty]
+        public string ActiveKeyMap
+        {
+            get { return this._activeKeyMap; }
+            // There is no equality check, so every assignment, including one made during restore,
+            // re-applies the key map to the input processor.
+            set
+            {
+                this._activeKeyMap = value;
+                this.OnPropertyChanged("ActiveKeyMap");
+                this.SetActiveKeyMap();
+            }
+        }
+
+        /// <summary>
+        /// An unknown or removed name falls back to "Telex 2" through the setter, which re-enters
+        /// this method with that name.
+        /// </summary>
+        private void SetActiveKeyMap()
+        {
+            var keymap = this._keyMapService.GetKeyMap(this._activeKeyMap);
+            if (keymap == null)
+            {
+                this.ActiveKeyMap = "Telex 2";
+                return;
+            }
+
+            // The description is computed only after the key map is found, so it never describes a
+            // missing key map.
+            this.ActiveKeyMapDescription = KeyMapSerializer.ToDescription(keymap);
+            this.InputMethodService.InputProcessor.KeyMap = keymap;
+        }
+
+        public string ActiveKeyMapDescription
+        {
+            get { return this._activeKeyMapDescription; }
+            private set
+            {
+                var changed = !Equals(this._activeKeyMapDescription, value);
+                if (changed)
+                {
+                    this._activeKeyMapDescription = value;
+                    this.OnPropertyChanged("ActiveKeyMapDescription");
+                }
+            }
+        }
+
+        public string[] CodeMapNames
+        {
+            get { return this._codeMapNames; }
+            private set
+            {
+                var changed = !Equals(this._codeMapNames, value);
+                if (changed)
+                {
+                    this._codeMapNames = value;
+                    this.OnPropertyChanged("CodeMapNames");
+                }
+            }
+        }
+
+        [CodeBehindProperty]
+        public string ActiveCodeMap
+        {
+            get { return this._activeCodeMap; }
+            set
+            {
+                this._activeCodeMap = value;
+                this.OnPropertyChanged("ActiveCodeMap");
+
+                // This is the same storage the converter uses, so a name from CodeMapNames
+                // resolves the same way in both.
+                var codeMap = this._codeMapStorage.GetCodeMap(value);
+                this.InputMethodService.CodeMap = codeMap;
+            }
+        }
+
+        [CodeBehindProperty]
+        public string CustomMiddleFinalSyllables
+        {
+            // ReSharper disable ConvertPropertyToExpressionBody
+            get { return this._customMiddleFinalSyllables; }
+            set
+            {
+                // The composer is updated before the field is stored. If this call throws, the
+                // property keeps its old value and raises no change.
+                this.InputMethodService.InputProcessor.SyllableComposer.ChangeMiddleFinalSyllables(value);
+                this._customMiddleFinalSyllables = value;
+                this.OnPropertyChanged("CustomMiddleFinalSyllables");
+            }
+            // ReSharper restore ConvertPropertyToExpressionBody
+        }
+
+        private bool _isAdvancedOptionsVisible;
+        [CodeBehindProperty]
+        public bool IsAdvancedOptionsVisible
+        {
+            get { return this._isAdvancedOptionsVisible; }
+            set
+            {
+                var changed = !Equals(this._isAdvancedOptionsVisible, value);
+                if (changed)
+                {
+                    this._isAdvancedOptionsVisible = value;
+                    this.OnPropertyChanged("IsAdvancedOptionsVisible");
+                }
+            }
+        }
+
+        private TabsViewModel _visibleTabsViewModel;
+        [ViewModel]
+        public TabsViewModel VisibleTabsViewModel
+        {
+            get { return this._visibleTabsViewModel; }
+            private set
+            {
+                var changed = !Equals(this._visibleTabsViewModel, value);
+                if (changed)
+                {
+                    this._visibleTabsViewModel = value;
+                    this.OnPropertyChanged("VisibleTabsViewModel");
+                }
+            }
+        }
+
+        private ConverterViewModel _codeMapConverterViewModel;
+        [ViewModel]
+        public ConverterViewModel CodeMapConverterViewModel
+        {
+            get { return this._codeMapConverterViewModel; }
+            private set
+            {
+                var changed = !Equals(this._codeMapConverterViewModel, value);
+                if (changed)
+                {
+                    this._codeMapConverterViewModel = value;
+                    this.OnPropertyChanged("CodeMapConverterViewModel");
+                }
+            }
+        }
+
+        private IInputMethod _inputMethodService;
+        [ViewModel]
+        public IInputMethod InputMethodService
+        {
+            get { return this._inputMethodService; }
+            private set
+            {
+                var changed = !Equals(this._inputMethodService, value);
+                if (changed)
+                {
+                    this._inputMethodService = value;
+                    this.OnPropertyChanged("InputMethodService");
+                }
+            }
+        }
+
+        private IHotKey _convertCodeMapHotKey;
+        [CodeBehindProperty]
+        public IHotKey ConvertCodeMapHotKey
+        {
+            get { return this._convertCodeMapHotKey; }
+            private set
+            {
+                var changed = !Equals(this._convertCodeMapHotKey, value);
+                if (changed)
+                {
+                    this._convertCodeMapHotKey = value;
+                    this.OnPropertyChanged("ConvertCodeMapHotKey");
+                }
+            }
+        }
+
+        /// <summary>
+        /// Assignment order matters. InputMethodService must be set before the property setters and
+        /// the restore below, because they write into it.
+        /// </summary>
+        public MainViewModel(
+            IInputMethod inputMethodService,
+            IMainWindowController windowManager,
+            IMacroEditorLauncher macroEditorModalDialog,
+            IAboutWindowLauncher aboutDialogModalDialog,
+            ICodeMapConverterLauncher codeMapConverterModalDialog,
+            IFileDialog openFileDialog,
+            IMessageNotifier windowService,
+            IKeyMapStore keyMapService,
+            IKeyMapManagerLauncher keyMapManagementModalDialog,
+            IMacroStore macroService,
+            SettingsStore objectStorageService,
+            IHotKeyFactory hotKeyService)
+        {
+            this._codeMapStorage = CodeMapFactory.Create(null);
+            this._keyMapManagementModalDialog = keyMapManagementModalDialog;
+            this._macroService = macroService;
+            this._objectStorageService = objectStorageService;
+
+            this._windowManager = windowManager;
+            this._keyMapService = keyMapService;
+            this._macroEditorModalDialog = macroEditorModalDialog;
+            this._aboutDialogModalDialog = aboutDialogModalDialog;
+            this._codeMapConverterModalDialog = codeMapConverterModalDialog;
+            this._openFileDialog = openFileDialog;
+            this._windowService = windowService;
+            this.InputMethodService = inputMethodService;
+
+            this.KeyMapNames = this._keyMapService.GetKeyMapNames();
+
+            this.CodeMapNames = this._codeMapStorage.GetNames();
+
+            this.InputMethodService.InputProcessor.Macros = this._macroService.GetMacros();
+
+            this.VisibleTabsViewModel = new TabsViewModel();
+
+            this.CodeMapConverterViewModel = new ConverterViewModel(this._openFileDialog, this._windowService);
+            // The converter receives the same name array and storage, so its lists match the main
+            // window's.
+            this.CodeMapConverterViewModel.CodeMapNames = this.CodeMapNames;
+            this.CodeMapConverterViewModel.Converter.CodeMapStorage = this._codeMapStorage;
+
+            // The hotkey is created before registering the handler, because the handler object
+            // holds this instance.
+            this.ConvertCodeMapHotKey = hotKeyService.Create();
+
+            // Hotkey dùng chung chuyển đổi bảng mã
+            this.InputMethodService.AddHotKey(new KeyMapHotKeyHandler(
+                this.ConvertCodeMapHotKey,
+                () =>
+                    {
+                        this.CodeMapConverterViewModel.Convert();
+                        return true;
+                    }));
+
+            // The key "MainWindowViewModel" must match the one App saves under. Defaults apply
+            // only when nothing could be restored.
+            if (!this._objectStorageService.TryRestore(this, "MainWindowViewModel"))
+            {
+                this.ActiveKeyMap = "Telex 2";
+                this.ActiveCodeMap = "Unicode";
+                this.InputMethodService.IsEnabled = true;
+            }
+        }
+
+
+        private void ShowKeyMapManagementHandler()
+        {
+            // Only custom key map names (from the repository's custom list) are editable. The full
+            // list is passed separately as the built-in choices.
+            var keymaps = this.ConvertKeyMapDictionaryToViewModel(this._keyMapService.GetKeyMapNamesEnumerable());
+            var defaultKeyMaps = this.ConvertKeyMapDictionaryToViewModel(this._keyMapService.GetKeyMapNames());
+
+            // On apply, the custom maps are saved and the active key map is looked up again. This
+            // picks up edits to it, or falls back if it was removed.
+            var command = new Microsoft.Expression.Interactivity.Core.ActionCommand(() =>
+            {
+                this.UpdateKeyMapNames(keymaps);
+                this.SetActiveKeyMap();
+            });
+            var window = new KeyMapManagerWindow(defaultKeyMaps, keymaps, command);
+            this._keyMapManagementModalDialog.Launch(window);
+        }
+
+        /// <summary>
+        /// Copies each key map into editable entries, so the dialog never changes the stored
+        /// dictionaries directly.
+        /// </summary>
+        private ObservableCollection<KeyMapItem> ConvertKeyMapDictionaryToViewModel(IEnumerable<string> names)
+        {
+            var keyMapsCollection = new ObservableCollection<KeyMapItem>();
+            foreach (var name in names)
+            {
+                var keys = this._keyMapService.GetKeyMap(name);
+                var keyMapCollection = new ObservableCollection<KeyMapEntry>();
+                foreach (var key in keys)
+                {
+                    keyMapCollection.Add(new KeyMapEntry { Char = key.Key, Function = key.Value });
+                }
+
+                keyMapsCollection.Add(new KeyMapItem { Name = name, Keys = keyMapCollection });
+            }
+
+            return keyMapsCollection;
+        }
+
+        private void UpdateKeyMapNames(IEnumerable<KeyMapItem> keymaps)
+        {
+            var names = new Dictionary<string, Dictionary<char, KeyFunction>>();
+            foreach (var keymap in keymaps)
+            {
+                // An empty name is written back onto the item as "Không tên" before deduplication.
+                if (string.IsNullOrEmpty(keymap.Name))
+                {
+                    keymap.Name = "Không tên";
+                }
+
+                var name = keymap.Name;
+                var index = 0;
+                // Duplicate names get a counter suffix. For example, three maps named "A" are
+                // saved as "A", "A (1)" and "A (2)". The suffix is not written back onto the item.
+                while (names.ContainsKey(name))
+                {
+                    index += 1;
+                    name = string.Format("{0} ({1})", keymap.Name, index);
+                }
+
+                var ckeys = new Dictionary<char, KeyFunction>();
+                foreach (var key in keymap.Keys)
+                {
+                    // Dictionary.Add throws ArgumentException on a repeated Char within one map,
+                    // before anything is saved.
+                    ckeys.Add(key.Char, key.Function);
+                }
+
+                names.Add(name, ckeys);
+            }
+            // Saving replaces the whole custom set, so a map missing from the list is dropped.
+            this._keyMapService.SaveKeyMaps(names);
+            this.KeyMapNames = this._keyMapService.GetKeyMapNames();
+        }
+
+        private void ShowCodeMapConverter()
+        {
+            this._codeMapConverterModalDialog.Launch(this.CodeMapConverterViewModel);
+        }
+
+        private void ShowMacroEditor()
+        {
+            // The editor works on duplicates, so live macros stay untouched until the apply
+            // command runs.
+            var macros = new ObservableCollection<Macro>(this.InputMethodService.InputProcessor.Macros.Select(n => n.Duplicate()));
+            var command = new Microsoft.Expression.Interactivity.Core.ActionCommand(() =>
+            {
+                // Macros that fail Validate are discarded, both for the live processor and for
+                // what is stored.
+                this.InputMethodService.InputProcessor.Macros =
+                    macros.Where(n => n.Validate()).ToArray();
+
+                this._macroService.SetMacros(this.InputMethodService.InputProcessor.Macros);
+            });
+            var window = new MacroEditorWindow(command, macros, this._openFileDialog);
+            this._macroEditorModalDialog.Launch(window);
+        }
+
+        /// <summary>
+        /// Each get returns a new command instance.
+        /// </summary>
+        public System.Windows.Input.ICommand ToogleOptionsModeCommand
+        {
+            get
+            {
+                return new Microsoft.Expression.Interactivity.Core.ActionCommand(() => this.IsAdvancedOptionsVisible = !this.IsAdvancedOptionsVisible);
+            }
+        }
+
+        public System.Windows.Input.ICommand ExitCommand
+        {
+            get
+            {
+                return new Microsoft.Expression.Interactivity.Core.ActionCommand(() => System.Windows.Application.Current.Shutdown());
+            }
+        }
+
+        public System.Windows.Input.ICommand ShowMainWindowCommand
+        {
+            get
+            {
+                return new Microsoft.Expression.Interactivity.Core.ActionCommand(() => this._windowManager.ShowMainWindow());
+            }
+        }
+
+        public System.Windows.Input.ICommand ToogleMainWindowVisibilityCommand
+        {
+            get
+            {
+                return new Microsoft.Expression.Interactivity.Core.ActionCommand(() => this._windowManager.ToggleMainWindow());
+            }
+        }
+
+        public System.Windows.Input.ICommand ToogleInputMethodServiceCommand
+        {
+            get
+            {
+                return new Microsoft.Expression.Interactivity.Core.ActionCommand(() => this.InputMethodService.IsEnabled = !this.InputMethodService.IsEnabled);
+            }
+        }
+
+        public System.Windows.Input.ICommand ShowAboutCommand
+        {
+            get
+            {
+                return new Microsoft.Expression.Interactivity.Core.ActionCommand(() => this._aboutDialogModalDialog.Launch(this._windowManager.Window));
+            }
+        }
+
+        public System.Windows.Input.ICommand EditMacrosCommand
+        {
+            get { return new Microsoft.Expression.Interactivity.Core.ActionCommand(this.ShowMacroEditor); }
+        }
+
+        public System.Windows.Input.ICommand CodeMapConverterCommand
+        {
+            get { return new Microsoft.Expression.Interactivity.Core.ActionCommand(this.ShowCodeMapConverter); }
+        }
+
+        public System.Windows.Input.ICommand KeyMapManagementCommand
+        {
+            get { return new Microsoft.Expression.Interactivity.Core.ActionCommand(this.ShowKeyMapManagementHandler); }
+        }
+
+        public System.Windows.Input.ICommand ResetPreferencesCommand
+        {
+            get
+            {
+                return new Microsoft.Expression.Interactivity.Core.ActionCommand(() =>
+                {
+                    // Xóa cấu hình (có thể xóa file để được kết quả tương tự nhưng phiền hơn)
+                    this._objectStorageService.Reset();
+
+                    // Gửi lệnh khởi động lại
+                    System.Diagnostics.Process.Start(System.Reflection.Assembly.GetEntryAssembly().Location, "/ShowMainWindow");
+
+                    // Thoát (không lưu cấu hình trong bộ nhớ)
+                    System.Windows.Application.Current.Shutdown(1);
+                });
+            }
+        }
+
+        public System.Windows.Input.ICommand RestartElevatedCommand
+        {
+            get
+            {
+                // Offered only on Windows major version 6 or later when OsInfo reports a Limited
+                // elevation type.
+                return new ElevatedRestartCommand(
+                    () =>
+                    {
+                        var startInfo = new System.Diagnostics.ProcessStartInfo
+                        {
+                            FileName = ElevationHelper.GetApplicationPath(),
+                            UseShellExecute = true,
+                            WorkingDirectory = Environment.CurrentDirectory,
+                            Verb = "runas"
+                        };
+                        try
+                        {
+                            // If the start fails, for instance because the elevation prompt is
+                            // declined, this instance keeps running.
+                            System.Diagnostics.Process.Start(startInfo);
+                        }
+                        catch (Exception)
+                        {
+                            // ignore
+                            return;
+                        }
+
+                        // Thoát (không lưu cấu hình trong bộ nhớ)
+                        System.Windows.Application.Current.Shutdown();
+                    },
+                    () => Environment.OSVersion.Version.Major >= 6 && OsInfo.GetElevationType() == WindowsVersionKind.Limited);
+            }
+        }
+
+        /// <summary>
+        /// App calls this on the timer and on exit. Suggestions are reloaded only when the service
+        /// exists and is enabled.
+        /// </summary>
+        public void SaveState()
+        {
+            var suggestionService = this.InputMethodService.SuggestionService;
+            if (suggestionService != null && suggestionService.IsSuggestionEnabled)
+            {
+                suggestionService.Reload();
+            }
+        }
+
+        public bool IsAutoRun
+        {
+            get
+            {
+                // The getter and setter must pass the same name, path and "/AutoRun" argument, or
+                // the check will not match the entry.
+                return StartupRegistry.IsRegistered("GoTiengVietFx", System.Reflection.Assembly.GetEntryAssembly().Location, "/AutoRun");
+            }
+
+            set
+            {
+                StartupRegistry.SetRegistered("GoTiengVietFx", value, System.Reflection.Assembly.GetEntryAssembly().Location, "/AutoRun");
+            }
+        }
+    }
+}
