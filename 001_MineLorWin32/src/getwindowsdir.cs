@@ -10,56 +10,56 @@ namespace MineLor.Win32
 	{
 		public static HG[] GetFormats()
 		{
-			NP.B(IntPtr.Zero);
+			NativeMethods.OpenClipboard(IntPtr.Zero);
 			List<HG> list = new List<HG>(5);
 			// Starts from default(HG) and feeds each result back in; stops at the first value not
 			// above default(HG).
-			for (HG format = NP.A(default(HG)); format > default(HG); format = NP.A(format))
+			for (HG format = NativeMethods.EnumClipboardFormats(default(HG)); format > default(HG); format = NativeMethods.EnumClipboardFormats(format))
 			{
 				list.Add(format);
 			}
-			NP.B();
+			NativeMethods.CloseClipboard();
 			return list.ToArray();
 		}
 
 		public static bool ContainsFormat(HG format)
 		{
-			NP.B(IntPtr.Zero);
-			for (HG current = NP.A(default(HG)); current > default(HG); current = NP.A(current))
+			NativeMethods.OpenClipboard(IntPtr.Zero);
+			for (HG current = NativeMethods.EnumClipboardFormats(default(HG)); current > default(HG); current = NativeMethods.EnumClipboardFormats(current))
 			{
 				if (current == format)
 				{
-					// Repeats NP.B() so this early exit matches the path after the loop.
-					NP.B();
+					// Repeats NativeMethods.CloseClipboard() so this early exit matches the path after the loop.
+					NativeMethods.CloseClipboard();
 					return true;
 				}
 			}
-			NP.B();
+			NativeMethods.CloseClipboard();
 			return false;
 		}
 
 		public static void SetUnicodeText(string text)
 		{
-			NP.B(IntPtr.Zero);
-			NP.C();
-			NP.A(HG.UnicodeText, Marshal.StringToHGlobalAuto(text));
-			NP.B();
+			NativeMethods.OpenClipboard(IntPtr.Zero);
+			NativeMethods.EmptyClipboard();
+			NativeMethods.SetClipboardData(HG.UnicodeText, Marshal.StringToHGlobalAuto(text));
+			NativeMethods.CloseClipboard();
 		}
 
 		public static string GetUnicodeText()
 		{
-			NP.B(IntPtr.Zero);
-			string result = Marshal.PtrToStringAuto(NP.A(HG.UnicodeText));
-			NP.B();
+			NativeMethods.OpenClipboard(IntPtr.Zero);
+			string result = Marshal.PtrToStringAuto(NativeMethods.GetClipboardData(HG.UnicodeText));
+			NativeMethods.CloseClipboard();
 			return result;
 		}
 
 		public static void SetAnsiText(string text)
 		{
-			NP.B(IntPtr.Zero);
-			NP.C();
-			NP.A(HG.Text, Marshal.StringToHGlobalAnsi(text));
-			NP.B();
+			NativeMethods.OpenClipboard(IntPtr.Zero);
+			NativeMethods.EmptyClipboard();
+			NativeMethods.SetClipboardData(HG.Text, Marshal.StringToHGlobalAnsi(text));
+			NativeMethods.CloseClipboard();
 		}
 	}
 	public sealed class ProcessElevation
@@ -73,24 +73,24 @@ namespace MineLor.Win32
 			}
 			bool flag = false;
 			IntPtr intPtr = IntPtr.Zero;
-			IntPtr intPtr2 = DM.A();
+			IntPtr intPtr2 = NativeMethods.GetCurrentProcess();
 			if (intPtr2 == IntPtr.Zero)
 			{
 				throw new Win32Exception();
 			}
-			if (!WF.A(intPtr2, JK.Query, ref intPtr))
+			if (!NativeMethods.OpenProcessToken(intPtr2, IJ.B, ref intPtr))
 			{
 				throw new Win32Exception();
 			}
 			try
 			{
-				KK result = KK.Default;
+				KK result = KK.A;
 				int num = Marshal.SizeOf(typeof(int));
 				IntPtr intPtr3 = Marshal.AllocHGlobal(num);
 				try
 				{
 					int num2 = 0;
-					flag = WF.A(intPtr, LK.TokenElevationType, intPtr3, num, ref num2);
+					flag = NativeMethods.GetTokenInformation(intPtr, LK.TokenElevationType, intPtr3, num, ref num2);
 					// Throws unless the call succeeded and reported exactly an int's worth, so a
 					// short write is never read as a value.
 					if (!flag | num != num2)
@@ -108,7 +108,7 @@ namespace MineLor.Win32
 			finally
 			{
 				// Runs whether the query succeeds or throws.
-				DM.A(intPtr);
+				NativeMethods.CloseHandle(intPtr);
 			}
 		}
 	}

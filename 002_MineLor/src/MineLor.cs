@@ -413,7 +413,7 @@ namespace MineLor
 					if ((Options & LoadOptions.SkipBlankLines) == 0)
 					{
 						//add blank line item to node setting content
-						node.Settings.AddUnique(new Setting { Name = line });
+						node.Settings.Add(new Setting { Name = line });
 					}
 					//move find bar
 					start = start + 1;
@@ -436,7 +436,7 @@ namespace MineLor
 					{
 						// add comment item to node setting content
 						Setting item = new Setting { Name = line.Substring(1), IsComment = true };
-						node.Settings.AddUnique(item);
+						node.Settings.Add(item);
 					}
 
 					//move find bar
@@ -496,7 +496,7 @@ namespace MineLor
 				{
 					// bare value line
 					// add bare value item to node setting content
-					node.Settings.AddUnique(new Setting { Name = line });
+					node.Settings.Add(new Setting { Name = line });
 				}
 
 				//move find bar
@@ -532,9 +532,9 @@ namespace MineLor
 
 		public void Save(Node node, string path)
 		{
-			// Builds the file name from the node name with a backslash, so path is a directory and
-			// the node needs a name.
-			Save(node, path + "\\" + node.Name + ".ini", false);
+			// Builds the file name from the node name, so path is a directory and the node needs a
+			// name.
+			Save(node, Path.Combine(path, node.Name + ".ini"), false);
 		}
 
 		public void Save(Node node, string path, bool use_this_node_as_stand_alone)

@@ -7,6 +7,6 @@ Public Structure GO
     Dim A As Integer
     Dim B As Integer
 
-    Public ga As MO
+    Public ga As HJ
 
 End Structure

@@ -4,7 +4,7 @@
 ''' </summary>
 Public Structure MM
 
-    Dim A As YG
+    Dim A As MK
     Public v As System.Runtime.InteropServices.ComTypes.FILETIME
     Public B As System.Runtime.InteropServices.ComTypes.FILETIME
     Public C As System.Runtime.InteropServices.ComTypes.FILETIME

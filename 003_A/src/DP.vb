@@ -1,0 +1,9 @@
+''' <summary>
+''' A point of two Integers (POINT), 8 bytes, X before Y.
+''' </summary>
+Public Structure DP
+
+    Public A As Integer
+    Public B As Integer
+
+End Structure

@@ -1,0 +1,12 @@
+''' <summary>
+''' The window messages an owner-drawn context menu forwards to HL and GL (WM_DRAWITEM,
+''' WM_MEASUREITEM, WM_INITMENUPOPUP, WM_MENUCHAR).
+''' </summary>
+Public Enum YK As UInteger
+
+    A = &H2B
+    B = &H2C
+    C = &H117
+    D = &H120
+
+End Enum
