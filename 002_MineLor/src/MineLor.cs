@@ -952,6 +952,20 @@ namespace MineLor
 			return text.Length > prefix.Length && text.StartsWith(prefix);
 		}
 
+		/// <summary>
+		/// The number of leading characters the two strings share, e.g. 2 for "than" and "thân".
+		/// </summary>
+		public static int CommonPrefixLength(this string text, string other)
+		{
+			int count = Math.Min(text.Length, other.Length);
+			int i = 0;
+			while (i < count && text[i] == other[i])
+			{
+				i++;
+			}
+			return i;
+		}
+
 		public static bool StartsEqual(this string text, string other, int count)
 		{
 			// Both strings must have at least count characters, or indexing throws.

@@ -4,6 +4,7 @@ namespace A
     using System.Collections.Generic;
     using System.Linq;
     using System.Text;
+    using MineLor;
 
     public sealed class Syllable
     {
@@ -19,16 +20,16 @@ namespace A
         public readonly StringBuilder Letters = new StringBuilder();
         public readonly StringBuilder LowerLetters = new StringBuilder();
         private readonly StringBuilder raw = new StringBuilder();
-        private readonly FQ rules;
+        private readonly SyllableRules rules;
         private char pendingRaw;
         private char pendingLower;
-        private VP region;
+        private Choice region;
         private int initialLength;
         private int finalLength;
         private int middleLength;
         private int signPosition;
         private int tonePosition;
-        private GQ tone;
+        private Tone tone;
         private char accentedLetter;
         private int invalidLength;
         private bool useAlternativeTonePlacing;
@@ -39,13 +40,13 @@ namespace A
         {
         }
 
-        public Syllable(FQ rules)
+        public Syllable(SyllableRules rules)
         {
             this.rules = rules;
             this.Reset();
         }
 
-        public Syllable(FQ rules, string text) : this(rules)
+        public Syllable(SyllableRules rules, string text) : this(rules)
         {
             if (text.IndexOf(' ') >= 0)
             {
@@ -90,7 +91,7 @@ namespace A
             }
             bool parsed = false;
             string initial;
-            if (this.region == VP.A)
+            if (this.region == Choice.First)
             {
                 int length;
                 if (this.InitialLength > 0)
@@ -104,12 +105,12 @@ namespace A
                 }
                 else
                 {
-                    initial = Syllable.TakeWhile(rest, new Func<char, bool>(BQ.D));
+                    initial = Syllable.TakeWhile(rest, new Func<char, bool>(VietnameseChars.IsConsonant));
                 }
                 if (initial.Length > 0)
                 {
-                    this.region = VP.A;
-                    if (this.rules.fl(initial))
+                    this.region = Choice.First;
+                    if (this.rules.IsInitial(initial))
                     {
                         this.initialLength = initial.Length;
                     }
@@ -117,7 +118,7 @@ namespace A
                     {
                         for (length = initial.Length - 1; length >= 1; length--)
                         {
-                            if (this.rules.fl(initial.Substring(0, length)))
+                            if (this.rules.IsInitial(initial.Substring(0, length)))
                             {
                                 this.initialLength = length;
                                 break;
@@ -140,41 +141,41 @@ namespace A
             }
             string middle;
             bool hasMarks = false;
-            if (parsed || this.region == VP.B)
+            if (parsed || this.region == Choice.Second)
             {
                 if (this.MiddleLength > 0)
                 {
                     rest = this.GetMiddle() + rest;
                 }
                 this.middleLength = 0;
-                middle = Syllable.TakeWhile(rest, new Func<char, bool>(BQ.B));
+                middle = Syllable.TakeWhile(rest, new Func<char, bool>(VietnameseChars.IsVowel));
                 if (middle.Length > 0)
                 {
-                    if (middle.Length > 1 && middle[0] == 'i' && initial == "g" && this.rules.fl("gi"))
+                    if (middle.Length > 1 && middle[0] == 'i' && initial == "g" && this.rules.IsInitial("gi"))
                     {
                         initial = "gi";
                         this.initialLength = initial.Length;
                         middle = middle.Substring(1);
                         rest = rest.Substring(1);
                     }
-                    int tonedIndex = BQ.fg(middle);
+                    int tonedIndex = VietnameseChars.LastTonedIndex(middle);
                     if (tonedIndex >= 0)
                     {
                         char[] chars = middle.ToCharArray();
-                        chars[tonedIndex] = BQ.fb(chars[tonedIndex]);
+                        chars[tonedIndex] = VietnameseChars.RemoveTone(chars[tonedIndex]);
                         middle = new string(chars);
                     }
-                    hasMarks = tonedIndex >= 0 || BQ.C(middle);
+                    hasMarks = tonedIndex >= 0 || VietnameseChars.HasMarks(middle);
                     if (this.InitialLength > 0)
                     {
                         Func<string, string, bool> isValidMiddle;
                         if (hasMarks)
                         {
-                            isValidMiddle = new Func<string, string, bool>(this.rules.fi);
+                            isValidMiddle = new Func<string, string, bool>(this.rules.CanCombineInitialVowel);
                         }
                         else
                         {
-                            isValidMiddle = new Func<string, string, bool>(this.rules.fj);
+                            isValidMiddle = new Func<string, string, bool>(this.rules.CanCombineInitialStrippedVowel);
                         }
                         if (isValidMiddle(initial, middle))
                         {
@@ -198,11 +199,11 @@ namespace A
                         Func<string, bool> isValidAlone;
                         if (hasMarks)
                         {
-                            isValidAlone = new Func<string, bool>(this.rules.fn);
+                            isValidAlone = new Func<string, bool>(this.rules.IsVowel);
                         }
                         else
                         {
-                            isValidAlone = new Func<string, bool>(this.rules.fp);
+                            isValidAlone = new Func<string, bool>(this.rules.IsStrippedVowel);
                         }
                         if (isValidAlone(middle))
                         {
@@ -223,21 +224,21 @@ namespace A
                     }
                     if (this.MiddleLength > 0)
                     {
-                        this.region = VP.B;
+                        this.region = Choice.Second;
                     }
                     if (tonedIndex >= 0)
                     {
                         this.tonePosition = tonedIndex + this.InitialLength;
-                        this.tone = BQ.fa(text[this.TonePosition]);
+                        this.tone = VietnameseChars.GetTone(this.LowerLetters[this.TonePosition]);
                         this.accentedLetter = middle[tonedIndex];
-                        if (!BQ.A(this.AccentedLetter))
+                        if (!VietnameseChars.IsPlainVowel(this.AccentedLetter))
                         {
                             this.signPosition = this.TonePosition;
                         }
                     }
                     else
                     {
-                        int markIndex = BQ.ff(middle);
+                        int markIndex = VietnameseChars.LastModifiedIndex(middle);
                         if (markIndex >= 0 && markIndex < this.MiddleLength)
                         {
                             this.signPosition = this.InitialLength + markIndex;
@@ -250,25 +251,25 @@ namespace A
             else
             {
                 middle = this.GetMiddle();
-                hasMarks = this.TonePosition >= 0 || BQ.C(middle);
+                hasMarks = this.TonePosition >= 0 || VietnameseChars.HasMarks(middle);
             }
             if (this.InvalidLength > 0)
             {
                 return;
             }
-            if (parsed || this.region == VP.C)
+            if (parsed || this.region == Choice.Third)
             {
                 if (this.FinalLength > 0)
                 {
                     rest = this.GetFinal() + rest;
                 }
                 this.finalLength = 0;
-                string finalPart = Syllable.TakeWhile(rest, new Func<char, bool>(BQ.D));
+                string finalPart = Syllable.TakeWhile(rest, new Func<char, bool>(VietnameseChars.IsConsonant));
                 if (finalPart.Length > 0)
                 {
                     if (hasMarks)
                     {
-                        if (this.rules.F(initial, middle, finalPart))
+                        if (this.rules.CanCombineVowelFinal(initial, middle, finalPart))
                         {
                             this.finalLength = finalPart.Length;
                         }
@@ -276,7 +277,7 @@ namespace A
                         {
                             for (int length = finalPart.Length - 1; length >= 1; length--)
                             {
-                                if (this.rules.F(initial, middle, finalPart.Substring(0, length)))
+                                if (this.rules.CanCombineVowelFinal(initial, middle, finalPart.Substring(0, length)))
                                 {
                                     this.finalLength = length;
                                     this.invalidLength = this.Letters.Length - (this.InitialLength + this.MiddleLength + this.FinalLength);
@@ -285,7 +286,7 @@ namespace A
                             }
                         }
                     }
-                    else if (this.rules.E(middle, finalPart))
+                    else if (this.rules.CanCombineStrippedVowelFinal(middle, finalPart))
                     {
                         this.finalLength = finalPart.Length;
                     }
@@ -293,7 +294,7 @@ namespace A
                     {
                         for (int length = finalPart.Length - 1; length >= 1; length--)
                         {
-                            if (this.rules.E(middle, finalPart.Substring(0, length)))
+                            if (this.rules.CanCombineStrippedVowelFinal(middle, finalPart.Substring(0, length)))
                             {
                                 this.finalLength = length;
                                 this.invalidLength = this.Letters.Length - (this.InitialLength + this.MiddleLength + this.FinalLength);
@@ -303,7 +304,7 @@ namespace A
                     }
                     if (this.FinalLength > 0)
                     {
-                        this.region = VP.C;
+                        this.region = Choice.Third;
                     }
                 }
             }
@@ -329,9 +330,9 @@ namespace A
             return text;
         }
 
-        public static bool IsValid(string text)
+        public static bool IsValid(SyllableRules rules, string text)
         {
-            Syllable syllable = new Syllable();
+            Syllable syllable = new Syllable(rules);
             syllable.Parse(text);
             return syllable.InvalidLength == 0;
         }
@@ -387,12 +388,12 @@ namespace A
             int oldPosition;
             int newPosition;
             string currentMiddle;
-            if (BQ.A(this.pendingLower))
+            if (VietnameseChars.IsPlainVowel(this.pendingLower))
             {
-                VP currentRegion = this.region;
+                Choice currentRegion = this.region;
                 switch (currentRegion)
                 {
-                    case VP.A:
+                    case Choice.First:
                         if (this.InitialLength == 1 && this.LowerLetters[0] == 'q' && this.pendingLower == 'u')
                         {
                             this.initialLength = 2;
@@ -401,10 +402,10 @@ namespace A
                         }
                         if (this.InitialLength > 0)
                         {
-                            if (this.rules.fi(this.LowerLetters.ToString(0, this.InitialLength), this.pendingLower.ToString()))
+                            if (this.rules.CanCombineInitialVowel(this.LowerLetters.ToString(0, this.InitialLength), this.pendingLower.ToString()))
                             {
                                 this.middleLength = 1;
-                                this.region = VP.B;
+                                this.region = Choice.Second;
                                 break;
                             }
                             invalid = true;
@@ -413,10 +414,10 @@ namespace A
                         else
                         {
                             this.middleLength = 1;
-                            this.region = VP.B;
+                            this.region = Choice.Second;
                             break;
                         }
-                    case VP.B:
+                    case Choice.Second:
                         if (this.MiddleLength == 3)
                         {
                             invalid = true;
@@ -444,14 +445,14 @@ namespace A
                                 middle = "ươ";
                             }
                             middle = middle + this.pendingLower;
-                            if (this.rules.fn(middle))
+                            if (this.rules.IsVowel(middle))
                             {
                                 this.middleLength = this.MiddleLength + 1;
                                 if (hornFix == 1)
                                 {
                                     this.SetLetter(this.InitialLength + 1, 'ơ');
                                     this.signPosition = this.InitialLength + 1;
-                                    if (this.Tone != GQ.A)
+                                    if (this.Tone != Tone.None)
                                     {
                                         this.MoveTone(this.signPosition);
                                         this.MarkModified(this.InitialLength);
@@ -486,7 +487,7 @@ namespace A
                             {
                                 this.initialLength = 2;
                                 this.middleLength = 1;
-                                if (this.Tone == GQ.A)
+                                if (this.Tone == Tone.None)
                                 {
                                     break;
                                 }
@@ -498,9 +499,9 @@ namespace A
                             else
                             {
                                 this.middleLength = this.MiddleLength + 1;
-                                if (this.rules.fp(this.GetMiddle()))
+                                if (this.rules.IsStrippedVowel(this.GetMiddle()))
                                 {
-                                    if (this.Tone == GQ.A)
+                                    if (this.Tone == Tone.None)
                                     {
                                         break;
                                     }
@@ -529,7 +530,7 @@ namespace A
                                 }
                             }
                         }
-                    case VP.C:
+                    case Choice.Third:
                         invalid = true;
                         break;
                     default:
@@ -538,17 +539,17 @@ namespace A
             }
             else
             {
-                VP currentRegion = this.region;
+                Choice currentRegion = this.region;
                 switch (currentRegion)
                 {
-                    case VP.A:
+                    case Choice.First:
                         if (this.InitialLength == 0 && this.pendingLower == 'q')
                         {
                             this.initialLength = 1;
                         }
                         else
                         {
-                            if (!this.rules.fl(this.LowerLetters.ToString(0, this.InitialLength + 1)))
+                            if (!this.rules.IsInitial(this.LowerLetters.ToString(0, this.InitialLength + 1)))
                             {
                                 invalid = true;
                             }
@@ -558,9 +559,9 @@ namespace A
                             }
                         }
                         break;
-                    case VP.B:
+                    case Choice.Second:
                         finalHornFix = 0;
-                        if (!this.rules.D(this.pendingLower.ToString()))
+                        if (!this.rules.IsFinal(this.pendingLower.ToString()))
                         {
                             finalAllowed = false;
                         }
@@ -596,20 +597,20 @@ namespace A
                                 }
                                 else
                                 {
-                                    finalAllowed = this.rules.E(middleForFinal, this.pendingLower.ToString());
+                                    finalAllowed = this.rules.CanCombineStrippedVowelFinal(middleForFinal, this.pendingLower.ToString());
                                 }
                             }
                         }
                         if (finalAllowed)
                         {
-                            this.region = VP.C;
+                            this.region = Choice.Third;
                             if (finalHornFix > 0)
                             {
                                 if (finalHornFix == 1)
                                 {
                                     this.SetLetter(this.InitialLength + 1, 'ơ');
                                     this.signPosition = this.InitialLength + 1;
-                                    if (this.Tone != GQ.A)
+                                    if (this.Tone != Tone.None)
                                     {
                                         this.MoveTone(this.signPosition);
                                     }
@@ -620,7 +621,7 @@ namespace A
                                 }
                                 this.MarkModified(this.InitialLength);
                             }
-                            else if (this.Tone != GQ.A)
+                            else if (this.Tone != Tone.None)
                             {
                                 this.finalLength = 1;
                                 oldPosition = this.TonePosition;
@@ -640,15 +641,15 @@ namespace A
                             invalid = true;
                             break;
                         }
-                    case VP.C:
+                    case Choice.Third:
                         currentMiddle = this.GetMiddle();
                         if (this.signPosition >= 0)
                         {
-                            invalid = !this.rules.G(this.GetInitial(), currentMiddle, this.LowerLetters.ToString(this.InitialLength + this.MiddleLength, this.FinalLength + 1));
+                            invalid = !this.rules.CanStartFinal(this.GetInitial(), currentMiddle, this.LowerLetters.ToString(this.InitialLength + this.MiddleLength, this.FinalLength + 1));
                         }
                         else
                         {
-                            invalid = !this.rules.E(currentMiddle, this.LowerLetters.ToString(this.InitialLength + this.MiddleLength, this.FinalLength + 1));
+                            invalid = !this.rules.CanCombineStrippedVowelFinal(currentMiddle, this.LowerLetters.ToString(this.InitialLength + this.MiddleLength, this.FinalLength + 1));
                         }
                         if (!invalid)
                         {
@@ -668,12 +669,12 @@ namespace A
         {
             if (this.signPosition == this.TonePosition)
             {
-                this.SetLetter(this.signPosition, BQ.fd(this.LowerLetters[this.signPosition]));
-                this.accentedLetter = BQ.fb(this.LowerLetters[this.signPosition]);
+                this.SetLetter(this.signPosition, VietnameseChars.RemoveModifierKeepTone(this.LowerLetters[this.signPosition]));
+                this.accentedLetter = VietnameseChars.RemoveTone(this.LowerLetters[this.signPosition]);
             }
             else
             {
-                this.SetLetter(this.signPosition, BQ.fc(this.LowerLetters[this.signPosition]));
+                this.SetLetter(this.signPosition, VietnameseChars.RemoveModifier(this.LowerLetters[this.signPosition]));
             }
             this.MarkModified(this.signPosition);
             this.signPosition = -1;
@@ -699,17 +700,17 @@ namespace A
             this.LowerLetters.Remove(0, this.InitialLength);
             this.Letters.Remove(0, this.InitialLength);
             this.LowerLetters.Insert(0, initial);
-            if (NE.B(this.Letters.ToString()))
+            if (this.Letters.ToString().IsAllUpper())
             {
                 initial = initial.ToUpper();
             }
             else
             {
-                initial = BQ.A(oldInitial, initial);
+                initial = VietnameseChars.MatchCase(oldInitial, initial);
             }
             this.Letters.Insert(0, initial);
             this.initialLength = initial.Length;
-            this.MarkModified(ME.C<char>(oldInitial, initial));
+            this.MarkModified(oldInitial.CommonPrefixLength(initial));
         }
 
         public void ReplaceFinal(string finalPart)
@@ -721,25 +722,25 @@ namespace A
             int lowerLength = this.FinalLength;
             this.LowerLetters.Remove(this.LowerLetters.Length - lowerLength, lowerLength);
             this.LowerLetters.Append(finalPart);
-            if (NE.B(this.Letters.ToString()))
+            if (this.Letters.ToString().IsAllUpper())
             {
                 finalPart = finalPart.ToUpper();
             }
             else
             {
-                finalPart = BQ.A(oldFinal, finalPart);
+                finalPart = VietnameseChars.MatchCase(oldFinal, finalPart);
             }
             this.Letters.Append(finalPart);
             this.finalLength = finalPart.Length;
-            this.MarkModified(this.InitialLength + this.MiddleLength + ME.C<char>(oldFinal, finalPart));
+            this.MarkModified(this.InitialLength + this.MiddleLength + oldFinal.CommonPrefixLength(finalPart));
         }
 
-        public void ChangeTone(GQ newTone)
+        public void ChangeTone(Tone newTone)
         {
-            if (!(this.Tone == GQ.A) & !(this.Tone == newTone))
+            if (!(this.Tone == Tone.None) & !(this.Tone == newTone))
             {
                 this.tone = newTone;
-                this.SetLetter(this.TonePosition, BQ.A(this.AccentedLetter, this.Tone));
+                this.SetLetter(this.TonePosition, VietnameseChars.ApplyTone(this.AccentedLetter, this.Tone));
                 this.MarkModified(this.TonePosition);
             }
         }
@@ -751,7 +752,7 @@ namespace A
 
         private void SetMiddleWithSign(string oldMiddle, string newMiddle)
         {
-            this.signPosition = this.InitialLength + BQ.ff(newMiddle);
+            this.signPosition = this.InitialLength + VietnameseChars.LastModifiedIndex(newMiddle);
             this.ReplaceMiddle(oldMiddle, newMiddle);
         }
 
@@ -771,7 +772,7 @@ namespace A
                     this.MarkModified(this.InitialLength + index);
                 }
             }
-            if (this.Tone != GQ.A)
+            if (this.Tone != Tone.None)
             {
                 int oldPosition = this.TonePosition;
                 this.tonePosition = this.GetTonePosition();
@@ -780,7 +781,7 @@ namespace A
                     this.SetLetter(oldPosition, this.AccentedLetter);
                 }
                 this.accentedLetter = this.LowerLetters[this.TonePosition];
-                this.SetLetter(this.TonePosition, BQ.A(this.LowerLetters[this.TonePosition], this.Tone));
+                this.SetLetter(this.TonePosition, VietnameseChars.ApplyTone(this.LowerLetters[this.TonePosition], this.Tone));
                 this.MarkModified(Math.Min(oldPosition, this.TonePosition));
             }
         }
@@ -893,7 +894,7 @@ namespace A
                     }
                     if (replacement == "uơ" && this.IsValidMiddle("ươ", false))
                     {
-                        this.SetMiddleWithSign(middle, string.Empty);
+                        this.SetMiddleWithSign(middle, "ươ");
                         return true;
                     }
                 }
@@ -909,7 +910,7 @@ namespace A
 
         public bool ApplyW()
         {
-            if (this.region != VP.B || this.raw.Length < 3 || char.ToLower(this.raw[this.raw.Length - 3]) != 'u')
+            if (this.region != Choice.Second || this.raw.Length < 3 || char.ToLower(this.raw[this.raw.Length - 3]) != 'u')
             {
                 if (this.TryAppend("ư"))
                 {
@@ -923,7 +924,7 @@ namespace A
         public bool TryAppend(string letters)
         {
             string lower = letters.ToLower();
-            if (char.IsUpper(this.pendingRaw) && NE.A(letters))
+            if (char.IsUpper(this.pendingRaw) && letters.IsAllLower())
             {
                 letters = letters.ToUpper();
             }
@@ -953,7 +954,7 @@ namespace A
 
         public bool Backspace()
         {
-            if (this.raw[this.raw.Length - 1] == this.Letters[this.Letters.Length - 1])
+            if (this.raw.Length > 0 && this.raw[this.raw.Length - 1] == this.Letters[this.Letters.Length - 1])
             {
                 this.raw.Length -= 1;
             }
@@ -967,7 +968,7 @@ namespace A
             if (this.InvalidLength > 0)
             {
                 this.invalidLength = this.InvalidLength - 1;
-                if (this.InvalidLength == 0 && this.Tone != GQ.A)
+                if (this.InvalidLength == 0 && this.Tone != Tone.None)
                 {
                     int position = this.GetTonePosition();
                     if (position != this.TonePosition)
@@ -984,7 +985,7 @@ namespace A
                 this.finalLength = this.FinalLength - 1;
                 if (this.FinalLength == 0)
                 {
-                    this.region = VP.B;
+                    this.region = Choice.Second;
                     if (this.TonePosition >= 0 && this.signPosition < 0)
                     {
                         int position = this.GetTonePosition();
@@ -1001,11 +1002,11 @@ namespace A
                 if (this.MiddleLength > 0)
                 {
                     this.middleLength = this.MiddleLength - 1;
-                    if (this.Tone != GQ.A && removedPosition == this.TonePosition)
+                    if (this.Tone != Tone.None && removedPosition == this.TonePosition)
                     {
                         this.accentedLetter = '\0';
                         this.tonePosition = -1;
-                        this.tone = GQ.A;
+                        this.tone = Tone.None;
                     }
                     if (removedPosition == this.signPosition)
                     {
@@ -1020,17 +1021,17 @@ namespace A
                     }
                     if (this.MiddleLength == 0)
                     {
-                        this.region = VP.A;
-                        if (this.InitialLength == 2 && ME.A<char>(this.LowerLetters.ToString(), "gi"))
+                        this.region = Choice.First;
+                        if (this.InitialLength == 2 && this.LowerLetters.ToString() == "gi")
                         {
                             this.initialLength = 1;
                             this.middleLength = 1;
-                            this.region = VP.B;
+                            this.region = Choice.Second;
                         }
                     }
                     else
                     {
-                        if (!(this.Tone == GQ.A) & !(removedPosition == this.TonePosition) && this.MiddleLength == 2)
+                        if (!(this.Tone == Tone.None) & !(removedPosition == this.TonePosition) && this.MiddleLength == 2)
                         {
                             int position = this.GetTonePosition();
                             if (position != this.TonePosition)
@@ -1070,24 +1071,24 @@ namespace A
         {
             switch (this.region)
             {
-                case VP.B:
+                case Choice.Second:
                     if (this.MiddleLength == 1)
                     {
-                        return BQ.A(this.GetMiddle());
+                        return VietnameseChars.RequiresFinal(this.GetMiddle());
                     }
                     string middle = this.GetMiddle();
-                    return BQ.A(middle) || !this.IsValidMiddle(middle, true);
-                case VP.C:
+                    return VietnameseChars.RequiresFinal(middle) || !this.IsValidMiddle(middle, true);
+                case Choice.Third:
                     {
                         bool invalid = false;
                         string finalPart = this.LowerLetters.ToString(this.InitialLength + this.MiddleLength, this.FinalLength);
                         if ((int)this.Tone > -1 && (int)this.Tone > 0 & (int)this.Tone < 4)
                         {
-                            invalid = BQ.B(finalPart);
+                            invalid = VietnameseChars.IsStopFinal(finalPart);
                         }
                         if (!invalid & this.MiddleLength > 0)
                         {
-                            invalid = !this.rules.F(this.GetInitial(), this.GetMiddle(), finalPart);
+                            invalid = !this.rules.CanCombineVowelFinal(this.GetInitial(), this.GetMiddle(), finalPart);
                         }
                         return invalid;
                     }
@@ -1098,14 +1099,14 @@ namespace A
 
         public void Restore()
         {
-            int position = ME.C<char>(this.Letters.ToString(), this.raw.ToString());
+            int position = this.Letters.ToString().CommonPrefixLength(this.raw.ToString());
             this.Parse(this.raw.ToString());
             this.MarkModified(position);
         }
 
         public bool IsTransformed()
         {
-            return this.LowerLetters.Length != this.raw.Length || !ME.A<char>(this.LowerLetters.ToString(), this.raw.ToString());
+            return this.Letters.Length != this.raw.Length || this.Letters.ToString() != this.raw.ToString();
         }
 
         private int GetTonePosition()
@@ -1116,7 +1117,7 @@ namespace A
                 {
                     return this.InitialLength;
                 }
-                if (this.UseAlternativeTonePlacing && ME.A<string>(alternativeToneMiddles, this.GetMiddle()))
+                if (this.UseAlternativeTonePlacing && alternativeToneMiddles.Has(this.GetMiddle()))
                 {
                     return this.InitialLength + 1;
                 }
@@ -1134,14 +1135,14 @@ namespace A
 
         public void RelocateTone()
         {
-            if (this.Tone != GQ.A)
+            if (this.Tone != Tone.None)
             {
                 int position = this.GetTonePosition();
                 if (this.TonePosition != position)
                 {
                     this.SetLetter(this.TonePosition, this.AccentedLetter);
-                    this.accentedLetter = this.Letters[position];
-                    this.SetLetter(position, BQ.A(this.AccentedLetter, this.Tone));
+                    this.accentedLetter = this.LowerLetters[position];
+                    this.SetLetter(position, VietnameseChars.ApplyTone(this.AccentedLetter, this.Tone));
                     this.MarkModified(Math.Min(position, this.TonePosition));
                     this.tonePosition = position;
                 }
@@ -1260,14 +1261,14 @@ namespace A
             }
             if (strict)
             {
-                return this.rules.I(initial, middle, finalPart);
+                return this.rules.IsValidSyllable(initial, middle, finalPart);
             }
-            return this.rules.H(initial, middle, finalPart);
+            return this.rules.IsValidSyllablePrefix(initial, middle, finalPart);
         }
 
         private void SetMark(int position, char letter)
         {
-            if (this.Tone != GQ.A)
+            if (this.Tone != Tone.None)
             {
                 int oldPosition = this.TonePosition;
                 this.SetLetter(position, letter);
@@ -1289,7 +1290,7 @@ namespace A
 
         public bool RemoveTone()
         {
-            if (this.InvalidLength == 0 && this.Tone != GQ.A)
+            if (this.InvalidLength == 0 && this.Tone != Tone.None)
             {
                 this.ClearTone();
                 return true;
@@ -1298,7 +1299,7 @@ namespace A
             return false;
         }
 
-        public bool ApplyTone(GQ newTone)
+        public bool ApplyTone(Tone newTone)
         {
             if (this.MiddleLength == 0)
             {
@@ -1317,13 +1318,13 @@ namespace A
                     if (this.FinalLength > 0 & (int)newTone > 0 & (int)newTone < 4)
                     {
                         finalPart = this.LowerLetters.ToString(this.InitialLength + this.MiddleLength, this.FinalLength);
-                        if (BQ.B(finalPart))
+                        if (VietnameseChars.IsStopFinal(finalPart))
                         {
                             this.CanGoiXuLyKyTu = true;
                             return false;
                         }
                     }
-                    if (this.signPosition >= 0 && !ME.A<char>(this.LowerLetters.ToString(this.InitialLength, this.MiddleLength), "ưo") && !this.IsValidMiddle(this.GetMiddle(), false))
+                    if (this.signPosition >= 0 && this.LowerLetters.ToString(this.InitialLength, this.MiddleLength) != "ưo" && !this.IsValidMiddle(this.GetMiddle(), false))
                     {
                         this.CanGoiXuLyKyTu = true;
                         return false;
@@ -1334,7 +1335,7 @@ namespace A
                     {
                         this.accentedLetter = this.LowerLetters[position];
                     }
-                    char letter = BQ.A(this.AccentedLetter, this.Tone);
+                    char letter = VietnameseChars.ApplyTone(this.AccentedLetter, this.Tone);
                     this.SetLetter(position, letter);
                     this.tonePosition = position;
                     this.MarkModified(this.TonePosition);
@@ -1348,7 +1349,7 @@ namespace A
         {
             this.SetLetter(this.TonePosition, this.AccentedLetter);
             this.MarkModified(this.TonePosition);
-            this.tone = GQ.A;
+            this.tone = Tone.None;
             this.tonePosition = -1;
             this.accentedLetter = '\0';
         }
@@ -1365,7 +1366,7 @@ namespace A
                 this.SetLetter(this.TonePosition, this.AccentedLetter);
             }
             this.accentedLetter = this.LowerLetters[position];
-            this.SetLetter(position, BQ.A(this.LowerLetters[position], this.Tone));
+            this.SetLetter(position, VietnameseChars.ApplyTone(this.LowerLetters[position], this.Tone));
             this.tonePosition = position;
         }
 
@@ -1513,7 +1514,7 @@ namespace A
             }
         }
 
-        public GQ Tone
+        public Tone Tone
         {
             get
             {
@@ -1553,9 +1554,41 @@ namespace A
             }
         }
 
+        /// <summary>
+        /// How many marks the syllable carries: its tone, its vowel sign and a leading đ.
+        /// </summary>
+        public int ToneMarkCount
+        {
+            get
+            {
+                int count = (this.Tone != Tone.None ? 1 : 0) + (this.signPosition >= 0 ? 1 : 0);
+                return this.LowerLetters.Length > 0 && this.LowerLetters[0] == 'đ' ? count + 1 : count;
+            }
+        }
+
+        /// <summary>
+        /// True when the syllable starts with a valid initial consonant or with its vowel.
+        /// </summary>
+        public bool IsChuCaiDauHopLe()
+        {
+            return this.InitialLength > 0 || this.MiddleLength > 0;
+        }
+
+        /// <summary>
+        /// Marks the text from the first letter that differs from the raw keys as modified.
+        /// </summary>
+        public void CalculateModifiedPosition()
+        {
+            this.ResetModification();
+            if (this.IsTransformed())
+            {
+                this.MarkModified(this.Letters.ToString().CommonPrefixLength(this.raw.ToString()));
+            }
+        }
+
         public bool HasSignOrTone()
         {
-            return this.signPosition >= 0 || !(this.Tone == GQ.A);
+            return this.signPosition >= 0 || !(this.Tone == Tone.None);
         }
 
         public bool IsInvalid
@@ -1637,9 +1670,9 @@ namespace A
             this.middleLength = 0;
             this.finalLength = 0;
             this.invalidLength = 0;
-            this.region = VP.A;
+            this.region = Choice.First;
             this.signPosition = -1;
-            this.tone = GQ.A;
+            this.tone = Tone.None;
             this.tonePosition = -1;
             this.accentedLetter = '\0';
         }

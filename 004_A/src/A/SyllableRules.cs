@@ -3,6 +3,7 @@ namespace A
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
+using MineLor;
 
 public sealed class SyllableRules
 {
@@ -18,7 +19,7 @@ public sealed class SyllableRules
 
     bool allowUoWithFinal;
     [Description("Nguyên âm UƠ có thể đi với phụ âm cuối")]
-    [CE]
+    [SettingMember]
     public bool AllowUoCombineWithFinalSyllable
     {
         get { return allowUoWithFinal; }
@@ -141,7 +142,7 @@ public sealed class SyllableRules
     static int FindGroup(string[][] groups, string item)
     {
         for (int i = 0; i < groups.Length; i++) {
-            if (ME.A(groups[i], item)) {
+            if (groups[i].Has(item)) {
                 return i;
             }
         }
@@ -151,7 +152,7 @@ public sealed class SyllableRules
     static bool ContainsInGroups(string[][] groups, string item)
     {
         for (int i = 0; i < groups.Length; i++) {
-            if (ME.A(groups[i], item)) {
+            if (groups[i].Has(item)) {
                 return true;
             }
         }
@@ -195,7 +196,7 @@ public sealed class SyllableRules
             return VietnameseChars.IsPlainVowel(vowel[0]);
         }
         foreach (string[] group in strippedVowels) {
-            if (ME.A(group, vowel)) {
+            if (group.Has(vowel)) {
                 return true;
             }
         }
@@ -223,7 +224,7 @@ public sealed class SyllableRules
         if (initialGroup >= 0) {
             int vowelGroup = FindVowel(vowel);
             if (vowelGroup >= 0) {
-                return ME.A(initialVowels[initialGroup], vowelGroup);
+                return initialVowels[initialGroup].Has(vowelGroup);
             }
         }
         return false;
@@ -234,7 +235,7 @@ public sealed class SyllableRules
         int initialGroup = FindInitial(initial);
         foreach (int vowelGroup in initialVowels[initialGroup])
         {
-            if (ME.A(strippedVowels[vowelGroup], vowel)) {
+            if (strippedVowels[vowelGroup].Has(vowel)) {
                 return true;
             }
         }
@@ -250,7 +251,7 @@ public sealed class SyllableRules
         if (vowelGroup >= 0) {
             int finalGroup = FindFinal(final);
             if (finalGroup >= 0) {
-                return ME.A(vowelFinals[vowelGroup], finalGroup);
+                return vowelFinals[vowelGroup].Has(finalGroup);
             }
         }
         return false;
@@ -285,7 +286,7 @@ public sealed class SyllableRules
     public bool CanStartFinal(string initial, string vowel, string finalPrefix)
     {
         if (vowel == "ê" && (initial == "gi" || initialAliases.ContainsKey(initial) && initialAliases[initial] == "gi")) {
-            return this.CanStartFinal("", finalPrefix);
+            return this.CanStartFinal("iê", finalPrefix);
         }
         return this.CanStartFinal(vowel, finalPrefix);
     }
@@ -297,7 +298,7 @@ public sealed class SyllableRules
         }
         int finalGroup = FindFinal(final);
         for (int i = 0; i < strippedVowels.Length; i++) {
-            if (ME.A(strippedVowels[i], vowel) && ME.A(vowelFinals[i], finalGroup)) {
+            if (strippedVowels[i].Has(vowel) && vowelFinals[i].Has(finalGroup)) {
                 return true;
             }
         }

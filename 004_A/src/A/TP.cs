@@ -4,6 +4,7 @@ namespace A
     using System.Collections;
     using System.Collections.Generic;
     using System.Text;
+    using MineLor;
     
     /// <summary>
     /// Provides Autocomplete-Lookup-Suggestion-Search-Vietnam feature
@@ -33,13 +34,13 @@ namespace A
             {
                 // Entries are filled only for characters listed in kLowerCharacters; every other
                 // slot stays '\0' and so never equals a typed character.
-                kNotMarkedUpperCharacters[c] = BQ.fe(char.ToLower(c));
+                kNotMarkedUpperCharacters[c] = VietnameseChars.StripMarks(char.ToLower(c));
             }
         }
         #endregion
         
         #region Fields
-        JQ dictionarySource;
+        WordDictionary dictionarySource;
         string[] dictionaryPlainText;
         BitArray dictionaryPlainTextMarkedDict;
         string[] dictionaryInitialSound;
@@ -68,7 +69,7 @@ namespace A
         /// <value>
         /// The maximum results.
         /// </value>
-        [CE]
+        [SettingMember]
         public int MaxNumberOfResults
         {
             get { return maxNumberOfResults; }
@@ -105,10 +106,10 @@ namespace A
         /// <summary>
         /// Readies the dictionary. The dictionary should not be changed or dictionaryInitialSound and dictionaryPlainTextMarkedDict also have to change consistence
         /// </summary>
-        public void A(JQ scriptSource)
+        public void A(WordDictionary scriptSource)
         {
             this.dictionarySource = scriptSource;
-            this.dictionaryPlainText = scriptSource.f_;
+            this.dictionaryPlainText = scriptSource.Words;
             this.dictionaryPlainTextMarkedDict = new BitArray(this.dictionaryPlainText.Length);
             //Initial
             this.dictionaryInitialSound = new string[dictionaryPlainText.Length];
@@ -310,9 +311,9 @@ namespace A
             int indexN;
             // Narrows the scan to the range indexX..indexN picked by the first character; if there
             // is no range, nothing is searched beyond the remembered picks.
-            if (!dictionarySource.A(filter[0], out indexX, out indexN))
+            if (!dictionarySource.TryGetRange(filter[0], out indexX, out indexN))
                 return;
-            if (!BQ.C(filter))
+            if (!VietnameseChars.HasMarks(filter))
             {
                 if (filter.IndexOf(' ') == -1)
                 {
@@ -369,7 +370,7 @@ namespace A
             else
             {
                 //Accent search
-                var spaceCount = ME.A<char>(filter, ' ');
+                var spaceCount = filter.CountOf(' ');
                 // A trailing space is not a word boundary for counting, so "ba " counts as one
                 // word.
                 if (filter[filter.Length - 1] == ' ')
@@ -629,7 +630,7 @@ namespace A
             {
                 // Counts words by spaces, so doubled spaces count as extra words.
                 if (c == ' ') { b += 1; continue; }
-                if (BQ.F(c))
+                if (VietnameseChars.IsMarked(c))
                     a = b;
             }
             return a;
@@ -641,7 +642,7 @@ namespace A
         /// <param name="index">The index.</param>
         static string TakeWords(string source, int index)
         {
-            return source.Substring(0, ME.A<char>(source, ' ', index));
+            return source.Substring(0, source.IndexOfOccurrence(' ', index));
         }
         #endregion
     }

@@ -3,6 +3,7 @@ namespace A
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using MineLor;
 
 public static class VietnameseChars
 {
@@ -101,12 +102,12 @@ public static class VietnameseChars
 
     public static bool RequiresFinal(string vowel)
     {
-        return ME.A(FinalRequiredVowels, vowel);
+        return FinalRequiredVowels.Has(vowel);
     }
 
     public static bool IsStopFinal(string final)
     {
-        return ME.A(StopFinals, final);
+        return StopFinals.Has(final);
     }
 
     public static Tone GetTone(char c)

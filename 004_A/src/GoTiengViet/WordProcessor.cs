@@ -4,6 +4,8 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Text;
 using GoTiengViet.Core;
+using A;
+using MineLor;
 using System.ComponentModel;
 
 namespace GoTiengViet
@@ -21,10 +23,10 @@ namespace GoTiengViet
         #region Fields
 
         private readonly StringBuilder letters = new StringBuilder();               // Các ký tự đã gõ
-        private readonly List<SyllableProcessor> flushedWords = new List<SyllableProcessor>();    // Các từ đã hoàn thiện
+        private readonly List<Syllable> flushedWords = new List<Syllable>();    // Các từ đã hoàn thiện
 
-        private SyllableProcessor workingWord;                                      // Từ đang gõ
-        private SyllableProcessor lastWorkingWord;
+        private Syllable workingWord;                                      // Từ đang gõ
+        private Syllable lastWorkingWord;
 
         /// <summary>
         /// Stack of saved workingDigitsLength values, one pushed each time a word starts. Popping a
@@ -48,8 +50,8 @@ namespace GoTiengViet
 
         // Autocorrect
 
-        private readonly Stack<MacroInfo> undoMacroStack = new Stack<MacroInfo>();
-        private SyllableProcessor lastRestoringWord;
+        private readonly Stack<ReplaceRule> undoMacroStack = new Stack<ReplaceRule>();
+        private Syllable lastRestoringWord;
 
         /// <summary>
         /// Parallel to initMacroFinalSyllables: index i maps shortcut initial f, j, w to ph, gi,
@@ -80,17 +82,17 @@ namespace GoTiengViet
         /// Parallel to restoreTargetTones: Hoi and Nga are swapped for each other when a tone
         /// mix-up is checked.
         /// </summary>
-        private static readonly VietnameseTone[] restoreSourceTones = { VietnameseTone.Hoi, VietnameseTone.Nga };
-        private static readonly VietnameseTone[] restoreTargetTones = { VietnameseTone.Nga, VietnameseTone.Hoi };
+        private static readonly Tone[] restoreSourceTones = { Tone.Hoi, Tone.Nga };
+        private static readonly Tone[] restoreTargetTones = { Tone.Nga, Tone.Hoi };
 
         #endregion
 
         #region Constructor
 
-        public WordProcessor(DictionaryLoader loader, SyllableComposer composer, IMacroExpander macroExpander)
+        public WordProcessor(DictionaryLoader loader, SyllableRules composer, ITextProvider macroExpander)
         {
             // An empty array, not null, so GetMacro can loop over Macros before any are set.
-            Macros = new Macro[0];
+            Macros = new ReplaceRule[0];
 
             replaceMacroDictionary = new Dictionary<string, string>();
             dynamicMacroDictionary = new Dictionary<string, string>();
@@ -98,7 +100,7 @@ namespace GoTiengViet
             IgnoreMacroCase = true;
             IsMacroEnabled = true;
 
-            macroContext = new MacroContext();
+            macroContext = new SmartString();
             dictionaryLoader = loader;
             expander = macroExpander;
             // Set through the backing field, which is false until now; the setter has no side
@@ -114,21 +116,21 @@ namespace GoTiengViet
 
         #region Properties
 
-        public MacroContext MacroContext { get { return macroContext; } }
+        public SmartString MacroContext { get { return macroContext; } }
             
         /// <summary>
         /// True once any input has been taken since the last Reset.
         /// </summary>
         public bool IsKeyHandled { get { return canAcceptInput; } }
 
-        [IsGettable]
-        [CustomEditor]
-        public SyllableComposer SyllableComposer
+        [SettingProperty]
+        [SettingMember]
+        public SyllableRules SyllableComposer
         {
             get { return syllableComposer; }
         }
-        private readonly MacroContext macroContext;
-        private IMacroExpander expander;
+        private readonly SmartString macroContext;
+        private ITextProvider expander;
         private bool useAlternativeTonePlacing;
         private bool allowContinuousWords;
         private bool checkSpellingUsingDictionary;
@@ -140,17 +142,17 @@ namespace GoTiengViet
         private bool isFinalSyllableMacroEnabled;
         private readonly Dictionary<string, string> dynamicMacroDictionary;
         private readonly Dictionary<string, string> replaceMacroDictionary;
-        private Macro[] macros;
+        private ReplaceRule[] macros;
         private bool isAdvancedMacroEnabled;
         private bool correctMisspelledCompoundWord;
         private bool correctMisspelledSingleWord;
         private bool autoAddDot;
         private bool isMacroEnabled;
-        private Dictionary<char, KeySetting> keyMapping;
+        private Dictionary<char, KeyFunctionValue> keyMapping;
         private readonly DictionaryLoader dictionaryLoader;
-        private readonly SyllableComposer syllableComposer;
+        private readonly SyllableRules syllableComposer;
 
-        [CustomEditor]
+        [SettingMember]
         [Description("Đặt dấu thanh oà, uý ( thay vì òa, úy )")]
         public bool UseAlternativeTonePlacing
         {
@@ -169,7 +171,7 @@ namespace GoTiengViet
             }
         }
 
-        [CustomEditor]
+        [SettingMember]
         [Description("Cho phép gõ các từ tiếng Việt liên tục mà không cần dấu cách / chấm")]
         public bool AllowContinuousWords
         {
@@ -177,7 +179,7 @@ namespace GoTiengViet
             set { allowContinuousWords = value; }
         }
 
-        [CustomEditor]
+        [SettingMember]
         [Description("Dùng từ điển để kiểm tra chính tả")]
         public bool CheckSpellingUsingDictionary
         {
@@ -185,7 +187,7 @@ namespace GoTiengViet
             set { checkSpellingUsingDictionary = value; }
         }
 
-        [CustomEditor]
+        [SettingMember]
         [Description("Tự động khôi phục phím với từ sai chính tả")]
         public bool RestoreMisspelledWord
         {
@@ -193,7 +195,7 @@ namespace GoTiengViet
             set { restoreMisspelledWord = value; }
         }
 
-        [CustomEditor]
+        [SettingMember]
         [Description("Dùng các phụ âm đầu : dz f j w z")]
         public bool UseLessCommonInitialSyllables
         {
@@ -205,18 +207,18 @@ namespace GoTiengViet
                     useLessCommonInitialSyllables = value;
                     if (useLessCommonInitialSyllables)
                     {
-                        foreach (var kvp in VietnameseHelper.AlternativeInitialSyllables)
-                            syllableComposer.AddInitialSyllable(kvp.Key, kvp.Value);
+                        foreach (var kvp in VietnameseChars.InitialAliases)
+                            syllableComposer.AddInitial(kvp.Key, kvp.Value);
                     }
                     else
                     {
                         // When turned off, an alternative initial that is also an f/j/w shortcut
                         // stays in the composer while the initial shortcut option is on, since
                         // both settings add it.
-                        foreach (var kvp in VietnameseHelper.AlternativeInitialSyllables)
+                        foreach (var kvp in VietnameseChars.InitialAliases)
                             if (!isInitialSyllableMacroEnabled ||
                                 !initMacroInitialSyllables.Contains(kvp.Key))
-                                syllableComposer.RemoveInitialSyllable(kvp.Key);
+                                syllableComposer.RemoveInitial(kvp.Key);
                     }
                 }
             }
@@ -224,7 +226,7 @@ namespace GoTiengViet
 
 
         //MacroContext
-        [CustomEditor]
+        [SettingMember]
         [Description("Tự động đổi \"hoa/thường\" kết quả gõ tắt")]
         public bool IgnoreMacroCase
         {
@@ -233,7 +235,7 @@ namespace GoTiengViet
         }
         
         
-        [CustomEditor]
+        [SettingMember]
         [Description("Chặn phím Space Enter Tab Esc khi gõ tắt")]
         public bool ChanPhimKhiGoTat
         {
@@ -242,7 +244,7 @@ namespace GoTiengViet
         }
 
         //Initial syllable expansion
-        [CustomEditor]
+        [SettingMember]
         [Description("Gõ tắt phụ âm đầu : f -> ph , j -> gi , w -> qu")]
         public bool IsInitialSyllableMacroEnabled
         {
@@ -255,7 +257,7 @@ namespace GoTiengViet
                     if (isInitialSyllableMacroEnabled)
                     {
                         for (var i = 0; i < initMacroInitialSyllables.Length; i++)
-                            syllableComposer.AddInitialSyllable(initMacroInitialSyllables[i], initMacroFinalSyllables[i]);
+                            syllableComposer.AddInitial(initMacroInitialSyllables[i], initMacroFinalSyllables[i]);
                     }
                     else
                     {
@@ -263,16 +265,16 @@ namespace GoTiengViet
                         // still used as an alternative initial is not removed.
                         foreach (var inputSyllable in initMacroInitialSyllables)
                             if (!UseLessCommonInitialSyllables ||
-                                !VietnameseHelper.AlternativeInitialSyllables.
+                                !VietnameseChars.InitialAliases.
                                     ContainsKey(inputSyllable))
-                                syllableComposer.RemoveInitialSyllable(inputSyllable);
+                                syllableComposer.RemoveInitial(inputSyllable);
                     }
                 }
             }
         }
 
         //Final syllable expansion
-        [CustomEditor]
+        [SettingMember]
         [Description("Gõ tắt phụ âm cuối : g -> ng , h -> nh , k -> ch")]
         public bool IsFinalSyllableMacroEnabled
         {
@@ -285,18 +287,18 @@ namespace GoTiengViet
                     if (isFinalSyllableMacroEnabled)
                     {
                         for (var i = 0; i < finalMacroInitialSyllables.Length; i++)
-                            syllableComposer.AddFinalSyllable(finalMacroInitialSyllables[i], finalMacroFinalSyllables[i]);
+                            syllableComposer.AddFinal(finalMacroInitialSyllables[i], finalMacroFinalSyllables[i]);
                     }
                     else
                     {
                         foreach (var inputSyllable in finalMacroInitialSyllables)
-                            syllableComposer.RemoveFinalSyllable(inputSyllable);
+                            syllableComposer.RemoveFinal(inputSyllable);
                     }
                 }
             }
         }
 
-        [CustomEditor]
+        [SettingMember]
         [Description("Gõ tắt 2")]
         public bool IsAdvancedMacroEnabled
         {
@@ -304,7 +306,7 @@ namespace GoTiengViet
             set { isAdvancedMacroEnabled = value; }
         }
 
-        [CustomEditor]
+        [SettingMember]
         [Description("Sửa lỗi chính tả Các từ ghép")]
         public bool CorrectMisspelledCompoundWord
         {
@@ -317,20 +319,20 @@ namespace GoTiengViet
                     // the flag stays false.
                     if (value)
                     {
-                        correctMisspelledCompoundWord = dictionaryLoader.LoadInBackground();
+                        correctMisspelledCompoundWord = dictionaryLoader.LoadDictionary();
                         if (correctMisspelledCompoundWord)
-                            dictionaryLoader.AddAutoCorrectorContext(this);
+                            dictionaryLoader.AddUser(this);
                     }
                     else
                     {
                         correctMisspelledCompoundWord = false;
-                        dictionaryLoader.RemoveAutoCorrectorContext(this);
+                        dictionaryLoader.RemoveUser(this);
                     }
                 }
             }
         }
 
-        [CustomEditor]
+        [SettingMember]
         [Description("Sửa lỗi chính tả Các từ đơn")]
         public bool CorrectMisspelledSingleWord
         {
@@ -344,7 +346,7 @@ namespace GoTiengViet
             }
         }
 
-        [CustomEditor]
+        [SettingMember]
         [Description("Tự động thêm dấu Sắc vào những từ có phụ âm cuối là: c ch p t")]
         public bool TuThemDauSac
         {
@@ -358,13 +360,13 @@ namespace GoTiengViet
             set { isMacroEnabled = value; }
         }
 
-        public Dictionary<char, KeySetting> KeyMap
+        public Dictionary<char, KeyFunctionValue> KeyMap
         {
             get { return keyMapping; }
             set { keyMapping = value; }
             
         }
-        public Macro[] Macros
+        public ReplaceRule[] Macros
         {
             get { return macros; }
             set { macros = value; }
@@ -398,13 +400,13 @@ namespace GoTiengViet
             sb.AppendLine("----------");
             if (workingWord != null)
             {
-                sb.Append(workingWord.ToContentString());
+                sb.Append(workingWord.Dump());
                 sb.AppendLine("----------");
             }
 
             for (var i = flushedWords.Count - 1; i >= 0; i--)
             {
-                sb.Append(flushedWords[i].ToContentString());
+                sb.Append(flushedWords[i].Dump());
                 sb.AppendLine("----------");
             }
 
@@ -439,10 +441,10 @@ namespace GoTiengViet
             markedPositions.Add(workingDigitsLength);
             workingDigitsLength = 0;
             lastRestoringWord = null;
-            workingWord = new SyllableProcessor(SyllableComposer);
+            workingWord = new Syllable(SyllableComposer);
             workingWord.UseAlternativeTonePlacing = UseAlternativeTonePlacing;
-            workingWord.Initialize();
-            lastWorkingWord = workingWord.GetClone();
+            workingWord.ResetModification();
+            lastWorkingWord = workingWord.Clone();
         }
 
         private void FlushCurrentWord()
@@ -451,7 +453,7 @@ namespace GoTiengViet
 
             // The word's Buffer is what is added to letters; GetLastFlushedWord removes the same
             // Buffer length, so the two must use the same text.
-            letters.Append(workingWord.Buffer.ToString());
+            letters.Append(workingWord.Letters.ToString());
             flushedWords.Add(workingWord);
             workingWord = null;
             lastWorkingWord = null;
@@ -467,7 +469,7 @@ namespace GoTiengViet
             {
                 workingWord = flushedWords[flushedWords.Count - 1];
                 flushedWords.RemoveAt(flushedWords.Count - 1);
-                var length = workingWord.Buffer.Length;
+                var length = workingWord.Letters.Length;
                 letters.Remove(letters.Length - length, length);
             }
         }
@@ -492,15 +494,15 @@ namespace GoTiengViet
         /// </summary>
         private void CreateUndo(string replace, string by)
         {
-            var index = StringUtils.CompareFirstIndex(replace, by);
+            var index = replace.CommonPrefixLength(by);
             if (index > 0)
             {
                 replace = replace.Substring(index);
                 by = by.Substring(index);
             }
 
-            macroContext.UndoKey = replace;
-            macroContext.UndoValue = by;
+            macroContext.FirstValue = replace;
+            macroContext.SecondValue = by;
         }
 
         /// <summary>
@@ -509,8 +511,8 @@ namespace GoTiengViet
         /// </summary>
         private void CreateUndo(int count, string by)
         {
-            macroContext.UndoKey = GetLastString(count);
-            macroContext.UndoValue = by;
+            macroContext.FirstValue = GetLastString(count);
+            macroContext.SecondValue = by;
         }
 
         public bool HandleChar(char key, bool isControlKeyPressed)
@@ -547,7 +549,7 @@ namespace GoTiengViet
             if (workingWord != null)
             { 
                 string[] result; 
-                if (flushedWords.Count>0 && !flushedWords[flushedWords.Count-1].IsComplete && markedPositions.Count > 0 && markedPositions[markedPositions.Count-1] == 1 && letters[letters.Length-1] == ' ') 
+                if (flushedWords.Count>0 && !flushedWords[flushedWords.Count-1].IsInvalid && markedPositions.Count > 0 && markedPositions[markedPositions.Count-1] == 1 && letters[letters.Length-1] == ' ') 
                 { 
                     result = new string[2]; 
                     result[0] = flushedWords[flushedWords.Count-1] + " " + workingWord; 
@@ -556,9 +558,9 @@ namespace GoTiengViet
                 } 
                 return new string[] { workingWord.ToString() }; 
             }
-            if (flushedWords.Count > 0 && !flushedWords[flushedWords.Count - 1].IsComplete)
+            if (flushedWords.Count > 0 && !flushedWords[flushedWords.Count - 1].IsInvalid)
             {
-                if (workingDigitsLength == 0) return new string[] { flushedWords[flushedWords.Count - 1].Buffer.ToString() };
+                if (workingDigitsLength == 0) return new string[] { flushedWords[flushedWords.Count - 1].Letters.ToString() };
                 // A run of one space after an unfinished word gives that word with its space.
                 if (workingDigitsLength == 1 && letters[letters.Length - 1] == ' ')
                     return new string[] { flushedWords[flushedWords.Count - 1].ToString() + " " };
@@ -573,7 +575,7 @@ namespace GoTiengViet
         {
             keymap = NormalizeString(keymap);
             keymap = NormalizeUpper(input, keymap) + " ";
-            undoMacroStack.Push(new MacroInfo(input, keymap));
+            undoMacroStack.Push(new ReplaceRule(input, keymap));
             CreateUndo(input, keymap);
             RemoveCurrentLetters(input.Length);
             ProcessString(keymap);
@@ -588,8 +590,8 @@ namespace GoTiengViet
         {
             while (undoMacroStack.Count > 0)
             {
-                var lastUndoMacroInfo = undoMacroStack.Pop();
-                var by = lastUndoMacroInfo.By;
+                var lastUndoReplaceRule = undoMacroStack.Pop();
+                var by = lastUndoReplaceRule.By;
                 // When the expansion ends in a letter or digit, the characters typed after it are
                 // carried over so they are not lost.
                 var isLetterOrDigit = char.IsLetterOrDigit(by[by.Length - 1]);
@@ -601,12 +603,12 @@ namespace GoTiengViet
                     {
                         var tmp = letters.ToString(letters.Length - workingDigitsLength, workingDigitsLength);
                         key = by + tmp;
-                        value = lastUndoMacroInfo.Replace + tmp;
+                        value = lastUndoReplaceRule.Replace + tmp;
                     }
                     else
                     {
                         key = by;
-                        value = lastUndoMacroInfo.Replace;
+                        value = lastUndoReplaceRule.Replace;
                     }
                     CreateUndo(key, value);
                     RemoveCurrentLetters(key.Length);
@@ -625,7 +627,7 @@ namespace GoTiengViet
                     var workingDigits = letters.ToString(letters.Length - workingDigitsLength, workingDigitsLength);
                     var replace = cur + workingDigits;
                     var tmp = lastRestoringWord.ToneMarkCount > 0 || lastRestoringWord.IsChuCaiDauHopLe();
-                    var by = tmp ? lastRestoringWord.GetBufferString() : lastRestoringWord + workingDigits;
+                    var by = tmp ? lastRestoringWord.GetText() : lastRestoringWord + workingDigits;
                     CreateUndo(replace, by);
                     var removeLength = replace.Length;
                     letters.Remove(letters.Length - removeLength, removeLength);
@@ -652,11 +654,11 @@ namespace GoTiengViet
                     var lastFlushedWord = flushedWords[flushedWords.Count - 1];
                     // Restores the raw keys of the last flushed word in place and swaps its text
                     // in letters, keeping the trailing run that follows it.
-                    if (lastFlushedWord.CanRestoreKeys())
+                    if (lastFlushedWord.IsTransformed())
                     {
                         var p1 = letters.ToString(letters.Length - workingDigitsLength, workingDigitsLength);
                         var p2 = lastFlushedWord + p1;
-                        lastFlushedWord.RestoreKeys();
+                        lastFlushedWord.Restore();
                         var p3 = lastFlushedWord + p1;
                         CreateUndo(p2, p3);
                         var removeLength = p2.Length;
@@ -667,7 +669,7 @@ namespace GoTiengViet
             }
             else
             {
-                lastWorkingWord = workingWord.GetClone();
+                lastWorkingWord = workingWord.Clone();
                 UpdateCurrentWord();
             }
         }
@@ -741,7 +743,7 @@ namespace GoTiengViet
                 }
                 if (workingWord != null)
                 {
-                    numChars -= workingWord.Buffer.Length;
+                    numChars -= workingWord.Letters.Length;
                     workingWord = null;
                     GetLastMarkedPosition();
                 }
@@ -771,7 +773,7 @@ namespace GoTiengViet
                 }
                 else
                 {
-                    flushedWords.Add(CreateSyllableProcessor(s.Substring(lastBreakIndex, i - lastBreakIndex)));
+                    flushedWords.Add(CreateSyllable(s.Substring(lastBreakIndex, i - lastBreakIndex)));
                     lastBreakIndex = -1;
                     // The character that ends a word starts a new run of length 1.
                     workingDigitsLength = 1;
@@ -780,7 +782,7 @@ namespace GoTiengViet
                 letters.Append(s);
             else
             {
-                workingWord = CreateSyllableProcessor(s.Substring(lastBreakIndex, s.Length - lastBreakIndex));
+                workingWord = CreateSyllable(s.Substring(lastBreakIndex, s.Length - lastBreakIndex));
                 letters.Append(s.Remove(lastBreakIndex));
             }
             canAcceptInput = true;
@@ -806,10 +808,10 @@ namespace GoTiengViet
                     GetLastFlushedWord();
                 if (workingWord != null)
                 {
-                    workingWord.Initialize();
-                    lastWorkingWord = workingWord.GetClone();
+                    workingWord.ResetModification();
+                    lastWorkingWord = workingWord.Clone();
 
-                    if (workingWord.IsBlank())
+                    if (workingWord.Backspace())
                     {
                         workingWord = null;
                         GetLastMarkedPosition();
@@ -818,8 +820,8 @@ namespace GoTiengViet
                     }
                     else if (workingWord.ModifiedPosition >= 0)
                     {
-                        var keepLength = workingWord.Buffer.Length - workingWord.ModifiedPosition;
-                        CreateUndo(keepLength + 1, workingWord.Buffer.ToString(workingWord.ModifiedPosition, keepLength));
+                        var keepLength = workingWord.Letters.Length - workingWord.ModifiedPosition;
+                        CreateUndo(keepLength + 1, workingWord.Letters.ToString(workingWord.ModifiedPosition, keepLength));
                         return true;
                     }
                     else
@@ -854,14 +856,14 @@ namespace GoTiengViet
                 if (treatLikeVietnameseSybmol)
                 {
                     StartNewWord();
-                    workingWord.AppendChar(key, lower);
+                    workingWord.SetPending(key, lower);
                     result = ProcessKey(KeyMap[lower]);
                 }
                 else if (char.IsLetter(key))
                 {
                     StartNewWord();
-                    workingWord.AppendChar(key, lower);
-                    result = workingWord.ProcessAppendChar();
+                    workingWord.SetPending(key, lower);
+                    result = workingWord.CommitPending();
                 }
                 else
                 {
@@ -869,13 +871,13 @@ namespace GoTiengViet
                     letters.Append(key);
                 }
             }
-            else if (workingWord.IsComplete)
+            else if (workingWord.IsInvalid)
             {
                 // A complete word takes letters and digits as-is; anything else ends it.
                 if (char.IsLetterOrDigit(key))
                 {
-                    workingWord.Initialize();
-                    workingWord.AppendCharDirectly(key, lower);
+                    workingWord.ResetModification();
+                    workingWord.AppendInvalid(key, lower);
                 }
                 else
                 {
@@ -887,7 +889,7 @@ namespace GoTiengViet
                 isConsecutiveViolation = false;
                 result = Append(key, lower);
             }
-            else if (!isControlKeyPressed && !KeyMap[lower].UseStringValue && KeyMap[lower].BasicKeyFunction == BasicKeyFunction.ResetToDictKeyInput)
+            else if (!isControlKeyPressed && !KeyMap[lower].UseStringValue && KeyMap[lower].BasicKeyFunction == BasicKeyFunction.Thoat)
             {
                 if (isConsecutiveViolation)
                 {
@@ -907,9 +909,9 @@ namespace GoTiengViet
             }
             else
             {
-                workingWord.Initialize();
-                lastWorkingWord = workingWord.GetClone();
-                workingWord.AppendChar(key, lower);
+                workingWord.ResetModification();
+                lastWorkingWord = workingWord.Clone();
+                workingWord.SetPending(key, lower);
                 if (isControlKeyPressed)
                     result = Append(key, lower);
                 else
@@ -929,7 +931,7 @@ namespace GoTiengViet
                 {
                     if (char.IsLetterOrDigit(key))
                     {
-                        result = workingWord.ProcessAppendChar();
+                        result = workingWord.CommitPending();
                     }
                     else
                         mustHandleKeyDirectly = true;
@@ -942,33 +944,33 @@ namespace GoTiengViet
                 if (AllowContinuousWords && workingWord.ToneMarkCount > 0)
                 {
                     isContinuousWord = true;
-                    if (workingWord.Buffer.Length>1)
+                    if (workingWord.Letters.Length>1)
                         isContinuousWordStart = true;
                 }
 
                 if (isContinuousWordStart)
-                    workingWord.UndoLastChar();
+                    workingWord.RemoveLast();
                 if (workingWord.ModifiedPosition >= 0)
                 {
                     // keepLength is how much of the word as it was before the key the display must
                     // replace. When the key was not used, the syllable text leaves out the key's
                     // own character. That character is passed through, except when the key is
                     // handled directly or it starts a continuous word.
-                    var keepLength = lastWorkingWord.Buffer.Length - workingWord.ModifiedPosition;
+                    var keepLength = lastWorkingWord.Letters.Length - workingWord.ModifiedPosition;
                     if (result)
                     {
-                        var syllableLength = workingWord.Buffer.Length - workingWord.ModifiedPosition;
-                        CreateUndo(keepLength, workingWord.Buffer.ToString(workingWord.ModifiedPosition,  syllableLength));
+                        var syllableLength = workingWord.Letters.Length - workingWord.ModifiedPosition;
+                        CreateUndo(keepLength, workingWord.Letters.ToString(workingWord.ModifiedPosition,  syllableLength));
                     }
                     else
                     {
                         int syllableLength;
                         if (mustHandleKeyDirectly || isContinuousWord)
-                            syllableLength = workingWord.Buffer.Length - workingWord.ModifiedPosition;
+                            syllableLength = workingWord.Letters.Length - workingWord.ModifiedPosition;
                         else
-                            syllableLength = workingWord.Buffer.Length - 1 - workingWord.ModifiedPosition;
+                            syllableLength = workingWord.Letters.Length - 1 - workingWord.ModifiedPosition;
 
-                        CreateUndo(keepLength, workingWord.Buffer.ToString(workingWord.ModifiedPosition, syllableLength));
+                        CreateUndo(keepLength, workingWord.Letters.ToString(workingWord.ModifiedPosition, syllableLength));
                     }
 
                 }
@@ -1002,81 +1004,81 @@ namespace GoTiengViet
                 HandleChar(key);
                 return false;
             }
-            workingWord.Initialize();
-            lastWorkingWord = workingWord.GetClone();
-            workingWord.AppendChar(key, keyLower);
-            return workingWord.ProcessAppendChar();
+            workingWord.ResetModification();
+            lastWorkingWord = workingWord.Clone();
+            workingWord.SetPending(key, keyLower);
+            return workingWord.CommitPending();
         }
 
-        private bool ProcessKey(KeySetting dataItem)
+        private bool ProcessKey(KeyFunctionValue dataItem)
         {
 
-            // Tone functions DauNgang..DauNga must stay in the same order as VietnameseTone, since
-            // the tone is the offset from DauNgang.
+            // Tone functions DauSac..DauNang must stay in the same order as Tone, since the tone is
+            // the offset from DauSac.
             if (dataItem.UseStringValue)
-                return workingWord.ProcessAppendChar(dataItem.StringValue);
+                return workingWord.TryAppend(dataItem.StringValue);
             var basicFunc = dataItem.BasicKeyFunction;
-            if ((int)basicFunc >= (int)BasicKeyFunction.DauNgang &&
-                (int)basicFunc <= (int)BasicKeyFunction.DauNga)
-                return workingWord.AppendTone((VietnameseTone)((int)basicFunc - (int)BasicKeyFunction.DauNgang));
+            if ((int)basicFunc >= (int)BasicKeyFunction.DauSac &&
+                (int)basicFunc <= (int)BasicKeyFunction.DauNang)
+                return workingWord.ApplyTone((Tone)((int)basicFunc - (int)BasicKeyFunction.DauSac));
             switch (basicFunc)
             {
                 case BasicKeyFunction.XoaDauThanh:
-                    return workingWord.UnAppendTone();
+                    return workingWord.RemoveTone();
                 case BasicKeyFunction.D_Đ:
-                    return workingWord.SubstituteD();
+                    return workingWord.ToggleD();
                 case BasicKeyFunction.A_Â:
-                    return workingWord.TransA_ACapHat();
+                    return workingWord.ToggleACircumflex();
                 case BasicKeyFunction.E_Ê:
-                    return workingWord.TransE_ECapHat();
+                    return workingWord.ToggleECircumflex();
                 case BasicKeyFunction.O_Ô:
-                    return workingWord.TransO_OCapHat();
+                    return workingWord.ToggleOCircumflex();
                 case BasicKeyFunction.AEO_ÂÊÔ:
-                    return workingWord.TransAEO_AEOCapHat();
+                    return workingWord.ToggleCircumflex();
                 case BasicKeyFunction.UO_ƯƠ:
-                    return workingWord.TransUO_UOCapHat();
+                    return workingWord.ToggleHorn();
                 case BasicKeyFunction.UOA_ƯƠĂ:
-                    return workingWord.TransUOA_UOACapHat();
+                    return workingWord.ToggleHornOrBreve();
                 case BasicKeyFunction.A_Ă:
-                    return workingWord.TransA_ATrang();
+                    return workingWord.ToggleABreve();
                 case BasicKeyFunction.U_Ư:
-                    return workingWord.TransU_UCapHat();
+                    return workingWord.ToggleUHorn();
                 case BasicKeyFunction.O_Ơ:
-                    return workingWord.TransO_OCapRau();
+                    return workingWord.ToggleOHorn();
                 case BasicKeyFunction.UOA_ƯƠĂ__Ư:
-                    return workingWord.TransUOA_UOACapHat_U();
+                    return workingWord.ApplyW();
                 case BasicKeyFunction.__đ:
-                    return workingWord.ProcessAppendChar("đ");
+                    return workingWord.TryAppend("đ");
                 case BasicKeyFunction.__â:
-                    return workingWord.ProcessAppendChar("â");
+                    return workingWord.TryAppend("â");
                 case BasicKeyFunction.__ă:
-                    return workingWord.ProcessAppendChar("ă");
+                    return workingWord.TryAppend("ă");
                 case BasicKeyFunction.__ê:
-                    return workingWord.ProcessAppendChar("ê");
+                    return workingWord.TryAppend("ê");
                 case BasicKeyFunction.__ô:
-                    return workingWord.ProcessAppendChar("ô");
+                    return workingWord.TryAppend("ô");
                 case BasicKeyFunction.__ơ:
-                    return workingWord.ProcessAppendChar("ơ");
+                    return workingWord.TryAppend("ơ");
                 case BasicKeyFunction.__ư:
-                    return workingWord.ProcessAppendChar("ư");
+                    return workingWord.TryAppend("ư");
                 case BasicKeyFunction.__ươ:
-                    return workingWord.ProcessAppendChar("ươ");
+                    return workingWord.TryAppend("ươ");
                 case BasicKeyFunction._Đ:
-                    return workingWord.ProcessAppendChar("Đ");
+                    return workingWord.TryAppend("Đ");
                 case BasicKeyFunction._Â:
-                    return workingWord.ProcessAppendChar("Â");
+                    return workingWord.TryAppend("Â");
                 case BasicKeyFunction._Ă:
-                    return workingWord.ProcessAppendChar("Ă");
+                    return workingWord.TryAppend("Ă");
                 case BasicKeyFunction._Ê:
-                    return workingWord.ProcessAppendChar("Ê");
+                    return workingWord.TryAppend("Ê");
                 case BasicKeyFunction._Ô:
-                    return workingWord.ProcessAppendChar("Ô");
+                    return workingWord.TryAppend("Ô");
                 case BasicKeyFunction._Ơ:
-                    return workingWord.ProcessAppendChar("Ơ");
+                    return workingWord.TryAppend("Ơ");
                 case BasicKeyFunction._Ư:
-                    return workingWord.ProcessAppendChar("Ư");
+                    return workingWord.TryAppend("Ư");
                 case BasicKeyFunction._ƯƠ:
-                    return workingWord.ProcessAppendChar("ƯƠ");
+                    return workingWord.TryAppend("ƯƠ");
             }
             return false;
         }
@@ -1093,7 +1095,7 @@ namespace GoTiengViet
             var isExpanded = false;
             // An empty working word is dropped and the run before it is restored, so it leaves
             // nothing behind.
-            if (workingWord != null && workingWord.Buffer.Length == 0)
+            if (workingWord != null && workingWord.Letters.Length == 0)
             {
                 workingWord = null;
                 GetLastMarkedPosition();
@@ -1126,31 +1128,31 @@ namespace GoTiengViet
             }
             if (!isExpanded && workingWord != null)
             {
-                SyllableProcessor usingWord = null;
+                Syllable usingWord = null;
                 if (flushedWords.Count > 0)
                     usingWord = flushedWords[flushedWords.Count - 1];
-                lastWorkingWord = workingWord.GetClone();
-                SyllableProcessor prevWord = null;
+                lastWorkingWord = workingWord.Clone();
+                Syllable prevWord = null;
                 if (usingWord != null)
-                    prevWord = usingWord.GetClone();
+                    prevWord = usingWord.Clone();
                 // Auto-correct
                 if (flushedWords.Count > 0)
                     for (var i = Math.Max(flushedWords.Count - 2, 0); i < flushedWords.Count; i++)
-                        flushedWords[i].Initialize();
-                workingWord.Initialize();
-                if (workingWord.IsValidInitialSyllable())
+                        flushedWords[i].ResetModification();
+                workingWord.ResetModification();
+                if (!workingWord.IsInvalid)
                 {
                     AutoCorrectInitialSyllable(workingWord);
                     AutoCorrectFinalSyllable(workingWord);
-                    if (TuThemDauSac && workingWord.Tone == VietnameseTone.Ngang && workingWord.FinalSyllableLength > 0 && VietnameseHelper.IsStopFinalSyllable(workingWord.ToStringFinalSyllable()))
-                        workingWord.AppendTone(VietnameseTone.Sac);
+                    if (TuThemDauSac && workingWord.Tone == Tone.None && workingWord.FinalLength > 0 && VietnameseChars.IsStopFinal(workingWord.GetFinal()))
+                        workingWord.ApplyTone(Tone.Sac);
                     AutoCorrectCompoundWord(workingWord,usingWord);
                 }
                 // Raw keys come back when the word has a tone error or, with dictionary checking
                 // on, is not in the dictionary. lastRestoringWord keeps the shaped word so
                 // ClearLastMacro can bring it back.
-                if (RestoreMisspelledWord && workingWord.IsVietnamese && workingWord.CanRestoreKeys() &&
-                    (workingWord.HaveToneError() || (CheckSpellingUsingDictionary && !SpellingDictionary.Check(workingWord.ToSpellCheckString()))))
+                if (RestoreMisspelledWord && workingWord.HasVowel && workingWord.IsTransformed() &&
+                    (workingWord.IsMarkedAndInvalid() || (CheckSpellingUsingDictionary && !WordList.Contains(workingWord.GetLowerText()))))
                 {
                     lastRestoringWord = lastWorkingWord;
                     UpdateCurrentWord();
@@ -1160,18 +1162,18 @@ namespace GoTiengViet
                     var replace = prevWord + " " + lastWorkingWord;
                     var by = usingWord + " " + workingWord;
                     CreateUndo(replace, by);
-                    undoMacroStack.Push(new MacroInfo(replace, by));
+                    undoMacroStack.Push(new ReplaceRule(replace, by));
 
-                    var removeLength = prevWord.Buffer.Length + 1;
+                    var removeLength = prevWord.Letters.Length + 1;
                     letters.Remove(letters.Length - removeLength, removeLength);
                     letters.Append(usingWord.ToString());
                     letters.Append(' ');
                 }
                 else if (workingWord.ModifiedPosition >= 0)
                 {
-                    var keepLength = lastWorkingWord.Buffer.Length - workingWord.ModifiedPosition;
+                    var keepLength = lastWorkingWord.Letters.Length - workingWord.ModifiedPosition;
                     var removeLength = workingWord.ModifiedPosition;
-                    CreateUndo(keepLength, workingWord.Buffer.ToString(removeLength, workingWord.Buffer.Length - removeLength));
+                    CreateUndo(keepLength, workingWord.Letters.ToString(removeLength, workingWord.Letters.Length - removeLength));
                 }
             }
             // When the key is blocked the word is not flushed. If no word is left and no run
@@ -1195,15 +1197,15 @@ namespace GoTiengViet
         /// Turns a shortcut initial (f, j, w) into ph, gi or qu only when the composer reports the
         /// spelling with the first front vowel as a mistake.
         /// </summary>
-        private void AutoCorrectInitialSyllable(SyllableProcessor currentWord)
+        private void AutoCorrectInitialSyllable(Syllable currentWord)
         {
-            if (IsInitialSyllableMacroEnabled && currentWord.InitialSyllableLength > 0)
+            if (IsInitialSyllableMacroEnabled && currentWord.InitialLength > 0)
             {
-                var impliedInitialSyllableIndex = Array.IndexOf(initMacroInitialSyllables, currentWord.ToStringInitialSyllable());
+                var impliedInitialSyllableIndex = Array.IndexOf(initMacroInitialSyllables, currentWord.GetInitial());
                 if (impliedInitialSyllableIndex >= 0 &&
-                    SyllableComposer.IsSpellingMistake(initMacroFinalSyllables[impliedInitialSyllableIndex],
-                        currentWord.ToStringPrimaryFrontVowel()))
-                    currentWord.ReplaceInitialSyllable(initMacroFinalSyllables[impliedInitialSyllableIndex]);
+                    SyllableComposer.CanCombineInitialVowel(initMacroFinalSyllables[impliedInitialSyllableIndex],
+                        currentWord.GetMiddle()))
+                    currentWord.ReplaceInitial(initMacroFinalSyllables[impliedInitialSyllableIndex]);
             }
         }
 
@@ -1211,15 +1213,15 @@ namespace GoTiengViet
         /// Same for a shortcut final (g, h, k) into ng, nh or ch, checked with the initial and
         /// first front vowel.
         /// </summary>
-        private void AutoCorrectFinalSyllable(SyllableProcessor currentWord)
+        private void AutoCorrectFinalSyllable(Syllable currentWord)
         {
-            if (IsFinalSyllableMacroEnabled && currentWord.FinalSyllableLength > 0)
+            if (IsFinalSyllableMacroEnabled && currentWord.FinalLength > 0)
             {
-                var impliedFinalSyllableIndex = Array.IndexOf(finalMacroInitialSyllables, currentWord.ToStringFinalSyllable());
+                var impliedFinalSyllableIndex = Array.IndexOf(finalMacroInitialSyllables, currentWord.GetFinal());
                 if (impliedFinalSyllableIndex >= 0 &&
-                    SyllableComposer.IsSpellingMistake(currentWord.ToStringInitialSyllable(), currentWord.ToStringPrimaryFrontVowel(),
+                    SyllableComposer.IsValidSyllable(currentWord.GetInitial(), currentWord.GetMiddle(),
                                                 finalMacroFinalSyllables[impliedFinalSyllableIndex]))
-                    currentWord.ReplaceFinalSyllable(finalMacroFinalSyllables[impliedFinalSyllableIndex]);
+                    currentWord.ReplaceFinal(finalMacroFinalSyllables[impliedFinalSyllableIndex]);
             }
         }
 
@@ -1229,7 +1231,7 @@ namespace GoTiengViet
         /// IgnoreMacroCase, an all-upper key gives an all-upper result and a capitalised key
         /// capitalises the first letter.
         /// </summary>
-        private MacroInfo GetMacro()
+        private ReplaceRule GetMacro()
         {
             for (var i = 0; i < Macros.Length; i++)
             {
@@ -1242,7 +1244,7 @@ namespace GoTiengViet
                         var key = letters.ToString(letters.Length - length, length);
                         if (key.Equals(findString, IgnoreMacroCase?StringComparison.CurrentCultureIgnoreCase:StringComparison.CurrentCulture))
                         {
-                            var isAllUpper = CharUtils.IsAllAlphaUpper(key);
+                            var isAllUpper = key.IsAllUpper();
                             var by = IgnoreMacroCase && isAllUpper ? macro.By.ToUpper() : macro.By;
                             if (IgnoreMacroCase && !isAllUpper && char.IsLetter(by[0]) && char.IsLower(by[0]) && char.IsLetter(key[0]) && char.IsUpper(key[0]))
                             {
@@ -1250,7 +1252,7 @@ namespace GoTiengViet
                                 chars[0] = char.ToUpper(chars[0]);
                                 by = new string(chars);
                             }
-                            return new MacroInfo(key, by);
+                            return new ReplaceRule(key, by);
                         }
                     }
             }
@@ -1275,9 +1277,9 @@ namespace GoTiengViet
                 }
                 if (lastStartIndex >= 0)
                 {
-                    var processor = CreateSyllableProcessor(s.Substring(lastStartIndex, i - lastStartIndex));
-                    if (processor.ToneMarkCount == 0 && processor.IsValidWord())
-                        processor.SetWrongTone();
+                    var processor = CreateSyllable(s.Substring(lastStartIndex, i - lastStartIndex));
+                    if (processor.ToneMarkCount == 0 && processor.IsValidSyllable())
+                        processor.RelocateTone();
                     sb.Append(processor.ToString());
                     lastStartIndex = -1;
                 }
@@ -1285,18 +1287,18 @@ namespace GoTiengViet
             }
             if (lastStartIndex >= 0)
             {
-                var processor = CreateSyllableProcessor(s.Substring(lastStartIndex, s.Length - lastStartIndex));
+                var processor = CreateSyllable(s.Substring(lastStartIndex, s.Length - lastStartIndex));
                 // The last run skips the ToneMarkCount check that earlier runs have.
-                if (processor.IsValidWord())
-                    processor.SetWrongTone();
+                if (processor.IsValidSyllable())
+                    processor.RelocateTone();
                 sb.Append(processor.ToString());
             }
             return sb.ToString();
         }
 
-        private SyllableProcessor CreateSyllableProcessor(string s)
+        private Syllable CreateSyllable(string s)
         {
-            var syllableProcessor = new SyllableProcessor(SyllableComposer, s) { UseAlternativeTonePlacing = UseAlternativeTonePlacing };
+            var syllableProcessor = new Syllable(SyllableComposer, s) { UseAlternativeTonePlacing = UseAlternativeTonePlacing };
             return syllableProcessor;
         }
 
@@ -1308,7 +1310,7 @@ namespace GoTiengViet
         /// kept. If no compound fix is made, a single word that is not in SpellingDictionary gets a
         /// substitution of initial, then final, then tone.
         /// </summary>
-        private void AutoCorrectCompoundWord(SyllableProcessor currentWord, SyllableProcessor prevWord)
+        private void AutoCorrectCompoundWord(Syllable currentWord, Syllable prevWord)
         {
             if (CorrectMisspelledCompoundWord &&
                 prevWord != null && markedPositions.Count > 0 &&
@@ -1320,33 +1322,33 @@ namespace GoTiengViet
                 {
                     var prevPrevWord = flushedWords[flushedWords.Count - 2];
                     if (prevPrevWord.ToneMarkCount == 0 && markedPositions[markedPositions.Count - 2] == 1 &&
-                        letters[letters.Length - 1 - prevWord.Buffer.Length - 1] == ' ')
+                        letters[letters.Length - 1 - prevWord.Letters.Length - 1] == ' ')
                         corrected =
-                            dictionary.MissSpelledCompoundContains(string.Format("{0} {1}",prevPrevWord, prevWord));
+                            dictionary.Contains(string.Format("{0} {1}",prevPrevWord, prevWord));
                 }
                 if (!corrected)
                 {
                     var input = string.Format("{0} {1}", prevWord, currentWord);
-                    if (!dictionary.MissSpelledCompoundContains(input))
+                    if (!dictionary.Contains(input))
                     {
-                        prevWord.Initialize();
+                        prevWord.ResetModification();
 
                         // The checks stop at the first swap that succeeds, because of ||.
                         if (SwapInitialSyllable(prevWord) || SwapFinalSyllable(prevWord) ||
                             SwapTone(prevWord))
                         {
-                            undoMacroStack.Push(new MacroInfo(input, string.Format("{0} {1}", prevWord, currentWord)));
+                            undoMacroStack.Push(new ReplaceRule(input, string.Format("{0} {1}", prevWord, currentWord)));
                             return;
                         }
                     }
                 }
             }
-            if (CorrectMisspelledSingleWord && currentWord.IsValidWord() && !SpellingDictionary.Check(currentWord.ToSpellCheckString()))
+            if (CorrectMisspelledSingleWord && currentWord.IsValidSyllable() && !WordList.Contains(currentWord.GetLowerText()))
             {
                 var originalWord = currentWord.ToString();
                 if (SubstituteInitialSyllable(currentWord) || SubstituteFinalSyllable(currentWord) ||
                     SubstituteTonePosition(currentWord))
-                    undoMacroStack.Push(new MacroInfo(originalWord, currentWord.ToString()));
+                    undoMacroStack.Push(new ReplaceRule(originalWord, currentWord.ToString()));
             }
         }
 
@@ -1355,30 +1357,30 @@ namespace GoTiengViet
         /// Each is kept only if the result is a known compound. Uses the workingWord field as the
         /// current word.
         /// </summary>
-        private bool SwapInitialSyllable(SyllableProcessor prevWord)
+        private bool SwapInitialSyllable(Syllable prevWord)
         {
             var dictionary = dictionaryLoader.Dictionary;
-            var impliedIndex = Array.IndexOf(confusedInitialSyllables, workingWord.ToStringInitialSyllable());
+            var impliedIndex = Array.IndexOf(confusedInitialSyllables, workingWord.GetInitial());
             if (impliedIndex >= 0 &&
-                dictionary.MissSpelledCompoundContains(string.Format("{0} {1}{2}", prevWord, correctedInitialSyllables[impliedIndex], workingWord.ToStringWithoutInitialSyllable())))
+                dictionary.Contains(string.Format("{0} {1}{2}", prevWord, correctedInitialSyllables[impliedIndex], workingWord.GetRhyme())))
             {
-                workingWord.ReplaceInitialSyllable(correctedInitialSyllables[impliedIndex]);
+                workingWord.ReplaceInitial(correctedInitialSyllables[impliedIndex]);
                 return true;
             }
-            var impliedIndex2 = Array.IndexOf(confusedInitialSyllables, prevWord.ToStringInitialSyllable());
+            var impliedIndex2 = Array.IndexOf(confusedInitialSyllables, prevWord.GetInitial());
             if (impliedIndex2 >= 0 &&
-                dictionary.MissSpelledCompoundContains(string.Format("{0}{1} {2}", correctedInitialSyllables[impliedIndex2], prevWord.ToStringWithoutInitialSyllable(), workingWord)))
+                dictionary.Contains(string.Format("{0}{1} {2}", correctedInitialSyllables[impliedIndex2], prevWord.GetRhyme(), workingWord)))
             {
-                prevWord.ReplaceInitialSyllable(correctedInitialSyllables[impliedIndex2]);
+                prevWord.ReplaceInitial(correctedInitialSyllables[impliedIndex2]);
                 return true;
             }
             if (impliedIndex >= 0 && impliedIndex2 >= 0 &&
-                dictionary.MissSpelledCompoundContains(string.Format("{0}{1} {2}{3}",
-                    correctedInitialSyllables[impliedIndex2], prevWord.ToStringWithoutInitialSyllable(),
-                    correctedInitialSyllables[impliedIndex], workingWord.ToStringWithoutInitialSyllable())))
+                dictionary.Contains(string.Format("{0}{1} {2}{3}",
+                    correctedInitialSyllables[impliedIndex2], prevWord.GetRhyme(),
+                    correctedInitialSyllables[impliedIndex], workingWord.GetRhyme())))
             {
-                workingWord.ReplaceInitialSyllable(correctedInitialSyllables[impliedIndex]);
-                prevWord.ReplaceInitialSyllable(correctedInitialSyllables[impliedIndex2]);
+                workingWord.ReplaceInitial(correctedInitialSyllables[impliedIndex]);
+                prevWord.ReplaceInitial(correctedInitialSyllables[impliedIndex2]);
                 return true;
             }
             return false;
@@ -1388,35 +1390,35 @@ namespace GoTiengViet
         /// Same three tries as SwapInitialSyllable, for final consonants c&lt;-&gt;t and
         /// n&lt;-&gt;ng.
         /// </summary>
-        private bool SwapFinalSyllable(SyllableProcessor prevWord)
+        private bool SwapFinalSyllable(Syllable prevWord)
         {
             var dictionary = dictionaryLoader.Dictionary;
-            var impliedIndex = Array.IndexOf(confusedFinalSyllables, workingWord.ToStringFinalSyllable());
+            var impliedIndex = Array.IndexOf(confusedFinalSyllables, workingWord.GetFinal());
             if (impliedIndex >= 0 &&
-                dictionary.MissSpelledCompoundContains(string.Format("{0} {1}{2}",
-                                            prevWord, workingWord.ToStringWithoutFinalSyllable(),
+                dictionary.Contains(string.Format("{0} {1}{2}",
+                                            prevWord, workingWord.GetInitialAndMiddle(),
                                             correctedFinalSyllables[impliedIndex])))
             {
-                workingWord.ReplaceFinalSyllable(correctedFinalSyllables[impliedIndex]);
+                workingWord.ReplaceFinal(correctedFinalSyllables[impliedIndex]);
                 return true;
             }
 
-            var impliedIndex2 = Array.IndexOf(confusedFinalSyllables, prevWord.ToStringFinalSyllable());
+            var impliedIndex2 = Array.IndexOf(confusedFinalSyllables, prevWord.GetFinal());
             if (impliedIndex2 >= 0 &&
-                dictionary.MissSpelledCompoundContains(string.Format("{0}{1} {2}",
-                                prevWord.ToStringWithoutFinalSyllable(), correctedFinalSyllables[impliedIndex2], workingWord)))
+                dictionary.Contains(string.Format("{0}{1} {2}",
+                                prevWord.GetInitialAndMiddle(), correctedFinalSyllables[impliedIndex2], workingWord)))
             {
-                prevWord.ReplaceFinalSyllable(correctedFinalSyllables[impliedIndex2]);
+                prevWord.ReplaceFinal(correctedFinalSyllables[impliedIndex2]);
                 return true;
             }
 
             if (impliedIndex >= 0 && impliedIndex2 >= 0 &&
-                dictionary.MissSpelledCompoundContains(string.Format("{0}{1} {2}{3}",
-                                            prevWord.ToStringWithoutFinalSyllable(), correctedFinalSyllables[impliedIndex2],
-                                            workingWord.ToStringWithoutFinalSyllable(), correctedFinalSyllables[impliedIndex])))
+                dictionary.Contains(string.Format("{0}{1} {2}{3}",
+                                            prevWord.GetInitialAndMiddle(), correctedFinalSyllables[impliedIndex2],
+                                            workingWord.GetInitialAndMiddle(), correctedFinalSyllables[impliedIndex])))
             {
-                workingWord.ReplaceFinalSyllable(correctedFinalSyllables[impliedIndex]);
-                prevWord.ReplaceFinalSyllable(correctedFinalSyllables[impliedIndex2]);
+                workingWord.ReplaceFinal(correctedFinalSyllables[impliedIndex]);
+                prevWord.ReplaceFinal(correctedFinalSyllables[impliedIndex2]);
                 return true;
             }
             return false;
@@ -1426,7 +1428,7 @@ namespace GoTiengViet
         /// Same three tries for the Hoi&lt;-&gt;Nga tone on each word's first front vowel. b1 and
         /// b2 are only filled when their tone is in the list, and the last test needs both filled.
         /// </summary>
-        private bool SwapTone(SyllableProcessor prevWord)
+        private bool SwapTone(Syllable prevWord)
         {
             var dictionary = dictionaryLoader.Dictionary;
             var b1 = new StringBuilder();
@@ -1434,29 +1436,29 @@ namespace GoTiengViet
             var index2 = Array.IndexOf(restoreSourceTones, workingWord.Tone);
             if (index2 >= 0)
             {
-                b1.Append(workingWord.ToneBuffer.ToString());
-                b1[workingWord.PrimaryFrontVowelPosition] = VietnameseHelper.ApplyTone(workingWord.PrimaryFrontVowel, restoreTargetTones[index2]);
-                if (dictionary.MissSpelledCompoundContains(string.Format("{0} {1}", prevWord, b1)))
+                b1.Append(workingWord.LowerLetters.ToString());
+                b1[workingWord.TonePosition] = VietnameseChars.ApplyTone(workingWord.AccentedLetter, restoreTargetTones[index2]);
+                if (dictionary.Contains(string.Format("{0} {1}", prevWord, b1)))
                 {
-                    workingWord.ReplaceTone(restoreTargetTones[index2]);
+                    workingWord.ChangeTone(restoreTargetTones[index2]);
                     return true;
                 }
             }
             var index = Array.IndexOf(restoreSourceTones, prevWord.Tone);
             if (index >= 0)
             {
-                b2.Append(prevWord.ToneBuffer.ToString());
-                b2[prevWord.PrimaryFrontVowelPosition] = VietnameseHelper.ApplyTone(prevWord.PrimaryFrontVowel, restoreTargetTones[index]);
-                if (dictionary.MissSpelledCompoundContains(string.Format("{0} {1}", b2, workingWord)))
+                b2.Append(prevWord.LowerLetters.ToString());
+                b2[prevWord.TonePosition] = VietnameseChars.ApplyTone(prevWord.AccentedLetter, restoreTargetTones[index]);
+                if (dictionary.Contains(string.Format("{0} {1}", b2, workingWord)))
                 {
-                    prevWord.ReplaceTone(restoreTargetTones[index]);
+                    prevWord.ChangeTone(restoreTargetTones[index]);
                     return true;
                 }
             }
-            if (index2 >= 0 && index >= 0 && dictionary.MissSpelledCompoundContains(string.Format("{0} {1}", b2, b1)))
+            if (index2 >= 0 && index >= 0 && dictionary.Contains(string.Format("{0} {1}", b2, b1)))
             {
-                workingWord.ReplaceTone(restoreTargetTones[index2]);
-                prevWord.ReplaceTone(restoreTargetTones[index]);
+                workingWord.ChangeTone(restoreTargetTones[index2]);
+                prevWord.ChangeTone(restoreTargetTones[index]);
                 return true;
             }
             return false;
@@ -1466,41 +1468,41 @@ namespace GoTiengViet
         /// Swaps a confused initial only if the fixed word is in SpellingDictionary. Example:
         /// "sinh" with s at index 0 is tried as "xinh".
         /// </summary>
-        private bool SubstituteInitialSyllable(SyllableProcessor currentWord)
+        private bool SubstituteInitialSyllable(Syllable currentWord)
         {
-            if (currentWord.InitialSyllableLength <= 0) return false;
+            if (currentWord.InitialLength <= 0) return false;
 
-            var impliedIndex = Array.IndexOf(confusedInitialSyllables, currentWord.ToStringInitialSyllable());
+            var impliedIndex = Array.IndexOf(confusedInitialSyllables, currentWord.GetInitial());
 
-            if (impliedIndex < 0 || !SpellingDictionary.Check(correctedInitialSyllables[impliedIndex] + currentWord.ToStringWithoutInitialSyllable()))
+            if (impliedIndex < 0 || !WordList.Contains(correctedInitialSyllables[impliedIndex] + currentWord.GetRhyme()))
                 return false;
-            currentWord.ReplaceInitialSyllable(correctedInitialSyllables[impliedIndex]);
+            currentWord.ReplaceInitial(correctedInitialSyllables[impliedIndex]);
             return true;
 
         }
 
-        private bool SubstituteFinalSyllable(SyllableProcessor currentWord)
+        private bool SubstituteFinalSyllable(Syllable currentWord)
         {
-            if (currentWord.FinalSyllableLength <= 0) return false;
+            if (currentWord.FinalLength <= 0) return false;
 
-            var impliedIndex = Array.IndexOf(confusedFinalSyllables, currentWord.ToStringFinalSyllable());
+            var impliedIndex = Array.IndexOf(confusedFinalSyllables, currentWord.GetFinal());
 
-            if (impliedIndex < 0 || !SpellingDictionary.Check(currentWord.ToStringWithoutFinalSyllable() + correctedFinalSyllables[impliedIndex]))
+            if (impliedIndex < 0 || !WordList.Contains(currentWord.GetInitialAndMiddle() + correctedFinalSyllables[impliedIndex]))
                 return false;
-            currentWord.ReplaceFinalSyllable(correctedFinalSyllables[impliedIndex]);
+            currentWord.ReplaceFinal(correctedFinalSyllables[impliedIndex]);
             return true;
 
         }
 
-        private bool SubstituteTonePosition(SyllableProcessor currentWord)
+        private bool SubstituteTonePosition(Syllable currentWord)
         {
             var impliedIndex = Array.IndexOf(restoreSourceTones, currentWord.Tone);
             if (impliedIndex < 0) return false;
             var b = new StringBuilder();
-            b.Append(currentWord.ToneBuffer.ToString());
-            b[currentWord.PrimaryFrontVowelPosition] = VietnameseHelper.ApplyTone(currentWord.PrimaryFrontVowel, restoreTargetTones[impliedIndex]);
-            if (!SpellingDictionary.Check(b.ToString())) return false;
-            currentWord.ReplaceTone(restoreTargetTones[impliedIndex]);
+            b.Append(currentWord.LowerLetters.ToString());
+            b[currentWord.TonePosition] = VietnameseChars.ApplyTone(currentWord.AccentedLetter, restoreTargetTones[impliedIndex]);
+            if (!WordList.Contains(b.ToString())) return false;
+            currentWord.ChangeTone(restoreTargetTones[impliedIndex]);
             return true;
 
         }
@@ -1511,9 +1513,9 @@ namespace GoTiengViet
         /// </summary>
         private void UpdateCurrentWord()
         {
-            if (!workingWord.CanRestoreKeys()) return;
-            workingWord.Initialize();
-            workingWord.RestoreKeys();
+            if (!workingWord.IsTransformed()) return;
+            workingWord.ResetModification();
+            workingWord.Restore();
             if (workingWord.ModifiedPosition >= 0)
                 CreateUndo(lastWorkingWord.ToString(), workingWord.ToString());
         }
@@ -1525,7 +1527,7 @@ namespace GoTiengViet
         /// </summary>
         public bool HandleMacro()
         {
-            if (workingWord != null && workingWord.Buffer.Length == 0)
+            if (workingWord != null && workingWord.Letters.Length == 0)
             {
                 workingWord = null;
                 GetLastMarkedPosition();
@@ -1554,7 +1556,7 @@ namespace GoTiengViet
             if (findString != null)
             {
                 var line = -1;
-                var byAfterFixNew = new MacroInfo(findString, UseDynamicMacros(by, ref line));
+                var byAfterFixNew = new ReplaceRule(findString, UseDynamicMacros(by, ref line));
                 undoMacroStack.Push(byAfterFixNew);
 
                 CreateUndo(byAfterFixNew.Replace, byAfterFixNew.By);
@@ -1562,7 +1564,7 @@ namespace GoTiengViet
                 ProcessString(byAfterFixNew.By);
                 // Example: By "ab\r\ncd" with the %| mark at 2 gives 6 - 2 - 1 = 3 characters
                 // after the mark, not counting '\r'.
-                if (line >= 0) macroContext.CaretColumn = byAfterFixNew.By.Length - line - StringUtils.Count(byAfterFixNew.By.Substring(line), '\r');
+                if (line >= 0) macroContext.Count = byAfterFixNew.By.Length - line - byAfterFixNew.By.Substring(line).CountOf('\r');
                 return true;
             }
             if (workingDigitsLength == 0)
@@ -1593,7 +1595,7 @@ namespace GoTiengViet
                             {
                                 if (expander == null) break;
                                 
-                                var clipboardText = expander.GetClipboardText();
+                                var clipboardText = expander.GetText();
                                 if (string.IsNullOrEmpty(clipboardText)) break;
 
                                 builder.Append(clipboardText);
@@ -1656,9 +1658,9 @@ namespace GoTiengViet
         private string GetLastString(int x)
         {
             if (lastWorkingWord != null)
-                return lastWorkingWord.Buffer.ToString(lastWorkingWord.Buffer.Length - x, x);
+                return lastWorkingWord.Letters.ToString(lastWorkingWord.Letters.Length - x, x);
             if (workingWord != null)
-                return workingWord.Buffer.ToString(workingWord.Buffer.Length - x, x);
+                return workingWord.Letters.ToString(workingWord.Letters.Length - x, x);
             return letters.ToString(letters.Length - x, x);
         }
         #endregion
