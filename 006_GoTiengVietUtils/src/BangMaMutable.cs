@@ -3,23 +3,24 @@ using System.Collections.Generic;
 using System.Linq;
 using MineLor;
 using GoTiengViet.Core;
+using A;
 
 namespace GoTiengViet.Utils
 {
     public sealed class BangMaMutable
     {
-        SettingTree _defaultSetting, _customSetting;
+        Node _defaultSetting, _customSetting;
 
         /// <summary>
         /// Gets or sets the default setting tree
         /// </summary>
-        public SettingTree DefaultSettingTree
+        public Node DefaultSettingTree
         {
             get { return _defaultSetting; }
             set { _defaultSetting = value; }
         }
 
-        public SettingTree CustomSettingTree
+        public Node CustomSettingTree
         {
             get { return _customSetting; }
             set { _customSetting = value; }
@@ -41,14 +42,14 @@ namespace GoTiengViet.Utils
             List<string> result = new List<string>();
             result.Add(BangMa.Unicode);
             if (this._defaultSetting != null)
-                result.AddRange(this._defaultSetting.GetNames());
+                result.AddRange(this._defaultSetting.NodeNames());
             return result.ToArray();
         }
 
         public string[] GetCustomCodeMapList()
         {
             if (this._customSetting != null)
-                return this._customSetting.GetNames();
+                return this._customSetting.NodeNames();
             return new string[0];
         }
 
@@ -59,18 +60,18 @@ namespace GoTiengViet.Utils
             return GetBangMaImpl(_defaultSetting, codeMap) ?? GetBangMaImpl(_customSetting, codeMap);
         }
 
-        private static Dictionary<char, string> GetBangMaImpl(SettingTree source, string codeMap)
+        private static Dictionary<char, string> GetBangMaImpl(Node source, string codeMap)
         {
             if (source != null)
             {
-                var tree = source.GetDirectory(codeMap);
+                var tree = source.GetNode(codeMap);
                 if (tree != null)
                     return GetBangMaImpl(tree.Settings);
             }
             return null;
         }
 
-        private static Dictionary<char, string> GetBangMaImpl(SettingSet source)
+        private static Dictionary<char, string> GetBangMaImpl(SettingCollection source)
         {
             Dictionary<char, string> result = new Dictionary<char, string>(source.Count);
             foreach (var line in source)
@@ -80,9 +81,9 @@ namespace GoTiengViet.Utils
 
         public bool IsUnicode(string codeMap)
         {
-            // For a name that no tree holds, GetBangMa returns null and HasCodeMap then receives
+            // For a name that no tree holds, GetBangMa returns null and UP.A then receives
             // null.
-            return codeMap == BangMa.Unicode || GetBangMa(codeMap).HasCodeMap();
+            return codeMap == BangMa.Unicode || UP.A(GetBangMa(codeMap));
         }
     }
 }

@@ -6,6 +6,7 @@ using MineLor;
 using System.IO;
 using System.ComponentModel;
 using GoTiengViet.Core;
+using A;
 
 namespace GoTiengViet.Utils
 {
@@ -44,7 +45,7 @@ namespace GoTiengViet.Utils
                 }
             }
         }
-        [Config]
+        [SettingMember]
         public string SoureCodeMap
         {
             get { return nguonBangMa; }
@@ -58,7 +59,7 @@ namespace GoTiengViet.Utils
             }
         }
 
-        [Config]
+        [SettingMember]
         public string DestinationCodeMap
         {
             get { return kieuBangMa; }
@@ -72,7 +73,7 @@ namespace GoTiengViet.Utils
             }
         }
 
-        [Config]
+        [SettingMember]
         public bool AutoDectectSoureCodeMap
         {
             get { return tuDongNhanBangMa; }
@@ -86,7 +87,7 @@ namespace GoTiengViet.Utils
             }
         }
 
-        [Config]
+        [SettingMember]
         public double PreciseRatio
         {
             get { return mucDoChinhXac; }
@@ -99,7 +100,7 @@ namespace GoTiengViet.Utils
                 }
             }
         }
-        [Config]
+        [SettingMember]
         public bool ToLower
         {
             get { return tl; }
@@ -119,7 +120,7 @@ namespace GoTiengViet.Utils
             }
         }
 
-        [Config]
+        [SettingMember]
         public bool ToUpper
         {
             get { return th; }
@@ -136,7 +137,7 @@ namespace GoTiengViet.Utils
             }
         }
 
-        [Config]
+        [SettingMember]
         public bool RemoveSigns
         {
             get { return xoaDau; }
@@ -198,7 +199,7 @@ namespace GoTiengViet.Utils
             else if (ToUpper)
                 text = text.ToUpper();
             if (RemoveSigns)
-                text = text.BoDau();
+                text = VietnameseChars.StripMarks(text);
             if (DestinationCodeMap != BangMa.Unicode)
                 text = Convert(text, CodeMapStorage.GetBangMa(DestinationCodeMap));
 
@@ -392,7 +393,7 @@ namespace GoTiengViet.Utils
                     while (endPos < text.Length && Char.IsLetter(text[endPos])) endPos++;
                     wordCount++;
                     string t = text.Substring(curPos, endPos - curPos).ToLower();
-                    if (VietnameseWord.Validate(t))
+                    if (WordList.Contains(t))
                         foundCount++;
                     curPos = endPos;
                 }

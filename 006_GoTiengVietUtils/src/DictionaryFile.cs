@@ -1,19 +1,20 @@
 using System;
 using MineLor;
 using GoTiengViet.Core;
+using A;
 
 namespace GoTiengViet.Utils
 {
     public static class DictionaryFile
     {
-        public static BoVan Read()
+        public static SyllableRules Read()
         {
             SettingTreeReader treeReader = new SettingTreeReader(SettingTreeReader.SettingFile.CacPhuongAnGhepVan);
-            SettingTree file = treeReader.GetDirectory(CP.GhepVan);
+            Node file = treeReader.GetDirectory(CP.GhepVan);
             return Read(file);
         }
 
-        public static BoVan Read(SettingTree file)
+        public static SyllableRules Read(Node file)
         {
             // The string tables are read first because their row counts size the index tables
             // PAD_NA and NA_PAC.
@@ -22,28 +23,28 @@ namespace GoTiengViet.Utils
             string[][] CacPAC = GetData(file, "CacPAC");
             int[][] PAD_NA = GetData(file, "PAD_NA", CacPAD.Length);
             int[][] NA_PAC = GetData(file, "NA_PAC", CacNA.Length);
-            return new BoVan(CacPAD, CacNA, CacPAC, PAD_NA, NA_PAC);
+            return new SyllableRules(CacPAD, CacNA, CacPAC, PAD_NA, NA_PAC);
         }
 
-        private static string[][] GetData(SettingTree file, string section)
+        private static string[][] GetData(Node file, string section)
         {
             // The stored ".Count" is the number of rows; entries are numbered from 0 to Count - 1.
-            int count = int.Parse(file.GetValue(section + ".Count")) - 1;
+            int count = int.Parse(file.GetValue<string>(section + ".Count")) - 1;
             var result = new string[count + 1][];
             for (int i = 0; i <= count; i++)
             {
-                result[i] = file.GetValue(section + "." + i).Split(new char[] { ' ' });
+                result[i] = file.GetValue<string>(section + "." + i).Split(new char[] { ' ' });
             }
             return result;
         }
 
-        private static int[][] GetData(SettingTree file, string section, int count)
+        private static int[][] GetData(Node file, string section, int count)
         {
             int count2 = count - 1;
             var result = new int[count2 + 1][];
             for (int i = 0; i <= count2; i++)
             {
-                string s = file.GetValue(section + "." + i);
+                string s = file.GetValue<string>(section + "." + i);
                 // An empty value means a row with no indexes; splitting it would give one empty
                 // string, which int.Parse rejects.
                 if (s.Length == 0)

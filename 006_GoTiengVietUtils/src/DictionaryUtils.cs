@@ -2,20 +2,22 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using GoTiengViet.Core;
+using MineLor;
+using A;
 using System.IO;
 
 namespace GoTiengViet.Utils
 {
     public sealed class DictionaryUtils : DictionaryLoader
     {
-        private Dictionary _tudien;
+        private WordDictionary _tudien;
         readonly List<object> _clients = new List<object>();
 
         public DictionaryUtils()
         {
-            Dictionary = new Dictionary();
+            Dictionary = new WordDictionary();
         }
-        public Dictionary Dictionary
+        public WordDictionary Dictionary
         {
             get { return _tudien; }
             private set { _tudien = value; }
@@ -31,7 +33,7 @@ namespace GoTiengViet.Utils
             if (File.Exists(sourceFile))
             {
                 // A dictionary with CacPAD set counts as loaded, so it is read only once.
-                if (Dictionary.CacPAD == null)
+                if (Dictionary.Words == null)
                 {
                     string[] lines;
                     using (StreamReader sr = new StreamReader(sourceFile))
@@ -66,7 +68,7 @@ namespace GoTiengViet.Utils
             {
                 _clients.Remove(client);
                 if (_clients.Count == 0)
-                    Dictionary.Unload();
+                    Dictionary.Clear();
             }
             else
                 throw new ArgumentException("user is not registered");
@@ -74,7 +76,7 @@ namespace GoTiengViet.Utils
 
         private string GetFileName()
         {
-            return Path.Combine(InputMethodLoader.GetSolutionDirectory(), "Resources\\TuDienTuGhep.txt");
+            return Path.Combine(AppPath.GetDirectory(), "Resources\\TuDienTuGhep.txt");
         }
     }
 }

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 using MineLor;
 using GoTiengViet.Core;
+using A;
 
 namespace GoTiengViet.Utils
 {
@@ -22,12 +23,12 @@ namespace GoTiengViet.Utils
         /// Phân cây kiểu gõ mặc định, tức là những kiểu gõ
         /// kèm theo GoTiengViet
         /// </summary>
-        public SettingTree DefaultSettingTree { get; set; }
+        public Node DefaultSettingTree { get; set; }
 
         /// <summary>
         /// Phân cây kiểu gõ do người sử dụng tự định nghĩa
         /// </summary>
-        public SettingTree CustomSettingTree { get; set; }
+        public Node CustomSettingTree { get; set; }
 
         public string[] GetInputMethodList()
         {
@@ -41,18 +42,18 @@ namespace GoTiengViet.Utils
         public string[] GetDefaultInputMethodList()
         {
             if (this.DefaultSettingTree != null)
-                return this.DefaultSettingTree.GetNames();
+                return this.DefaultSettingTree.NodeNames();
             return new string[0];
         }
 
         public string[] GetCustomInputMethodList()
         {
             if (this.CustomSettingTree != null)
-                return this.CustomSettingTree.GetNames();
+                return this.CustomSettingTree.NodeNames();
             return new string[0];
         }
 
-        public Dictionary<char, KeyFunction> GetKeyFunction(string inputMethodName)
+        public Dictionary<char, KeyFunctionValue> GetKeyFunction(string inputMethodName)
         {
             // Default input methods take precedence; the custom tree is only consulted when the
             // name is not a default one.
@@ -66,11 +67,11 @@ namespace GoTiengViet.Utils
         /// cũng như người sử dụng tự định nghĩa</param>
         /// <param name="inputMethodName">Tên kiểu gõ</param>
         /// <returns>Bộ kiểu gõ đã biết</returns>
-        private static Dictionary<char, KeyFunction> GetKeyFunctionImpl(SettingTree source, string inputMethodName)
+        private static Dictionary<char, KeyFunctionValue> GetKeyFunctionImpl(Node source, string inputMethodName)
         {
             if (source != null)
             {
-                var tree = source.GetDirectory(inputMethodName);
+                var tree = source.GetNode(inputMethodName);
                 if (tree != null)
                     return GetKeyFunctionImpl(tree.Settings);
             }
@@ -82,11 +83,11 @@ namespace GoTiengViet.Utils
         /// </summary>
         /// <param name="source">Bộ kiểu gõ dạng phần cây</param>
         /// <returns>Bộ kiểu gõ dạng ánh xạ</returns>
-        private static Dictionary<char, KeyFunction> GetKeyFunctionImpl(SettingSet source)
+        private static Dictionary<char, KeyFunctionValue> GetKeyFunctionImpl(SettingCollection source)
         {
             // Turns each setting line into a key mapping whose key is the first character of the
             // line name.
-            Dictionary<char, KeyFunction> result = new Dictionary<char, KeyFunction>(source.Count);
+            Dictionary<char, KeyFunctionValue> result = new Dictionary<char, KeyFunctionValue>(source.Count);
 
             foreach (var line in source)
             {
@@ -95,15 +96,15 @@ namespace GoTiengViet.Utils
                 try
                 {
                     // A value naming a BasicKeyFunction becomes that basic function; any other
-                    // string is kept as a literal KeyFunction.
+                    // string is kept as a literal KeyFunctionValue.
                     kyTu2 = Enum.Parse(typeof(BasicKeyFunction), kyTu, false);
                 }
                 catch (ArgumentException) { }
 
                 if (kyTu2 == null)
-                    result.Add(line.Name[0], new KeyFunction(kyTu));
+                    result.Add(line.Name[0], new KeyFunctionValue(kyTu));
                 else
-                    result.Add(line.Name[0], new KeyFunction((BasicKeyFunction)kyTu2));
+                    result.Add(line.Name[0], new KeyFunctionValue((BasicKeyFunction)kyTu2));
             }
             return result;
         }
@@ -112,16 +113,16 @@ namespace GoTiengViet.Utils
         /// Replaces all custom input methods; existing custom entries are cleared before the new
         /// ones are added.
         /// </summary>
-        public void SetInputMethodList(Dictionary<string, Dictionary<char, KeyFunction>> inputMethods)
+        public void SetInputMethodList(Dictionary<string, Dictionary<char, KeyFunctionValue>> inputMethods)
         {
             if (this.CustomSettingTree == null)
-                this.CustomSettingTree = new SettingTree();
+                this.CustomSettingTree = new Node();
             this.CustomSettingTree.Nodes.Clear();
             foreach (var inputMethod in inputMethods)
             {
-                SettingTree node = this.CustomSettingTree.Nodes.AddDirectory(inputMethod.Key);
+                Node node = this.CustomSettingTree.Nodes.AddNew(inputMethod.Key);
                 foreach (var kvp in inputMethod.Value)
-                    node.Add(kvp.Key.ToString(), kvp.Value.GetValue().ToString());
+                    node.SetValue(kvp.Key.ToString(), kvp.Value.GetValue().ToString());
             }
         }
     }

@@ -2,6 +2,7 @@ using System.Collections.Generic;
 using System.Text;
 using MineLor;
 using GoTiengViet.Core;
+using A;
 
 namespace GoTiengViet.Utils
 {
@@ -26,7 +27,7 @@ namespace GoTiengViet.Utils
         /// <summary>
         /// Writes one "key&lt;TAB&gt;function" line per entry, with no newline after the last one.
         /// </summary>
-        public static string ToString(Dictionary<char, KeyFunction> inputMethod)
+        public static string ToString(Dictionary<char, KeyFunctionValue> inputMethod)
         {
             var result = new StringBuilder();
             int count = inputMethod.Count;
@@ -41,7 +42,7 @@ namespace GoTiengViet.Utils
             return result.ToString();
         }
 
-        public static void InputMethodsStringToFile(string inputMethods, SettingTree settingFile)
+        public static void InputMethodsStringToFile(string inputMethods, Node settingFile)
         {
             treeReader.Write(settingFile, inputMethods, false);
         }

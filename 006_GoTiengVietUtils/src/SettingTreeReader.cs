@@ -1,0 +1,50 @@
+using System;
+using System.IO;
+using MineLor;
+
+namespace GoTiengViet.Utils
+{
+    /// <summary>
+    /// Reads the settings that ship in the Data folder of the program, one INI file per
+    /// SettingFile, and the user's own files; names and values are case-sensitive.
+    /// </summary>
+    public sealed class SettingTreeReader
+    {
+        public enum SettingFile
+        {
+            BangMa,
+            CacPhuongAnGhepVan,
+            InputMethods
+        }
+
+        readonly IniFile ini = new IniFile(IniFile.LoadOptions.SkipComments | IniFile.LoadOptions.SkipBlankLines |
+            IniFile.LoadOptions.SkipBareLines | IniFile.LoadOptions.SectionDot | IniFile.LoadOptions.CaseSensitive);
+        readonly string path;
+        Node tree;
+
+        public SettingTreeReader(SettingFile file)
+        {
+            path = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", file + ".ini");
+        }
+
+        public Node GetDirectory(string name)
+        {
+            if (tree == null)
+                tree = ini.Load(path);
+            return tree == null ? null : tree.GetNode(name);
+        }
+
+        /// <summary>
+        /// A null path or a missing file gives null.
+        /// </summary>
+        public Node GetSettingTree(string path)
+        {
+            return ini.Load(path);
+        }
+
+        public void Write(Node tree, string path, bool standAlone)
+        {
+            ini.Save(tree, path, standAlone);
+        }
+    }
+}
