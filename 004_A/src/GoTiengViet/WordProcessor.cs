@@ -91,11 +91,11 @@ namespace GoTiengViet
 
         public WordProcessor(DictionaryLoader loader, SyllableRules composer, ITextProvider macroExpander)
         {
-            // An empty array, not null, so GetMacro can loop over Macros before any are set.
-            Macros = new ReplaceRule[0];
-
             replaceMacroDictionary = new Dictionary<string, string>();
             dynamicMacroDictionary = new Dictionary<string, string>();
+
+            // An empty array, not null, so GetMacro can loop over Macros before any are set.
+            Macros = new ReplaceRule[0];
 
             IgnoreMacroCase = true;
             IsMacroEnabled = true;
@@ -369,7 +369,20 @@ namespace GoTiengViet
         public ReplaceRule[] Macros
         {
             get { return macros; }
-            set { macros = value; }
+            set
+            {
+                macros = value;
+                // Every shortcut can be named by a % code; one whose text holds % codes is also an
+                // advanced shortcut, expanded by HandleMacro.
+                replaceMacroDictionary.Clear();
+                dynamicMacroDictionary.Clear();
+                foreach (var macro in value)
+                {
+                    replaceMacroDictionary[macro.Replace] = macro.By;
+                    if (macro.By.IndexOf('%') >= 0)
+                        dynamicMacroDictionary[macro.Replace] = macro.By;
+                }
+            }
         }
         #endregion
 
@@ -938,10 +951,10 @@ namespace GoTiengViet
                 }
                 var isContinuousWord=false;
                 var isContinuousWordStart = false;
-                // In continuous typing, a word with a tone mark ends there. If it is longer than
-                // one character, the last key is taken off and typed again as the start of the
-                // next word.
-                if (AllowContinuousWords && workingWord.ToneMarkCount > 0)
+                // In continuous typing, a word with a tone mark ends where a key no longer fits it.
+                // If it is longer than one character, that key is taken off and typed again as the
+                // start of the next word.
+                if (AllowContinuousWords && workingWord.ToneMarkCount > 0 && workingWord.IsInvalid)
                 {
                     isContinuousWord = true;
                     if (workingWord.Letters.Length>1)
@@ -1100,7 +1113,9 @@ namespace GoTiengViet
                 workingWord = null;
                 GetLastMarkedPosition();
             }
-            if (IsMacroEnabled)
+            if (IsAdvancedMacroEnabled && HandleMacro())
+                isExpanded = true;
+            else if (IsMacroEnabled)
             {
                 // The word is flushed so GetMacro can match against letters. If no shortcut
                 // matches it is taken back, so the correction steps below still see it as
