@@ -99,6 +99,9 @@ namespace Tests.Utils
 
 			typist.Processor.IsAdvancedMacroEnabled = true;
 			Assert.EndsWith(DateTime.Now.ToString("d/MM/yyyy") + " ", typist.Type("ngay "));
+
+			typist.Processor.Macros = new[] { new ReplaceRule("vn", "Việt Nam"), new ReplaceRule("qg", "%vn %x 100%%") };
+			Assert.EndsWith("Việt Nam x 100% ", typist.Type("qg "));
 		}
 	}
 }

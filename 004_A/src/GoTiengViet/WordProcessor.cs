@@ -1626,15 +1626,18 @@ namespace GoTiengViet
                             builder.Append(DateTime.Now.ToString("d/MM/yyyy"));
                             break;
                         default:
-                            for (var j = i + 1; j <= s.Length; j++)
+                            var found = false;
+                            for (var j = i + 1; j <= s.Length && !found; j++)
                             {
                                 var key = s.Substring(i, j - i);
                                 string value;
                                 if (!replaceMacroDictionary.TryGetValue(key, out value)) continue;
                                 builder.Append(value);
                                 i += key.Length - 1;
-                                break;
+                                found = true;
                             }
+                            if (!found)
+                                builder.Append(s[i]);
                             break;
                     }
                 }
