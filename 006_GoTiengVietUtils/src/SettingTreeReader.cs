@@ -1,4 +1,3 @@
-using System;
 using System.IO;
 using MineLor;
 
@@ -24,7 +23,7 @@ namespace GoTiengViet.Utils
 
         public SettingTreeReader(SettingFile file)
         {
-            path = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", file + ".ini");
+            path = Path.Combine(AppPath.GetDirectory(), "Data", file + ".ini");
         }
 
         public Node GetDirectory(string name)
