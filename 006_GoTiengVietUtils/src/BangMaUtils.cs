@@ -23,6 +23,11 @@ namespace GoTiengViet.Utils
         double mucDoChinhXac;
         bool xoaDau;
 
+        /// <summary>
+        /// The Windows ANSI code page that legacy tables' 8-bit text is read and written in.
+        /// </summary>
+        static readonly Encoding Ansi = Encoding.GetEncoding(1252);
+
         public event PropertyChangedEventHandler PropertyChanged;
         public BangMaUtils()
         {
@@ -162,15 +167,24 @@ namespace GoTiengViet.Utils
             if (!File.Exists(sourceFile))
                 throw new FileNotFoundException(String.Format("Tập tin {0} không tồn tại", sourceFile));
 
-            string data = File.ReadAllText(sourceFile);
+            // Text that is not UTF-8 is 8-bit text of a legacy table, one byte a character.
+            string data;
+            try
+            {
+                data = File.ReadAllText(sourceFile, new UTF8Encoding(false, true));
+            }
+            catch (DecoderFallbackException)
+            {
+                data = File.ReadAllText(sourceFile, Ansi);
+            }
             // Detection overwrites SoureCodeMap, so the detected table stays in effect for later
             // conversions.
             if (AutoDectectSoureCodeMap) SoureCodeMap = DetectCodeMap(data);
             data = Convert(data);
-            // Only the string overload is null-checked here; when the text converts, the output is
-            // always written as UTF-8.
+            // Only the string overload is null-checked here; Unicode tables are written as UTF-8,
+            // the legacy ones in their 8-bit code page.
             if (data != null)
-                File.WriteAllText(destFile, data, Encoding.UTF8);
+                File.WriteAllText(destFile, data, CodeMapStorage.IsUnicode(DestinationCodeMap) ? Encoding.UTF8 : Ansi);
         }
 
         public string Convert(string text)
@@ -233,14 +247,13 @@ namespace GoTiengViet.Utils
             int endHTML = int.Parse(infos["EndHTML"]);
             int startFragment = int.Parse(infos["StartFragment"]);
             int endFragment = int.Parse(infos["EndFragment"]);
-            // Offsets are treated as character indexes into the string; with this HTML format they
-            // count bytes, so this holds only for single-byte text.
+            // Offsets count bytes of the HTML; with one character a byte they index the string.
             string startText = clipboardData.Substring(startHTML, startFragment - startHTML);
             string mainText = clipboardData.Substring(startFragment, endFragment - startFragment);
             byte[] bytes = Encoding.UTF8.GetBytes(mainText);
-            // Re-encodes the fragment through the system ANSI code page before conversion;
-            // characters outside that code page are lost.
-            bytes = Encoding.Convert(Encoding.UTF8, Encoding.Default, bytes);
+            // The clipboard string holds one ANSI character per byte of the UTF-8 HTML; the fragment
+            // is decoded to text before conversion.
+            bytes = Encoding.Convert(Encoding.UTF8, Ansi, bytes);
             mainText = Encoding.UTF8.GetString(bytes, 0, bytes.Length);
             mainText = Convert(mainText);
             if (CodeMapStorage.IsUnicode(DestinationCodeMap))
@@ -250,10 +263,10 @@ namespace GoTiengViet.Utils
             }
             else
             {
-                bytes = Encoding.Default.GetBytes(mainText);
-                bytes = Encoding.Convert(Encoding.Default, Encoding.UTF8, bytes);
+                bytes = Ansi.GetBytes(mainText);
+                bytes = Encoding.Convert(Ansi, Encoding.UTF8, bytes);
             }
-            mainText = Encoding.Default.GetString(bytes);
+            mainText = Ansi.GetString(bytes);
             string endText = clipboardData.Substring(endFragment, endHTML - endFragment);
             // After the fragment is converted, its length can change, so the fragment end and HTML
             // end are recomputed.
@@ -261,16 +274,17 @@ namespace GoTiengViet.Utils
             endFragment = startFragment + mainText.Length;
             endHTML = endFragment + endText.Length;
 
+            // The header keeps Windows line ends on every platform, so StartHTML stays where it was.
             StringBuilder sb = new StringBuilder();
             
-            sb.AppendLine("Version:" + infos["Version"]);                        
-            sb.AppendLine("StartHTML:" + infos["StartHTML"]);
+            sb.Append("Version:" + infos["Version"] + "\r\n");                        
+            sb.Append("StartHTML:" + infos["StartHTML"] + "\r\n");
             // Offsets are zero-padded to eight digits; for example 345 becomes 00000345, as the
             // header format expects.
-            sb.AppendLine("EndHTML:" + endHTML.ToString().PadLeft(8, '0'));
-            sb.AppendLine("StartFragment:" + infos["StartFragment"]);
-            sb.AppendLine("EndFragment:" + endFragment.ToString().PadLeft(8, '0'));
-            sb.AppendLine("SourceURL:" + infos["SourceURL"]);            
+            sb.Append("EndHTML:" + endHTML.ToString().PadLeft(8, '0') + "\r\n");
+            sb.Append("StartFragment:" + infos["StartFragment"] + "\r\n");
+            sb.Append("EndFragment:" + endFragment.ToString().PadLeft(8, '0') + "\r\n");
+            sb.Append("SourceURL:" + infos["SourceURL"] + "\r\n");            
             sb.Append(startText);
             sb.Append(mainText);
             sb.Append(endText);

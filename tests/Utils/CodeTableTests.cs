@@ -1,0 +1,139 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Text;
+using A;
+using GoTiengViet.Utils;
+using Xunit;
+
+namespace Tests.Utils
+{
+	public class CodeTableTests
+	{
+		const string Tcvn3 = "TCVN3 (ABC)";
+		static readonly Encoding Ansi = Encoding.GetEncoding(1252);
+
+		static BangMaUtils Converter(string source, string destination)
+		{
+			return new BangMaUtils { CodeMapStorage = BangMa.GetBangMaStorage(null), SoureCodeMap = source, DestinationCodeMap = destination };
+		}
+
+		[Fact]
+		public void ConvertsBetweenTables()
+		{
+			string tcvn3 = Converter(BangMa.Unicode, Tcvn3).Convert("Tiếng Việt");
+			Assert.Equal("Ti\u00d5ng Vi\u00d6t", tcvn3);
+			Assert.Equal("Tiếng Việt", Converter(Tcvn3, BangMa.Unicode).Convert(tcvn3));
+			Assert.Equal("Tie^'ng Vie^.t", Converter(BangMa.Unicode, "VIQR").Convert("Tiếng Việt"));
+			Assert.Equal("Tiếng Việt", Converter("VIQR", BangMa.Unicode).Convert("Tie^'ng Vie^.t"));
+			Assert.Equal("Tiếng Việt".Normalize(NormalizationForm.FormD), Converter("VNI Windows", "Unicode tổ hợp").Convert(Converter(BangMa.Unicode, "VNI Windows").Convert("Tiếng Việt")).Normalize(NormalizationForm.FormD));
+
+			BangMaUtils options = Converter(BangMa.Unicode, BangMa.Unicode);
+			options.RemoveSigns = true;
+			Assert.Equal("Tieng Viet", options.Convert("Tiếng Việt"));
+			options.ToUpper = true;
+			Assert.Equal("TIENG VIET", options.Convert("Tiếng Việt"));
+			options.ToLower = true;
+			Assert.False(options.ToUpper);
+			Assert.Equal("tieng viet", options.Convert("Tiếng Việt"));
+		}
+
+		[Fact]
+		public void DetectsTheSourceTable()
+		{
+			BangMaUtils converter = Converter(BangMa.Unicode, BangMa.Unicode);
+			Assert.Equal(BangMa.Unicode, converter.DetectCodeMap("Tiếng Việt rất đẹp"));
+			Assert.Equal("VIQR", converter.DetectCodeMap("Tie^'ng Vie^.t ra^'t dde^.p"));
+			Assert.Equal(Tcvn3, converter.DetectCodeMap(Converter(BangMa.Unicode, Tcvn3).Convert("Tiếng Việt rất đẹp")));
+			converter.PreciseRatio = 1.1;
+			Assert.Equal("VIQR", converter.DetectCodeMap("Tie^'ng Vie^.t ra^'t dde^.p windows"));
+		}
+
+		[Fact]
+		public void ConvertsFilesInTheirCodePage()
+		{
+			string source = Path.GetTempFileName(), destination = Path.GetTempFileName();
+			try
+			{
+				File.WriteAllText(source, "Tiếng Việt rất đẹp", Encoding.UTF8);
+				BangMaUtils toTcvn3 = Converter(BangMa.Unicode, Tcvn3);
+				toTcvn3.ConvertFile(source, destination);
+				byte[] bytes = File.ReadAllBytes(destination);
+				Assert.Equal(Ansi.GetBytes(toTcvn3.Convert("Tiếng Việt rất đẹp")), bytes);
+				Assert.Contains((byte)0xD5, bytes);
+
+				BangMaUtils back = Converter(BangMa.Unicode, BangMa.Unicode);
+				back.AutoDectectSoureCodeMap = true;
+				back.ConvertFile(destination, source);
+				Assert.Equal(Tcvn3, back.SoureCodeMap);
+				Assert.Equal("Tiếng Việt rất đẹp", File.ReadAllText(source));
+
+				FileNotFoundException error = Assert.Throws<FileNotFoundException>(() => back.ConvertFile(source + ".none", destination));
+				Assert.StartsWith("Tập tin ", error.Message);
+			}
+			finally
+			{
+				File.Delete(source);
+				File.Delete(destination);
+			}
+		}
+
+		[Fact]
+		public void ConvertsClipboardHtmlAndItsOffsets()
+		{
+			string html = "<html><body><!--StartFragment-->Tiếng Việt<!--EndFragment--></body></html>";
+			string clipboard = ClipboardHtml(html);
+			string converted = Converter(BangMa.Unicode, "VIQR").ConvertClipboardData(clipboard);
+
+			string[] header = converted.Split(new[] { "\r\n" }, StringSplitOptions.None);
+			int start = int.Parse(header[1].Substring(10)), end = int.Parse(header[2].Substring(8));
+			int fragmentStart = int.Parse(header[3].Substring(14)), fragmentEnd = int.Parse(header[4].Substring(12));
+			Assert.Equal(converted.Length, end);
+			Assert.StartsWith("<html>", converted.Substring(start));
+			Assert.Equal("Tie^'ng Vie^.t", converted.Substring(fragmentStart, fragmentEnd - fragmentStart));
+		}
+
+		/// <summary>
+		/// CF_HTML as the clipboard string holds it: the UTF-8 bytes, one ANSI character each.
+		/// </summary>
+		static string ClipboardHtml(string html)
+		{
+			string header = "Version:0.9\r\nStartHTML:00000000\r\nEndHTML:00000000\r\nStartFragment:00000000\r\nEndFragment:00000000\r\nSourceURL:x\r\n";
+			string body = Ansi.GetString(Encoding.UTF8.GetBytes(html));
+			int start = header.Length;
+			int fragmentStart = start + body.IndexOf("-->") + 3, fragmentEnd = start + body.IndexOf("<!--EndFragment");
+			return header.Replace("StartHTML:00000000", "StartHTML:" + start.ToString("D8")).Replace("EndHTML:00000000", "EndHTML:" + (start + body.Length).ToString("D8"))
+				.Replace("StartFragment:00000000", "StartFragment:" + fragmentStart.ToString("D8")).Replace("EndFragment:00000000", "EndFragment:" + fragmentEnd.ToString("D8")) + body;
+		}
+
+		[Fact]
+		public void TypingOutputInALegacyTable()
+		{
+			Dictionary<char, string> vni = BangMa.GetBangMaStorage(null).GetBangMa("VNI Windows");
+			Assert.False(UP.A(vni));
+			Assert.Equal("tieáng", UP.A(vni, "tiếng"));
+			Assert.Equal(6, UP.eo(vni, "tiếng"));
+			Assert.Equal(2, UP.A(vni, 'ế'));
+		}
+
+		[Fact]
+		public void CustomTablesFollowTheBuiltInOnes()
+		{
+			string path = Path.GetTempFileName();
+			try
+			{
+				File.WriteAllText(path, "[Mine]\ná=a1\n[VIQR]\ná=x\n");
+				BangMaMutable storage = BangMa.GetBangMaStorage(path);
+				Assert.Equal(new[] { "Mine", "VIQR" }, storage.GetCustomCodeMapList());
+				Assert.Contains("Mine", storage.GetCodeMapList());
+				Assert.Equal("a1", storage.GetBangMa("Mine")['á']);
+				Assert.Equal("a'", storage.GetBangMa("VIQR")['á']);
+				Assert.Equal("ba1n", new BangMaUtils { CodeMapStorage = storage, DestinationCodeMap = "Mine" }.Convert("bán"));
+			}
+			finally
+			{
+				File.Delete(path);
+			}
+		}
+	}
+}
