@@ -1,0 +1,57 @@
+using System;
+using A;
+using GoTiengViet.Utils;
+using Xunit;
+
+namespace Tests.Utils
+{
+	public class CompoundDictionaryTests
+	{
+		[Fact]
+		public void LoadsOnceForAllUsers()
+		{
+			DictionaryUtils loader = new DictionaryUtils();
+			object first = new object(), second = new object();
+			Assert.True(loader.LoadDictionary());
+			string[] words = loader.Dictionary.Words;
+			loader.AddUser(first);
+			loader.AddUser(second);
+			Assert.Throws<ArgumentException>(() => loader.AddUser(first));
+			Assert.True(loader.LoadDictionary());
+			Assert.Same(words, loader.Dictionary.Words);
+			Assert.True(loader.Dictionary.Contains("xinh đẹp"));
+
+			loader.RemoveUser(first);
+			Assert.NotNull(loader.Dictionary.Words);
+			loader.RemoveUser(second);
+			Assert.Null(loader.Dictionary.Words);
+			Assert.Throws<ArgumentException>(() => loader.RemoveUser(second));
+		}
+
+		[Fact]
+		public void FindsWordsByPrefix()
+		{
+			DictionaryUtils loader = new DictionaryUtils();
+			loader.LoadDictionary();
+			TP search = new TP();
+			search.A(loader.Dictionary);
+			search.Filters = new[] { "xinh" };
+			search.A();
+			Assert.Contains("xinh đẹp", Array.ConvertAll(search.Results, search.A));
+			search.Filters = new[] { "qqq" };
+			search.A();
+			Assert.Empty(search.Results);
+		}
+
+		[Fact]
+		public void CorrectsMisspelledCompoundWords()
+		{
+			Typist typist = new Typist("Telex");
+			Assert.Equal("sinh đẹp ", typist.Type("sinh ddepj "));
+			typist = new Typist("Telex");
+			typist.Processor.CorrectMisspelledCompoundWord = true;
+			Assert.Equal("xinh đẹp ", typist.Type("sinh ddepj "));
+			Assert.Equal("xinh đẹp suy nghĩ ", typist.Type("suy nghir "));
+		}
+	}
+}
