@@ -1,4 +1,7 @@
+using A;
 using GoTiengViet;
+using GoTiengViet.Core;
+using MineLor;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -13,13 +16,13 @@ namespace VietnameseInput
     public sealed partial class TypingController : INotifyPropertyChanged
     {
         bool _isEnabled;
-        WP _inputProcessor;
+        WordProcessor _inputProcessor;
         ISystemInputService _systemInputService;
         ISuggestionService _suggestionService;
-        I _switchHotKey;
-        I _deleteWordHotKey;
-        I _undoHotKey;
-        I _clearStateHotKey;
+        IHotKeyItem _switchHotKey;
+        IHotKeyItem _deleteWordHotKey;
+        IHotKeyItem _undoHotKey;
+        IHotKeyItem _clearStateHotKey;
         readonly List<HotKeyBinding> _hotKeys;
         public event PropertyChangedEventHandler PropertyChanged;
         bool _isMacroEnabledWhenDisabled;
@@ -40,7 +43,7 @@ namespace VietnameseInput
         #region Constructors
 
         public TypingController
-            (WP inputProcessor, ISystemInputService systemInputService, IHotKeyFactory hotKeyFactory, ISuggestionService suggestionService, IInputModeSetter inputModeSetter)
+            (WordProcessor inputProcessor, ISystemInputService systemInputService, IHotKeyFactory hotKeyFactory, ISuggestionService suggestionService, IInputModeSetter inputModeSetter)
         {
             _inputProcessor = inputProcessor;
             _systemInputService = systemInputService;
@@ -106,7 +109,7 @@ namespace VietnameseInput
 
         #region Properties
 
-        [CE]
+        [SettingMember]
         public Boolean IsEnabled
         {
             get { return this._isEnabled; }
@@ -129,7 +132,7 @@ namespace VietnameseInput
         /// <summary>
         /// Gõ tắt ngay cả khi tắt gõ tiếng Việt
         /// </summary>
-        [CE]
+        [SettingMember]
         [Description("Gõ tắt ngay cả khi tắt gõ tiếng Việt")]
         public Boolean IsMacroEnabledWhenDisabled
         {
@@ -145,13 +148,13 @@ namespace VietnameseInput
             }
         }
 
-        [GE]
-        public WP InputProcessor
+        [SettingProperty]
+        public WordProcessor InputProcessor
         {
             get { return _inputProcessor; }
         }
 
-        [GE]
+        [SettingProperty]
         public ISystemInputService SystemInputService
         {
             get { return _systemInputService; }
@@ -174,8 +177,8 @@ namespace VietnameseInput
         /// <summary>
         /// Switch Vietnamese type-ing on/off
         /// </summary>
-        [CE]
-        public I SwitchHotKey
+        [SettingMember]
+        public IHotKeyItem SwitchHotKey
         {
             get { return _switchHotKey; }
         }
@@ -183,8 +186,8 @@ namespace VietnameseInput
         /// <summary>
         /// Delete the last word entered
         /// </summary>
-        [CE]
-        public I DeleteWordHotKey
+        [SettingMember]
+        public IHotKeyItem DeleteWordHotKey
         {
             get { return _deleteWordHotKey; }
         }
@@ -192,8 +195,8 @@ namespace VietnameseInput
         /// <summary>
         /// Undo the most recent Vietnamese character transformation
         /// </summary>
-        [CE]
-        public I UndoHotKey
+        [SettingMember]
+        public IHotKeyItem UndoHotKey
         {
             get { return _undoHotKey; }
         }
@@ -201,13 +204,13 @@ namespace VietnameseInput
         /// <summary>
         /// Clear the typing state
         /// </summary>
-        [CE]
-        public I ClearStateHotKey
+        [SettingMember]
+        public IHotKeyItem ClearStateHotKey
         {
             get { return _clearStateHotKey; }
         }
 
-        [GE]
+        [SettingProperty]
         public ISuggestionService SuggestionService
         {
             get { return _suggestionService; }
@@ -236,7 +239,7 @@ namespace VietnameseInput
         /// </summary>
         void OnSuggestionAccepted(Object sender, SuggestionAcceptedEventArgs e)
         {
-            _inputProcessor.G(e.Filter, e.Result);
+            _inputProcessor.InsertKeyMap(e.Filter, e.Result);
             ApplyOutput();
             NotifyStateChanged();
         }
@@ -248,7 +251,7 @@ namespace VietnameseInput
         void NotifyStateChanged()
         {
             if (IsEnabled && SuggestionService != null && SuggestionService.IsSuggestionEnabled)
-                SuggestionService.UpdateFilters(_inputProcessor.A());
+                SuggestionService.UpdateFilters(_inputProcessor.GetCurrentWords());
         }
 
         void OnHotKeyPressed(object sender, HotKeyEventArgs e)
@@ -308,18 +311,18 @@ namespace VietnameseInput
                 }
                 else if (keyCode == _keyCodes.Space)
                 {
-                    e.Cancel = _inputProcessor.A(' ');
+                    e.Cancel = _inputProcessor.HandleChar(' ');
                 }
-                else if (ME.B(keyCode, new[] { _keyCodes.NumpadEnter, _keyCodes.Enter, _keyCodes.Tab }))
+                else if (new[] { _keyCodes.NumpadEnter, _keyCodes.Enter, _keyCodes.Tab }.Has(keyCode))
                 {
                     e.Cancel = this.ApplyStop();
                 }
                 else if (key.KeyChar != '\0')
                 {
                     if (IsEnabled)
-                        e.Cancel = _inputProcessor.A(key.KeyChar, key.IsNumpadKey);
+                        e.Cancel = _inputProcessor.HandleChar(key.KeyChar, key.IsNumpadKey);
                     else
-                        e.Cancel = _inputProcessor.B(key.KeyChar, key.IsNumpadKey);
+                        e.Cancel = _inputProcessor.TryReadChar(key.KeyChar, key.IsNumpadKey);
                 }
                 else
                 {
@@ -336,14 +339,14 @@ namespace VietnameseInput
             // '\0' is passed to the engine as the stop signal for Enter, NumpadEnter and Tab. If
             // the engine does not consume the key, the state is reset so the next word starts
             // fresh; if it does, the key is cancelled and its output stays pending.
-            var cancel = _inputProcessor.A('\0');
+            var cancel = _inputProcessor.HandleChar('\0');
             if (!cancel) ResetState();
             return cancel;
         }
 
         void ResetState()
         {
-            _inputProcessor.A();
+            _inputProcessor.Reset();
 
             if (SuggestionService != null)
             {
@@ -353,18 +356,18 @@ namespace VietnameseInput
 
         Boolean HandleBackspace()
         {
-            var cancel = _inputProcessor.B();
+            var cancel = _inputProcessor.UndoWorkingStringLastModify();
             // Runs only when the engine did not take the Backspace itself, so the host application
             // still deletes one character.
-            if (!cancel && _inputProcessor.A.A())
+            if (!cancel && _inputProcessor.MacroContext.HasContent())
             {
                 if (CodeMap == null)
                 {
                     // Without a code map, each character is removed on screen by the Backspace
                     // itself, and state is only trimmed when exactly one character is held.
-                    if (_inputProcessor.A.A != null && _inputProcessor.A.A.Length == 1)
+                    if (_inputProcessor.MacroContext.FirstValue != null && _inputProcessor.MacroContext.FirstValue.Length == 1)
                     {
-                        _inputProcessor.A.A();
+                        _inputProcessor.MacroContext.Reset();
                     }
                 }
                 else
@@ -372,30 +375,30 @@ namespace VietnameseInput
                     // With a code map a single typed character may take several output characters,
                     // so the count is taken from the mapped form; the Backspace key itself removes
                     // one, so only the remaining deleteCount - 1 are sent.
-                    int deleteCount = UP.A(CodeMap, (IEnumerable<Char>)_inputProcessor.A.A);
+                    int deleteCount = UP.eo(CodeMap, (IEnumerable<Char>)_inputProcessor.MacroContext.FirstValue);
                     if (deleteCount > 1)
                         _systemInputService.SendText(deleteCount - 1, null, 0);
-                    _inputProcessor.A.A();
+                    _inputProcessor.MacroContext.Reset();
                 }
             }
             return cancel;
         }
-        void ConvertResult(RP result, out Int32 deleteCount, out String insertText)
+        void ConvertResult(SmartString result, out Int32 deleteCount, out String insertText)
         {
             // Without a code map the delete count is the raw length of result.A; with one, both
             // the count and the inserted text are recomputed in mapped form, so a null part keeps
             // its unmapped default of 0 or null.
-            deleteCount = result.A == null ? 0 : result.A.Length;
-            insertText = result.B;
+            deleteCount = result.FirstValue == null ? 0 : result.FirstValue.Length;
+            insertText = result.SecondValue;
             if (CodeMap != null)
             {
-                if (result.A != null)
+                if (result.FirstValue != null)
                 {
-                    deleteCount = UP.A(CodeMap, (IEnumerable<Char>)result.A);
+                    deleteCount = UP.eo(CodeMap, (IEnumerable<Char>)result.FirstValue);
                 }
-                if (result.B != null)
+                if (result.SecondValue != null)
                 {
-                    insertText = UP.A(CodeMap, (IEnumerable<Char>)result.B);
+                    insertText = UP.A(CodeMap, (IEnumerable<Char>)result.SecondValue);
                 }
             }
         }
@@ -418,14 +421,14 @@ namespace VietnameseInput
         {
             // Returning true cancels the hot-key keystroke, because the deletion has already been
             // applied as output.
-            InputProcessor.I();
+            InputProcessor.RestoreLastWord();
             ApplyOutput();
             return true;
         }
 
         Boolean Undo()
         {
-            InputProcessor.H();
+            InputProcessor.ClearLastMacro();
             ApplyOutput();
             return true;
         }
@@ -506,13 +509,13 @@ namespace VietnameseInput
         bool _isSuggestionEnabled;
         bool _suspendSuggestion;
         readonly VirtualKeyCodes _keyCodes;
-        EQ _compoundWordDictionaryProvider;
+        DictionaryLoader _compoundWordDictionaryProvider;
         TP _suggestionProcessor;
         ISuggestionView _suggestionViewModel;
         bool _handleUpDownKey;
-        I _acceptSuggestionHotKey;
+        IHotKeyItem _acceptSuggestionHotKey;
 
-        public SuggestionService(EQ compoundWordDictionaryProvider, ISystemInputService systemInputService, ISuggestionView suggestionView, IUsedKeywordsStore usedKeywordsStorage, IHotKeyFactory hotKeyFactory)
+        public SuggestionService(DictionaryLoader compoundWordDictionaryProvider, ISystemInputService systemInputService, ISuggestionView suggestionView, IUsedKeywordsStore usedKeywordsStorage, IHotKeyFactory hotKeyFactory)
         {
             SuggestionProcessor = new TP();
             // 24 results; the paging keys below are skipped when the limit is 12, where one page
@@ -569,7 +572,7 @@ namespace VietnameseInput
             }
         }
 
-        public EQ CompoundWordDictionaryProvider
+        public DictionaryLoader CompoundWordDictionaryProvider
         {
             get { return _compoundWordDictionaryProvider; }
             private set
@@ -583,7 +586,7 @@ namespace VietnameseInput
             }
         }
 
-        [GE]
+        [SettingProperty]
         public TP SuggestionProcessor
         {
             get { return _suggestionProcessor; }
@@ -598,7 +601,7 @@ namespace VietnameseInput
             }
         }
 
-        [GE]
+        [SettingProperty]
         public ISuggestionView SuggestionViewModel
         {
             get { return _suggestionViewModel; }
@@ -616,7 +619,7 @@ namespace VietnameseInput
         /// <summary>
         /// Gợi ý từ khi bạn gõ
         /// </summary>
-        [CE]
+        [SettingMember]
         [Description("Gợi ý từ khi bạn gõ")]
         public bool IsSuggestionEnabled
         {
@@ -629,13 +632,13 @@ namespace VietnameseInput
                 {
                     if (value)
                     {
-                        var result = CompoundWordDictionaryProvider.A();
+                        var result = CompoundWordDictionaryProvider.LoadDictionary();
                         // If the dictionary cannot be loaded, _isSuggestionEnabled stays false,
                         // and the check below then skips the change notification because the
                         // requested value was not reached.
                         if (result)
                         {
-                            CompoundWordDictionaryProvider.B(this);
+                            CompoundWordDictionaryProvider.AddUser(this);
                             SuggestionProcessor.A(CompoundWordDictionaryProvider.Dictionary);
                             _usedKeywordsStorage.Load(SuggestionProcessor.UsedKeywords);
                             SuggestionViewModel.Open();
@@ -653,7 +656,7 @@ namespace VietnameseInput
                         // once it is false.
                         SaveUsedKeywords();
                         SuggestionViewModel.Close();
-                        CompoundWordDictionaryProvider.C(this);
+                        CompoundWordDictionaryProvider.RemoveUser(this);
 
                         _isSuggestionEnabled = false;
                     }
@@ -691,7 +694,7 @@ namespace VietnameseInput
         /// <summary>
         /// Bắt phím Lên Xuống khi cửa sổ Gợi ý đang hiện
         /// </summary>
-        [CE]
+        [SettingMember]
         [Description("Bắt phím Lên Xuống khi cửa sổ Gợi ý đang hiện")]
         public Boolean HandleUpDownKey
         {
@@ -710,8 +713,8 @@ namespace VietnameseInput
         /// <summary>
         /// Accept the suggestion or keyword candidate
         /// </summary>
-        [CE]
-        public I AcceptSuggestionHotKey
+        [SettingMember]
+        public IHotKeyItem AcceptSuggestionHotKey
         {
             get { return _acceptSuggestionHotKey; }
             private set
@@ -809,7 +812,7 @@ namespace VietnameseInput
                         return;
                     }
                 }
-                else if (EE.B(vk, _keyCodes.Digit0, _keyCodes.Digit9))
+                else if (vk.IsBetween(_keyCodes.Digit0, _keyCodes.Digit9))
                 {
                     // Digit keys 0-9 give index 0-9; with Shift held 12 is added, giving 12-21.
                     // The view maps this position to a result index, and a pick beyond the current
@@ -944,15 +947,15 @@ namespace VietnameseInput
 
     public sealed class HotKeyEventArgs : System.ComponentModel.CancelEventArgs
     {
-        IEnumerable<I> _hotKeys;
+        IEnumerable<IHotKeyItem> _hotKeys;
 
         public HotKeyEventArgs(
-            IEnumerable<I> hotKeys)
+            IEnumerable<IHotKeyItem> hotKeys)
         {
             this.HotKeys = hotKeys;
         }
 
-        public IEnumerable<I> HotKeys
+        public IEnumerable<IHotKeyItem> HotKeys
         {
             get { return _hotKeys; }
             private set { _hotKeys = value; }
@@ -1022,7 +1025,7 @@ namespace VietnameseInput
 
     public sealed class HotKeyBinding
     {
-        I _hotKey;
+        IHotKeyItem _hotKey;
         Func<bool> _action;
 
         /// <summary>
@@ -1033,13 +1036,13 @@ namespace VietnameseInput
         {
         }
 
-        public HotKeyBinding(I hotKey, Func<bool> action)
+        public HotKeyBinding(IHotKeyItem hotKey, Func<bool> action)
         {
             this.HotKey = hotKey;
             this.Action = action;
         }
 
-        public I HotKey
+        public IHotKeyItem HotKey
         {
             get { return _hotKey; }
             set { _hotKey = value; }
@@ -1176,14 +1179,14 @@ namespace VietnameseInput
 
         String FindFolder()
         {
-            String currentDirectory = DE.A();
+            String currentDirectory = AppPath.GetDirectory();
 
             // The portable "User" folder beside the program wins when it already has a settings
             // file; otherwise the per-user folder is used if it has one, and only then is the
             // portable folder created or tested.
             var appDataDirectory = System.IO.Path.Combine(currentDirectory, "User");
             if (System.IO.File.Exists(
-                System.IO.Path.Combine(appDataDirectory, "LuaChon.Ini")))
+                System.IO.Path.Combine(appDataDirectory, "LuaChon.ini")))
                 return appDataDirectory;
 
             var standbyDirectory = System.IO.Path.Combine(
@@ -1191,7 +1194,7 @@ namespace VietnameseInput
                             "GoTiengVietFx");
 
             if (System.IO.File.Exists(
-                System.IO.Path.Combine(standbyDirectory, "LuaChon.Ini")))
+                System.IO.Path.Combine(standbyDirectory, "LuaChon.ini")))
                 return standbyDirectory;
 
             try
@@ -1207,7 +1210,7 @@ namespace VietnameseInput
                     // anything behind. If access is refused the catch falls back to the per-user
                     // application data folder.
                     System.IO.File.Create(
-                        System.IO.Path.Combine(appDataDirectory, "LuaChon.Ini"), 1024, System.IO.FileOptions.DeleteOnClose).Close();
+                        System.IO.Path.Combine(appDataDirectory, "LuaChon.ini"), 1024, System.IO.FileOptions.DeleteOnClose).Close();
                 }
 
                 return appDataDirectory;
@@ -1233,12 +1236,12 @@ namespace VietnameseInput
 
     public interface IHotKeyFactory
     {
-        I GetSwitchHotKey();
-        I GetDeleteWordHotKey();
-        I GetUndoHotKey();
-        I GetClearStateHotKey();
-        I GetAcceptSuggestionHotKey();
-        I GetToggleMacroHotKey();
+        IHotKeyItem GetSwitchHotKey();
+        IHotKeyItem GetDeleteWordHotKey();
+        IHotKeyItem GetUndoHotKey();
+        IHotKeyItem GetClearStateHotKey();
+        IHotKeyItem GetAcceptSuggestionHotKey();
+        IHotKeyItem GetToggleMacroHotKey();
     }
 
     public enum InputMode
@@ -1264,7 +1267,7 @@ namespace VietnameseInput
         void Stop();
         event EventHandler FocusLost;
         VirtualKeyCodes GetKeyCodes();
-        void RegisterHotKeys(params I[] hotKeys);
+        void RegisterHotKeys(params IHotKeyItem[] hotKeys);
         event EventHandler<HotKeyEventArgs> HotKeyPressed;
         void SendText(int deleteCount, String text, int flags);
     }

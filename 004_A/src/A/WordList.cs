@@ -9,8 +9,11 @@ public static class WordList
     public static bool Contains(string word)
     {
         if (words == null) {
-            words = Resources.TuDien.Split('\n');
-            Array.Sort(words);
+            // Sorted before it is published, so a caller on another thread never searches it
+            // unsorted.
+            string[] list = Resources.TuDien.Split('\n');
+            Array.Sort(list);
+            words = list;
         }
         return Array.BinarySearch(words, word) >= 0;
     }
