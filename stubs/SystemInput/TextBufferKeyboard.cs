@@ -105,6 +105,18 @@ namespace VietnameseInput.Stubs
         }
 
         /// <summary>
+        /// Presses a key that types nothing, such as an arrow or paging key; returns whether a
+        /// handler took it.
+        /// </summary>
+        public bool PressKey(int keyCode)
+        {
+            KeyInputEventArgs args = new KeyInputEventArgs(new KeyInfo(keyCode, '\0', false, false));
+            if (IsStarted && KeyDown != null)
+                KeyDown(this, args);
+            return args.Cancel;
+        }
+
+        /// <summary>
         /// Presses a key: '\b' Backspace, '\n' Enter, '\t' Tab, '\x1b' Escape, a digit key or any
         /// other character typed as it is. A key that no handler cancels reaches the buffer.
         /// </summary>

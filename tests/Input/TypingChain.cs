@@ -1,3 +1,4 @@
+using System;
 using GoTiengViet;
 using GoTiengViet.Utils;
 using VietnameseInput;
@@ -17,11 +18,11 @@ namespace Tests.Input
 		public readonly TypingController Controller;
 		public InputMode Mode = InputMode.Vietnamese;
 
-		public TypingChain(string keyMap, ISuggestionService suggestions = null)
+		public TypingChain(string keyMap, Func<TypingChain, ISuggestionService> suggestions = null)
 		{
 			WordProcessor processor = new WordProcessor(new DictionaryUtils(), DictionaryFile.Read(), null);
 			processor.KeyMap = GoTiengVietUtils.GetKeyMappingStorage(null).GetKeyFunction(keyMap);
-			Controller = new TypingController(processor, Keyboard, this, suggestions ?? new NullSuggestionService(), this) { IsEnabled = true };
+			Controller = new TypingController(processor, Keyboard, this, suggestions == null ? new NullSuggestionService() : suggestions(this), this) { IsEnabled = true };
 		}
 
 		public string Type(string keys)
