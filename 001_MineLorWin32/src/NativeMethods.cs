@@ -1,6 +1,8 @@
 using System;
 using System.Runtime.InteropServices;
+using System.Text;
 using A;
+using MineLor.Interop.Enums;
 
 namespace MineLor.Win32
 {
@@ -21,6 +23,24 @@ namespace MineLor.Win32
 	public enum LK
 	{
 		TokenElevationType = 18
+	}
+
+	/// <summary>
+	/// kernel32 global memory, which the clipboard hands out and takes.
+	/// </summary>
+	public static class MemoryMethods
+	{
+		[DllImport("kernel32.dll", SetLastError = true)]
+		public static extern IntPtr GlobalAlloc(GlobalAllocFlags flags, IntPtr bytes);
+
+		[DllImport("kernel32.dll", SetLastError = true)]
+		public static extern IntPtr GlobalLock(IntPtr memory);
+
+		[DllImport("kernel32.dll", SetLastError = true)]
+		public static extern bool GlobalUnlock(IntPtr memory);
+
+		[DllImport("kernel32.dll", SetLastError = true)]
+		public static extern IntPtr GlobalSize(IntPtr memory);
 	}
 
 	/// <summary>
@@ -45,6 +65,31 @@ namespace MineLor.Win32
 
 		[DllImport("user32.dll", SetLastError = true)]
 		public static extern HG EnumClipboardFormats(HG format);
+
+		[DllImport("user32.dll", CharSet = CharSet.Unicode, SetLastError = true)]
+		public static extern int GetClipboardFormatName(HG format, StringBuilder formatName, int maxCount);
+
+		public delegate IntPtr HookProc(int nCode, IntPtr wParam, IntPtr lParam);
+
+		[DllImport("user32.dll", SetLastError = true)]
+		public static extern IntPtr SetWindowsHookEx(HookType hookType, HookProc callback, IntPtr module, uint threadId);
+
+		[DllImport("user32.dll", SetLastError = true)]
+		public static extern bool UnhookWindowsHookEx(IntPtr hook);
+
+		[DllImport("user32.dll")]
+		public static extern IntPtr CallNextHookEx(IntPtr hook, int nCode, IntPtr wParam, IntPtr lParam);
+
+		[DllImport("user32.dll")]
+		public static extern bool GetKeyboardState([Out] KeyState[] keyState);
+
+		[DllImport("user32.dll", EntryPoint = "keybd_event")]
+		public static extern void SendKeyboardInput(byte key, byte scanCode, PackageOperators flags, IntPtr extraInfo);
+
+		public static void SendKeyboardInput(VK key, byte scanCode, PackageOperators flags, IntPtr extraInfo)
+		{
+			SendKeyboardInput((byte)key, scanCode, flags, extraInfo);
+		}
 
 		[DllImport("kernel32.dll")]
 		public static extern IntPtr GetCurrentProcess();

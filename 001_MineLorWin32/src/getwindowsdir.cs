@@ -49,7 +49,10 @@ namespace MineLor.Win32
 		public static string GetUnicodeText()
 		{
 			NativeMethods.OpenClipboard(IntPtr.Zero);
-			string result = Marshal.PtrToStringAuto(NativeMethods.GetClipboardData(HG.UnicodeText));
+			// The clipboard hands out a memory handle, which must be locked to be read.
+			IntPtr data = NativeMethods.GetClipboardData(HG.UnicodeText);
+			string result = Marshal.PtrToStringUni(MemoryMethods.GlobalLock(data));
+			MemoryMethods.GlobalUnlock(data);
 			NativeMethods.CloseClipboard();
 			return result;
 		}

@@ -1,4 +1,5 @@
 using MineLor.Interop.Enums;
+using VietnameseInput;
 
 namespace GoTiengViet.Win32 {
 	/// <summary>
@@ -10,36 +11,36 @@ namespace GoTiengViet.Win32 {
 
 		#region Public methods
 
-		public KeyboardProcessing Off()
+		public IHotKeyItem Off()
 		{
 			// VK.NONE means the modifiers alone form the shortcut.
-			return new BlockProcessing( new KeyCombination(MOD.ALT|MOD.CONTROL, VK.NONE) );
+			return new HotKeyItem( new HotKey(MOD.MOD_ALT|MOD.MOD_CONTROL, VK.NONE) );
 		}
 
-		public KeyboardProcessing Escaping()
+		public IHotKeyItem Escaping()
 		{
-			return new BlockProcessing( new KeyCombination(MOD.ALT, VK.BACK) );
+			return new HotKeyItem( new HotKey(MOD.MOD_ALT, VK.BACK) );
 		}
 
-		public KeyboardProcessing Composing()
+		public IHotKeyItem Composing()
 		{
-			return new BlockProcessing( new KeyCombination(MOD.CONTROL|MOD.SHIFT, VK.NONE) );
+			return new HotKeyItem( new HotKey(MOD.MOD_CONTROL|MOD.MOD_SHIFT, VK.NONE) );
 		}
 
-		public KeyboardProcessing Referencing()
+		public IHotKeyItem Referencing()
 		{
-			return new BlockProcessing( new KeyCombination(MOD.CONTROL, VK.NONE) );
+			return new HotKeyItem( new HotKey(MOD.MOD_CONTROL, VK.NONE) );
 		}
 
-		public KeyboardProcessing Backspacing()
+		public IHotKeyItem Backspacing()
 		{
 			// Tab with no modifier is captured, so plain Tab stops reaching other programs.
-			return new BlockProcessing( new KeyCombination(MOD.NONE, VK.TAB) );
+			return new HotKeyItem( new HotKey(MOD.MOD_NONE, VK.TAB) );
 		}
 
-		public KeyboardProcessing Exit()
+		public IHotKeyItem Exit()
 		{
-			return new BlockProcessing( new KeyCombination(MOD.ALT|MOD.CONTROL, VK.F9) );
+			return new HotKeyItem( new HotKey(MOD.MOD_ALT|MOD.MOD_CONTROL, VK.F9) );
 		}
 
 		#endregion

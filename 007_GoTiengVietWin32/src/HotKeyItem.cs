@@ -2,13 +2,14 @@ using MineLor;
 using MineLor.Interop.Enums;
 using System;
 using System.ComponentModel;
+using VietnameseInput;
 
 namespace GoTiengViet.Win32 {
     /// <summary>
     /// View model for one hotkey. Each modifier flag edit swaps in a new HotKey built from the old
     /// one, rather than mutating it.
     /// </summary>
-    public sealed class HotKeyItem : IEquatable<IHotKeyItem>, IHotKeyItem, IViewModel, INotifyPropertyChanged {
+    public sealed class HotKeyItem : IEquatable<IHotKeyItem>, IHotKeyItem, ITextConvertible, INotifyPropertyChanged {
         public HotKeyItem(HotKey value) {
             HotKey = value;
         }
@@ -55,10 +56,10 @@ namespace GoTiengViet.Win32 {
         }
         /// <summary>
         /// Only another HotKeyItem can be equal, compared by its HotKey. Any other implementation
-        /// of IHotKeyItem compares unequal, and a null argument throws.
+        /// of IHotKeyItem, or null, compares unequal.
         /// </summary>
         public bool Equals(IHotKeyItem other) {
-            if (other.GetType() == typeof(HotKeyItem)) {
+            if (other != null && other.GetType() == typeof(HotKeyItem)) {
                 return HotKey.Equals(((HotKeyItem)other).HotKey);
             }
             return false;
@@ -88,15 +89,16 @@ namespace GoTiengViet.Win32 {
             RaisePropertyChanged(propertyName);
         }
         /// <summary>
-        /// Changes the key without raising PropertyChanged.
+        /// Changes the key and raises PropertyChanged for the text shown.
         /// </summary>
         public void SetKey(VK key) {
             HotKey = new HotKey(HotKey.Modifier, key);
+            RaisePropertyChanged("DisplayString");
         }
-        public string GetData() {
+        public string ToText() {
             return HotKey.GetData();
         }
-        public void UpdateModel(string data) {
+        public void FromText(string data) {
             HotKey = HotKey.Parse(data);
         }
         public override string ToString() {

@@ -8,6 +8,8 @@ using System.ComponentModel;
 using System.Linq;
 using System.Runtime.InteropServices;
 using System.Timers;
+using System.Text;
+using VietnameseInput;
 using VK = MineLor.Interop.Enums.VK;
 
 
@@ -23,7 +25,7 @@ namespace GoTiengViet.Win32 {
         private AppInfo mTarget;
         private readonly List<IHotKeyItem> mHotkeys;
         private bool mCtrlShiftAltStillDownCanOnlyCallOneEvent;
-        private KeyEventArgs mLastKey;
+        private KeyInfo mLastKey;
         private bool bIsKeyDown;
         private bool bIsSlowProgramMode;
         private bool bForceClipboard;
@@ -51,11 +53,11 @@ namespace GoTiengViet.Win32 {
             mHotkeys = new List<IHotKeyItem>();
         }
         public event PropertyChangedEventHandler PropertyChanged;
-        public event EventHandler<KeyDownEventArgs> KeyDown;
-        public event EventHandler<KeyDownEventArgs> KeyUp;
-        public event EventHandler<KeyPressEventArgs> KeyPress;
-        public event EventHandler<KeyPressEventArgs> KeyDownPassThrough;
-        public event EventHandler<KeyPressEventArgs> KeyUpPassThrough;
+        public event EventHandler<KeyInputEventArgs> KeyDown;
+        public event EventHandler<KeyInputEventArgs> KeyUp;
+        public event EventHandler<KeyInputEventArgs> KeyPress;
+        public event EventHandler<KeyInputEventArgs> KeyDownPassThrough;
+        public event EventHandler<KeyInputEventArgs> KeyUpPassThrough;
         public event EventHandler ContextChanged;
         public event EventHandler<HotKeyEventArgs> KeyDownCallback;
         /// <summary>
@@ -144,25 +146,29 @@ namespace GoTiengViet.Win32 {
         }
         #region Hook
 
-        public KeyboardProcButton CreateProcButton() {
-            KeyboardProcButton result = new KeyboardProcButton();
-            result.VK_DELETE = (int)VK.DELETE;
-            result.VK_BACK = (int)VK.BACK;
-            result.VK_SPACE = (int)VK.SPACE;
-            result.VK_ESCAPE = (int)VK.ESCAPE;
-            result.VK_TAB = (int)VK.TAB;
-            result.VK_RETURN = (int)VK.RETURN;
-            result.VK_DOWN = (int)VK.DOWN;
-            result.VK_PAGE_UP = (int)VK.PRIOR;
-            result.VK_LEFT = (int)VK.LEFT;
-            result.VK_RIGHT = (int)VK.RIGHT;
-            result.VK_UP = (int)VK.UP;
-            result.VK_PAGE_DOWN = (int)VK.NEXT;
-            result.VK_F1 = (int)VK.F1;
-            result.VK_F12 = (int)VK.F12;
+        /// <summary>
+        /// The key codes the typing controller compares with. The numpad Enter has the Enter code
+        /// here, and the suggestion picks run F1 to F12.
+        /// </summary>
+        public VirtualKeyCodes CreateProcButton() {
+            VirtualKeyCodes result = new VirtualKeyCodes();
+            result.Backspace = (int)VK.BACK;
+            result.Space = (int)VK.SPACE;
+            result.Escape = (int)VK.ESCAPE;
+            result.Tab = (int)VK.TAB;
+            result.Enter = (int)VK.RETURN;
+            result.NumpadEnter = (int)VK.RETURN;
+            result.Down = (int)VK.DOWN;
+            result.PageUp = (int)VK.PRIOR;
+            result.Home = (int)VK.HOME;
+            result.End = (int)VK.END;
+            result.Up = (int)VK.UP;
+            result.PageDown = (int)VK.NEXT;
+            result.Digit0 = (int)VK.F1;
+            result.Digit9 = (int)VK.F12;
             return result;
         }
-        [UserProperty()]
+        [SettingMember]
         public bool SlowProgramMode {
             get {
                 return bIsSlowProgramMode;
@@ -171,7 +177,7 @@ namespace GoTiengViet.Win32 {
                 bIsSlowProgramMode = value;
             }
         }
-        [UserProperty()]
+        [SettingMember]
         public bool UseClipboard {
             get {
                 return bForceClipboard;
@@ -278,9 +284,9 @@ namespace GoTiengViet.Win32 {
                 char charCode = Keyb.GetKeyNameText(vkCode, mKeyState);
                 bool isModifierKey = mModifiersKeysLeftRight.Contains(vkCode);
                 bool isNumpadKey = ! isModifierKey && (VK.NUMPAD0 <= vkCode && vkCode <= VK.NUMPAD9);
-                KeyEventArgs keyArg = new KeyEventArgs((int)vkCode, charCode, isModifierKey, isNumpadKey);
+                KeyInfo keyArg = new KeyInfo((int)vkCode, charCode, isModifierKey, isNumpadKey);
                 mLastKey = keyArg;
-                KeyDownEventArgs keyDownArg = new KeyDownEventArgs(keyArg);
+                KeyInputEventArgs keyDownArg = new KeyInputEventArgs(keyArg);
                 if ((int)wParam == (int)WM.WM_KEYDOWN || (int)wParam == (int)WM.WM_SYSKEYDOWN) {
                     bIsKeyDown = true;
                     AppInfo activeProgram = AppInfo.Active();
@@ -358,7 +364,7 @@ namespace GoTiengViet.Win32 {
                 }
                 mLastKey = null;
             }
-            return NativeMethods.CallNextHookEx(hMouseHook, nCode, wParam, lParam);
+            return NativeMethods.CallNextHookEx(hKeyboardHook, nCode, wParam, lParam);
         }
 
         private void UpdateHotKeyState(VK key) {
@@ -555,9 +561,9 @@ namespace GoTiengViet.Win32 {
                 // Only registered formats above CF_NONTEXT_TYPE have names. Standard formats keep
                 // the name "0".
                 if (Format > HG.CF_NONTEXT_TYPE) {
-                    string formatBuffer = new string('\0', 100);
+                    StringBuilder formatBuffer = new StringBuilder(100);
                     if (NativeMethods.GetClipboardFormatName(Format, formatBuffer, 100) > 0) {
-                        formatName = formatBuffer;
+                        formatName = formatBuffer.ToString();
                     }
                 }
                 IntPtr data = NativeMethods.GetClipboardData(Format);
@@ -575,6 +581,7 @@ namespace GoTiengViet.Win32 {
 
                     int iSize = dataSize;
                     Marshal.Copy(hBuffer, buffer, 0, iSize);
+                    MemoryMethods.GlobalUnlock(data);
                 } else {
                     buffer = new byte[0];
                 }

@@ -3,15 +3,16 @@ using MineLor.Win32;
 using System;
 using System.Linq;
 using System.Windows;
+using GoTiengViet.Utils;
 
 namespace GoTiengViet.Win32 {
     /// <summary>
     /// Clipboard wrapper that rewrites the current clipboard text and HTML into the target
-    /// encoding, using the conversion settings inherited from ClipboardBase.
+    /// encoding, using the conversion settings inherited from BangMaUtils.
     /// </summary>
-    public sealed class PlatformClipboard : ClipboardBase {
+    public sealed class PlatformClipboard : BangMaUtils {
         private bool _RemoveRichText = false;
-        [UserProperty()]
+        [SettingMember]
         public bool RemoveRichText {
             get {
                 return _RemoveRichText;
@@ -32,9 +33,9 @@ namespace GoTiengViet.Win32 {
             if (formats.Contains(DataFormats.UnicodeText)) {
                 string text = (string)oldData.GetData(DataFormats.UnicodeText);
                 if (AutoDectectSoureCodeMap) {
-                    SoureCodeMap = this.DetectSourceCode(text);
+                    SoureCodeMap = this.DetectCodeMap(text);
                 }
-                text = ConvertPlainText(text);
+                text = Convert(text);
                 // A null result from conversion leaves that format out of the new clipboard
                 // instead of writing null.
                 if (text != null) {
@@ -46,7 +47,7 @@ namespace GoTiengViet.Win32 {
             if (!RemoveRichText || newData.GetFormats().Length == 0) {
                 if (formats.Contains(DataFormats.Html)) {
                     string html = (string)oldData.GetData(DataFormats.Html);
-                    html = ConvertHtml(html);
+                    html = ConvertClipboardData(html);
                     if (html != null) {
                         newData.SetData(DataFormats.Html, html);
                     }
@@ -57,7 +58,7 @@ namespace GoTiengViet.Win32 {
             System.Windows.Clipboard.SetDataObject(newData);
         }
         public string GetText() {
-            return DetectSourceCode(System.Windows.Clipboard.GetText());
+            return DetectCodeMap(System.Windows.Clipboard.GetText());
         }
     }
 }

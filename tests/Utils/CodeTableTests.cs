@@ -43,10 +43,10 @@ namespace Tests.Utils
 		{
 			BangMaUtils converter = Converter(BangMa.Unicode, BangMa.Unicode);
 			Assert.Equal(BangMa.Unicode, converter.DetectCodeMap("Tiếng Việt rất đẹp"));
-			Assert.Equal("VIQR", converter.DetectCodeMap("Tie^'ng Vie^.t ra^'t dde^.p"));
+			Assert.Equal("VIQR", converter.DetectCodeMap("Tie^'ng Vie^.t ra^'t dde.p"));
 			Assert.Equal(Tcvn3, converter.DetectCodeMap(Converter(BangMa.Unicode, Tcvn3).Convert("Tiếng Việt rất đẹp")));
 			converter.PreciseRatio = 1.1;
-			Assert.Equal("VIQR", converter.DetectCodeMap("Tie^'ng Vie^.t ra^'t dde^.p windows"));
+			Assert.Equal("VIQR", converter.DetectCodeMap("Tie^'ng Vie^.t ra^'t dde.p windows"));
 		}
 
 		[Fact]
