@@ -26,6 +26,54 @@ namespace MineLor.Win32
 	}
 
 	/// <summary>
+	/// A rectangle in pixels, edges inclusive of Left and Top.
+	/// </summary>
+	[StructLayout(LayoutKind.Sequential)]
+	public struct RECT
+	{
+		public int Left;
+		public int Top;
+		public int Right;
+		public int Bottom;
+
+		public int Width
+		{
+			get { return Right - Left; }
+		}
+
+		public int Height
+		{
+			get { return Bottom - Top; }
+		}
+
+		public void OffsetBy(int x, int y)
+		{
+			Left += x;
+			Right += x;
+			Top += y;
+			Bottom += y;
+		}
+	}
+
+	/// <summary>
+	/// A GUI thread's active, focus and caret windows and the caret's rectangle in the caret
+	/// window's client coordinates.
+	/// </summary>
+	[StructLayout(LayoutKind.Sequential)]
+	public sealed class GUITHREADINFO
+	{
+		public int cbSize = Marshal.SizeOf(typeof(GUITHREADINFO));
+		public int flags;
+		public IntPtr hwndActive;
+		public IntPtr hwndFocus;
+		public IntPtr hwndCapture;
+		public IntPtr hwndMenuOwner;
+		public IntPtr hwndMoveSize;
+		public IntPtr hwndCaret;
+		public RECT rcCaret;
+	}
+
+	/// <summary>
 	/// kernel32 global memory, which the clipboard hands out and takes.
 	/// </summary>
 	public static class MemoryMethods
@@ -90,6 +138,16 @@ namespace MineLor.Win32
 		{
 			SendKeyboardInput((byte)key, scanCode, flags, extraInfo);
 		}
+
+		[DllImport("user32.dll", SetLastError = true)]
+		public static extern bool GetGUIThreadInfo(uint threadId, [In, Out] GUITHREADINFO info);
+
+		/// <summary>
+		/// Turns the point at the start of the rectangle (Left, Top) from client to screen
+		/// coordinates.
+		/// </summary>
+		[DllImport("user32.dll")]
+		public static extern bool ClientToScreen(IntPtr window, ref RECT point);
 
 		[DllImport("kernel32.dll")]
 		public static extern IntPtr GetCurrentProcess();

@@ -1242,6 +1242,10 @@ namespace VietnameseInput
         IHotKeyItem GetClearStateHotKey();
         IHotKeyItem GetAcceptSuggestionHotKey();
         IHotKeyItem GetToggleMacroHotKey();
+        /// <summary>
+        /// A hot key for a command outside typing, such as the code-table converter.
+        /// </summary>
+        IHotKeyItem Create();
     }
 
     public enum InputMode

@@ -25,6 +25,7 @@ namespace Typing
             public IHotKeyItem GetClearStateHotKey() { return new NamedHotKey("clear"); }
             public IHotKeyItem GetAcceptSuggestionHotKey() { return null; }
             public IHotKeyItem GetToggleMacroHotKey() { return null; }
+            public IHotKeyItem Create() { return new NamedHotKey("convert"); }
             public void SetInputMode(InputMode mode) { }
         }
 

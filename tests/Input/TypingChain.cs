@@ -38,6 +38,7 @@ namespace Tests.Input
 		public IHotKeyItem GetClearStateHotKey() { return Clear; }
 		public IHotKeyItem GetAcceptSuggestionHotKey() { return Accept; }
 		public IHotKeyItem GetToggleMacroHotKey() { return null; }
+		public IHotKeyItem Create() { return new NamedHotKey("convert"); }
 		public void SetInputMode(InputMode mode) { Mode = mode; }
 	}
 }

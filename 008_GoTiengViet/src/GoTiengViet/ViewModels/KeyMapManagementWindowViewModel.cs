@@ -4,7 +4,9 @@ using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.Linq;
+using A;
 using GoTiengViet.Core;
+using GoTiengViet.WPF.ViewModels;
 using MineLor;
 using MineLor.ViewModelSupports;
 using Microsoft.Practices.Composite.Presentation.Commands;
@@ -22,17 +24,17 @@ namespace GoTiengViet.ViewModels
     /// </summary>
     public sealed class KeyMapManagementWindowViewModel : ViewModelBase
     {
-        private KeyMap keyMap;
-        private Key selectedKey;
-        private ObservableCollection<KeyMap> keyMaps;
-        private ObservableCollection<KeyMap> customKeyMaps;
+        private MapDefinitionViewModel keyMap;
+        private MapKeyViewModel selectedKey;
+        private ObservableCollection<MapDefinitionViewModel> keyMaps;
+        private ObservableCollection<MapDefinitionViewModel> customKeyMaps;
 
         /// <summary>
         /// The collections are kept by reference and never copied, so edits made here show up in
         /// the caller's lists.
         /// </summary>
-        public KeyMapManagementWindowViewModel(ObservableCollection<KeyMap> keyMaps,
-                                               ObservableCollection<KeyMap> customKeyMaps,
+        public KeyMapManagementWindowViewModel(ObservableCollection<MapDefinitionViewModel> keyMaps,
+                                               ObservableCollection<MapDefinitionViewModel> customKeyMaps,
                                                ICommand saveCommand)
         {
             KeyMaps = keyMaps;
@@ -52,7 +54,7 @@ namespace GoTiengViet.ViewModels
             ReplaceKeyCommand = new ActionCommand(ReplaceKey, CanReplaceKey);
         }
 
-        public ObservableCollection<KeyMap> KeyMaps
+        public ObservableCollection<MapDefinitionViewModel> KeyMaps
         {
             get { return keyMaps; }
             private set
@@ -65,7 +67,7 @@ namespace GoTiengViet.ViewModels
             }
         }
 
-        public ObservableCollection<KeyMap> CustomKeyMaps
+        public ObservableCollection<MapDefinitionViewModel> CustomKeyMaps
         {
             get { return customKeyMaps; }
             private set
@@ -78,7 +80,7 @@ namespace GoTiengViet.ViewModels
             }
         }
 
-        public KeyMap SelectedKeyMap
+        public MapDefinitionViewModel SelectedKeyMap
         {
             get { return keyMap; }
             set
@@ -91,7 +93,7 @@ namespace GoTiengViet.ViewModels
             }
         }
 
-        public KeyMap SelectedImportKeyMap
+        public MapDefinitionViewModel SelectedImportKeyMap
         {
             get { return importingKeyMap; }
             set
@@ -104,7 +106,7 @@ namespace GoTiengViet.ViewModels
             }
         }
 
-        public Key SelectedKey
+        public MapKeyViewModel SelectedKey
         {
             get { return selectedKey; }
             set
@@ -194,7 +196,7 @@ namespace GoTiengViet.ViewModels
                 var key1 = key;
                 if (!SelectedKeyMap.Keys.Any(x => x.Char == key1.Char))
                 {
-                    SelectedKeyMap.Keys.Add(key);
+                    SelectedKeyMap.Keys.Add(new MapKeyViewModel(key.Char, key.Function));
                 }
             }
 
@@ -212,7 +214,7 @@ namespace GoTiengViet.ViewModels
         /// </summary>
         private void AddKey()
         {
-            var key = new Key(EditingKeyChar, GetFunction());
+            var key = new MapKeyViewModel(EditingKeyChar, GetFunction());
             SelectedKeyMap.Keys.Add(key);
             SelectedKey = key;
         }
@@ -239,8 +241,12 @@ namespace GoTiengViet.ViewModels
         /// <summary>
         /// Returns the first key with the character, or null when there is none.
         /// </summary>
-        private Key FindKey(char c)
+        private MapKeyViewModel FindKey(char c)
         {
+            if (SelectedKeyMap == null)
+            {
+                return null;
+            }
             foreach (var key in SelectedKeyMap.Keys)
             {
                 if (key.Char == c)
@@ -252,9 +258,9 @@ namespace GoTiengViet.ViewModels
             return null;
         }
 
-        private KeyFunction GetFunction()
+        private KeyFunctionValue GetFunction()
         {
-            var func = new KeyFunction();
+            var func = new KeyFunctionValue();
             func.BasicKeyFunction = EditingBasicKeyFunction;
             func.StringValue = EditingStringValue;
             func.UseStringValue = EditingUseStringValue;
@@ -374,7 +380,7 @@ namespace GoTiengViet.ViewModels
 
         private char editingKeyChar;
         private ICommand saveCommand;
-        private KeyMap importingKeyMap;
+        private MapDefinitionViewModel importingKeyMap;
         private ICommand importKeyMapCommand;
         private string editingStringValue;
         private bool editingUseStringValue;

@@ -3,7 +3,9 @@
 using System;
 using System.Windows;
 using System.Windows.Input;
-using GoTiengViet.Controls;
+using GoTiengViet.WPF.ViewModels;
+using GoTiengViet.WPF.Views;
+using VietnameseInput;
 using MineLor;
 using MineLor.Win32;
 using MineLor.Wpf.Behaviors.Core;
@@ -16,7 +18,7 @@ namespace GoTiengViet.ViewModels
     /// Positions the suggestion popup near the text caret, or at a saved location, and turns hot
     /// keys and clicks into item indexes.
     /// </summary>
-    public sealed class PopupWindowViewModel : ViewModelBase, IPopupWindow
+    public sealed class PopupWindowViewModel : ViewModelBase, ISuggestionView
     {
         private bool isExpanded;
         private int selectedItemIndex;
@@ -24,12 +26,12 @@ namespace GoTiengViet.ViewModels
         private Rect suggestionRectInLayout;
         private Point? suggestionPopupHideLocation;
         private System.Windows.Controls.Primitives.Popup suggestionPopup;
-        private SuggestionControl suggestionControl;
+        private SuggestionWindowContent suggestionControl;
         private string[] hotKeys;
         private double opacity;
         private string[] items;
         private bool isAllowMoving;
-        private SuggestionResultMode[] suggestionResultModes;
+        private SpeedDescription[] suggestionResultModes;
         private ICommand expandCollapseCommand;
 
         public PopupWindowViewModel()
@@ -39,14 +41,14 @@ namespace GoTiengViet.ViewModels
             // A value of 0 stands for showing all results.
             SuggestionResultModes = new[]
                                     {
-                                        new SuggestionResultMode(12),
-                                        new SuggestionResultMode(24, "24 (khuyên)"),
-                                        new SuggestionResultMode(0, "Tất cả"),
+                                        new SpeedDescription(12),
+                                        new SpeedDescription(24, "24 (khuyên)"),
+                                        new SpeedDescription(0, "Tất cả"),
                                     };
             ExpandCollapseCommand = new Microsoft.Expression.Interactivity.Core.ActionCommand(ExpandCollapse);
         }
 
-        public event EventHandler<SuggestionSelectedEventArgs> SuggestionItemSelected;
+        public event EventHandler<SuggestionIndexEventArgs> IndexSelected;
 
         public string[] HotKeys
         {
@@ -61,7 +63,7 @@ namespace GoTiengViet.ViewModels
             }
         }
 
-        [NotifyUi]
+        [SettingMember]
         public bool IsExpanded
         {
             get { return isExpanded; }
@@ -115,7 +117,7 @@ namespace GoTiengViet.ViewModels
             }
         }
 
-        [NotifyUi]
+        [SettingMember]
         public double Opacity
         {
             get { return opacity; }
@@ -150,7 +152,7 @@ namespace GoTiengViet.ViewModels
             }
         }
 
-        [NotifyUi]
+        [SettingMember]
         public bool IsAllowMoving
         {
             get { return isAllowMoving; }
@@ -164,7 +166,7 @@ namespace GoTiengViet.ViewModels
             }
         }
 
-        public SuggestionResultMode[] SuggestionResultModes
+        public SpeedDescription[] SuggestionResultModes
         {
             get { return suggestionResultModes; }
             private set
@@ -181,9 +183,9 @@ namespace GoTiengViet.ViewModels
         /// Must run before Show, Hide, Contains or any of the index methods, since all of them use
         /// the popup and control made here.
         /// </summary>
-        public void Initialize()
+        public void Open()
         {
-            suggestionControl = new SuggestionControl();
+            suggestionControl = new SuggestionWindowContent();
             suggestionControl.DataContext = this;
             suggestionControl.SuggestionItemSelected += OnSuggestionItemSelected;
             suggestionControl.SuggestionHotKeySelected += OnSuggestionHotKeySelected;
@@ -199,7 +201,7 @@ namespace GoTiengViet.ViewModels
             new PopupOpacityBehavior().Attach(suggestionPopup);
         }
 
-        public void Deinitialize()
+        public void Close()
         {
             suggestionControl.SuggestionItemSelected -= OnSuggestionItemSelected;
             suggestionControl.SuggestionHotKeySelected -= OnSuggestionHotKeySelected;
@@ -294,7 +296,7 @@ namespace GoTiengViet.ViewModels
                         p.Y = workingArea.Bottom - height;
                         if (p.Y < workingArea.Top)
                         {
-                            p.Y = 0;
+                            p.Y = workingArea.Top;
                         }
                     }
                 }
@@ -308,7 +310,7 @@ namespace GoTiengViet.ViewModels
                         p.Y = workingArea.Bottom - height;
                         if (p.Y < workingArea.Top)
                         {
-                            p.Y = 0;
+                            p.Y = workingArea.Top;
                         }
                     }
                 }
@@ -399,60 +401,60 @@ namespace GoTiengViet.ViewModels
         /// <summary>
         /// Bounds are exclusive, so a point exactly on the edge does not count as inside.
         /// </summary>
-        public bool Contains(int x, int y)
+        public bool HitTest(int x, int y)
         {
             return x > suggestionPopup.HorizontalOffset && x < suggestionPopup.HorizontalOffset + suggestionControl.ActualWidth &&
                    y > suggestionPopup.VerticalOffset && y < suggestionPopup.VerticalOffset + suggestionControl.ActualHeight;
         }
 
-        public void UpdateItems(string[] items)
+        public void SetItems(string[] items)
         {
             this.Items = items;
         }
 
-        public int GetIndex()
+        public int GetSelectedIndex()
         {
             return SelectedItemIndex;
         }
 
-        public int GetTrueIndex(int hotKeyIndex)
+        public int GetSuggestionIndex(int hotKeyIndex)
         {
-            return suggestionControl.ConvertToIndex(hotKeyIndex);
+            return suggestionControl.IncreaseSelection(hotKeyIndex);
         }
 
-        public void PrevIndex()
+        public void MoveUp()
         {
             SelectedItemIndex--;
         }
 
-        public void NextIndex()
+        public void MoveDown()
         {
             SelectedItemIndex++;
         }
 
-        public void PrevBlockIndex()
+        public void PageUp()
         {
-            var index = suggestionControl.ConvertToIndex();
+            var index = suggestionControl.GetSelectedIndex();
             // The step is one block of hot keys, 12 or 24 when expanded, and the control's own
             // selection moves with it.
             SelectedItemIndex -= IsExpanded ? 24 : 12;
-            suggestionControl.SelectSuggestion(index - (IsExpanded ? 24 : 12));
+            suggestionControl.SetSelectedIndex(index - (IsExpanded ? 24 : 12));
         }
 
-        public void NextBlockIndex()
+        public void PageDown()
         {
-            var index = suggestionControl.ConvertToIndex();
+            var index = suggestionControl.GetSelectedIndex();
             SelectedItemIndex += IsExpanded ? 24 : 12;
-            suggestionControl.SelectSuggestion(index + (IsExpanded ? 24 : 12));
+            suggestionControl.SetSelectedIndex(index + (IsExpanded ? 24 : 12));
         }
 
-        public void PrevLineIndex()
+        public void ScrollUp()
         {
             // Moves by the system's wheel scroll line count, for example 3.
             SelectedItemIndex -= SystemParameters.WheelScrollLines;
         }
 
-        public void NextLineIndex()
+        public void ScrollDown()
         {
             SelectedItemIndex += SystemParameters.WheelScrollLines;
         }
@@ -474,24 +476,24 @@ namespace GoTiengViet.ViewModels
 
         private void OnSuggestionHotKeySelected(object sender, PopupItemSelectedEventArgs e)
         {
-            if (SuggestionItemSelected != null)
+            if (IndexSelected != null)
             {
                 // Hot key labels are turned into item indexes by the control; an index past the
                 // item count, for a key with no item, is dropped.
-                var index = suggestionControl.ConvertToIndex(Array.IndexOf(HotKeys, e.Suggestion));
+                var index = suggestionControl.IncreaseSelection(Array.IndexOf(HotKeys, e.Suggestion));
                 if (index < Items.Length)
                 {
-                    SuggestionItemSelected(this, new SuggestionSelectedEventArgs(index));
+                    IndexSelected(this, new SuggestionIndexEventArgs(index));
                 }
             }
         }
 
         private void OnSuggestionItemSelected(object sender, PopupItemSelectedEventArgs e)
         {
-            if (SuggestionItemSelected != null)
+            if (IndexSelected != null)
             {
                 var index = Array.IndexOf(Items, e.Suggestion);
-                SuggestionItemSelected(this, new SuggestionSelectedEventArgs(index));
+                IndexSelected(this, new SuggestionIndexEventArgs(index));
             }
         }
 

@@ -43,7 +43,7 @@ namespace GoTiengViet.Views
 
         private void DataGrid_SelectionChanged(object sender, SelectionChangedEventArgs e)
         {
-            var keyDataGrid = (Microsoft.Windows.Controls.DataGrid)sender;
+            var keyDataGrid = (DataGrid)sender;
             if (keyDataGrid.SelectedItem != null)
             {
                 // Scrolling waits for ContextIdle so the grid has finished laying out the new

@@ -12,7 +12,7 @@ namespace GoTiengViet.WPF
     [SuppressUnmanagedCodeSecurity]
     internal static class CommandLineToArgsConverter
     {
-        public delegate IntPtr WndProc(FC uMsg, IntPtr wParam, IntPtr lParam, out bool handled);
+        public delegate IntPtr WndProc(InputMethod.Presentation.NativeMessage uMsg, IntPtr wParam, IntPtr lParam, out bool handled);
 
         [DllImport("shell32.dll", CharSet = CharSet.Unicode)]
         private static extern IntPtr CommandLineToArgvW([MarshalAs(UnmanagedType.LPWStr)] string lpCmdLine, out int pNumArgs);

@@ -1,32 +1,35 @@
 using System;
 using System.Linq;
 using System.Security;
+using A;
+using InputMethod.Presentation;
+using VietnameseInput;
 
 namespace GoTiengViet.WPF
 {
     /// <summary>
     /// Shorthand list stored as one tab-separated pair per line in GoTat.txt.
     /// </summary>
-    public sealed class Config : IShortcutStore {
+    public sealed class Config : IMacroStore {
 
-        private readonly AppEnvironment env;
+        private readonly IFolderProvider env;
 
-        public Config(AppEnvironment env) {
+        public Config(IFolderProvider env) {
             this.env = env;
         }
 
         private string GetFilePath() {
-            return System.IO.Path.Combine(env.EnvironmentPath, "GoTat.txt");
+            return System.IO.Path.Combine(env.Folder, "GoTat.txt");
         }
 
-        public ShortcutEntry[] Read()
+        public ReplaceRule[] GetMacros()
         {
             string path = GetFilePath();
             if (System.IO.File.Exists(path)) {
                 string[] lines = System.IO.File.ReadAllLines(path);
                 // Lines without a tab, or starting with one, give null and are dropped.
                 var listviews = lines.Select(ParseLine).ToArray();
-                System.Collections.Generic.List<ShortcutEntry> l = new System.Collections.Generic.List<ShortcutEntry>();
+                System.Collections.Generic.List<ReplaceRule> l = new System.Collections.Generic.List<ReplaceRule>();
                 foreach (var listview in listviews)
                 {
                     if (listview != null)
@@ -37,24 +40,24 @@ namespace GoTiengViet.WPF
                 return l.ToArray();
             }
             else {
-                return new ShortcutEntry[0];
+                return new ReplaceRule[0];
             }
         }
 
-        static ShortcutEntry ParseLine(string line)
+        static ReplaceRule ParseLine(string line)
         {
             int index = line.IndexOf('\t');
             // Splits at the first tab only; a key must be non-empty, e.g. "vn\tViệt Nam" gives key
             // "vn".
             if (index > 0) {
-                return new ShortcutEntry(line.Remove(index), line.Substring(index + 1));
+                return new ReplaceRule(line.Remove(index), line.Substring(index + 1));
             }
             else {
                 return null;
             }
         }
 
-        public void Write(ShortcutEntry[] datas) {
+        public void SetMacros(ReplaceRule[] datas) {
             // A tab inside a key would shift the split point when read back.
             string[] lines = datas.Select(o => string.Format("{0}\t{1}", o.Replace, o.By)).ToArray();
 

@@ -2,14 +2,14 @@ using GoTiengViet.WPF.Views;
 
 namespace GoTiengViet.WPF
 {
-	public sealed class GoTatWindowService : IGoTatWindowService
+	public sealed class GoTatWindowService : InputMethod.Presentation.IMacroEditorLauncher
 	{
 
 		/// <summary>
 		/// Shows a new non-modal shorthand window bound to the given object.
 		/// </summary>
-		public void Open(object o) {
-			new GoTatWindow() { DataContext = o }.Show();
+		public void Launch(object o) {
+			new GoTiengViet.WPF.Views.MacrosWindow() { DataContext = o }.ShowDialog();
 		}
 	}
 }

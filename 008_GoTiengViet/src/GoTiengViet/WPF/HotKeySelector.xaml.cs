@@ -5,7 +5,8 @@ using System.Diagnostics.CodeAnalysis;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
-using GoTiengViet.Utils;
+using GoTiengViet.Win32;
+using MineLor;
 using MineLor.Interop.Enums;
 
 #endregion
@@ -20,11 +21,11 @@ namespace GoTiengViet.WPF
             InitializeComponent();
         }
 
-        public static readonly DependencyProperty HotKeyProperty = DependencyProperty.Register("HotKey", typeof(IHotKey), typeof(HotKeySelector), new UIPropertyMetadata(null, new PropertyChangedCallback(HotKeyPropertyChanged)));
+        public static readonly DependencyProperty HotKeyProperty = DependencyProperty.Register("HotKey", typeof(HotKeyItem), typeof(HotKeySelector), new UIPropertyMetadata(null, new PropertyChangedCallback(HotKeyPropertyChanged)));
 
-        public IHotKey HotKey
+        public HotKeyItem HotKey
         {
-            get { return (IHotKey)GetValue(HotKeyProperty); }
+            get { return (HotKeyItem)GetValue(HotKeyProperty); }
             set { SetValue(HotKeyProperty, value); }
         }
 
@@ -42,10 +43,10 @@ namespace GoTiengViet.WPF
             }
 
             VK vk = (VK)KeyInterop.VirtualKeyFromKey(key);
-            // A modifier alone cannot be the hotkey, so the box is cleared and VK.None is stored.
-            if(ArrayUtil.Contains<VK>(KeyConstants.ModifierKeys, vk))
+            // A modifier alone cannot be the hotkey, so the box is cleared and VK.NONE is stored.
+            if(KeyConstants.ModifierKeys.Has(vk))
             {
-                vk = VK.None;
+                vk = VK.NONE;
                 textBox.Text = null;
             }
             else
@@ -72,11 +73,21 @@ namespace GoTiengViet.WPF
         private void SetHotKey(VK vk)
         {
             // With no HotKey bound, the box text still changes but nothing is stored.
-            IHotKey hotKey = this.HotKey;
+            HotKeyItem hotKey = this.HotKey;
             if(hotKey != null)
             {
                 hotKey.SetKey(vk);
             }
+        }
+
+        /// <summary>
+        /// Shows the key of the hot key now bound, or nothing for a hot key of modifiers alone.
+        /// </summary>
+        private static void HotKeyPropertyChanged(DependencyObject d, DependencyPropertyChangedEventArgs e)
+        {
+            var selector = (HotKeySelector)d;
+            var hotKey = (HotKeyItem)e.NewValue;
+            selector.textBox.Text = hotKey == null || hotKey.HotKey.Key == VK.NONE ? null : hotKey.HotKey.Key.ToString();
         }
 
         private void textBox_GotFocus(object sender, RoutedEventArgs e)
@@ -89,9 +100,9 @@ namespace GoTiengViet.WPF
 
         private void Button_Click(object sender, RoutedEventArgs e)
         {
-            // Clearing stores VK.None, the same result as pressing a modifier alone.
+            // Clearing stores VK.NONE, the same result as pressing a modifier alone.
             textBox.Text = null;
-            SetHotKey(VK.None);
+            SetHotKey(VK.NONE);
         }
     }
 }

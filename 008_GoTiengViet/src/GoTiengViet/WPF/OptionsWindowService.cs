@@ -16,13 +16,13 @@ namespace GoTiengViet.WPF
         {
             var owner = (Window)viewModel;
 
-            var window = new XaWindow()
+            var window = new GoTiengViet.WPF.Views.CustomWindow()
             {
                 SizeToContent = SizeToContent.WidthAndHeight,
                 WindowStartupLocation = WindowStartupLocation.CenterOwner,
                 ShowInTaskbar = false,
                 IsMoveable = false,
-                Content = new OptionsControl(),
+                Content = new GoTiengViet.WPF.Views.BasicOptionsView(),
                 Owner = owner
             };
             // Any mouse press inside the window closes it.

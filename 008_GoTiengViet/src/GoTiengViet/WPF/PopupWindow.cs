@@ -13,9 +13,9 @@ namespace GoTiengViet.WPF
     /// Shows the advanced options in a window that is created once, hidden rather than closed, and
     /// brought back on the next Show.
     /// </summary>
-    public sealed class PopupWindow : IToggleableWindow
+    public sealed class PopupWindow : InputMethod.Presentation.IMainWindowController
     {
-        private SuggestionWindow suggestionWindow;
+        private Window suggestionWindow;
         private object dataContext;
 
         public PopupWindow()
@@ -28,16 +28,16 @@ namespace GoTiengViet.WPF
             set { dataContext = value; }
         }
 
-        public void Show()
+        public void ShowMainWindow()
         {
             if (suggestionWindow == null)
             {
-                var advanceOptionsView = new AdvanceOptionsView();
+                var advanceOptionsView = new GoTiengViet.WPF.Views.MainWindowContent();
                 // The binding has no source of its own and resolves against the window's
                 // DataContext set below.
-                advanceOptionsView.SetBinding(AdvanceOptionsView.IsAdvancedOptionsVisibleProperty, new Binding("IsAdvancedOptionsVisible") { Mode = BindingMode.OneWay });
+                advanceOptionsView.SetBinding(GoTiengViet.WPF.Views.MainWindowContent.IsAdvancedOptionsVisibleProperty, new Binding("IsAdvancedOptionsVisible") { Mode = BindingMode.OneWay });
 
-                suggestionWindow = new SuggestionWindow();
+                suggestionWindow = new Window();
 
                 suggestionWindow.Width = 600;
                 suggestionWindow.SizeToContent = SizeToContent.Height;
@@ -61,7 +61,7 @@ namespace GoTiengViet.WPF
             suggestionWindow.Hide();
         }
 
-        public void Hide()
+        public void HideMainWindow()
         {
             if (suggestionWindow != null)
             {
@@ -69,19 +69,19 @@ namespace GoTiengViet.WPF
             }
         }
 
-        public void Toggle()
+        public void ToggleMainWindow()
         {
             if (IsBusy())
             {
-                Hide();
+                HideMainWindow();
             }
             else
             {
-                Show();
+                ShowMainWindow();
             }
         }
 
-        public object Content
+        public object Window
         {
             get { return suggestionWindow; }
         }

@@ -14,7 +14,7 @@ namespace GoTiengViet.WPF
 	{
 
 		public void Open(object o) {
-			new UnicodeChart() { DataContext = o }.Show();
+			new GoTiengViet.WPF.Views.UnicodeChart() { DataContext = o }.Show();
 		}
 	}
 }

@@ -1,20 +1,21 @@
 using System;
 using System.ComponentModel;
+using A;
 
 namespace GoTiengViet.WPF
 {
 
     /// <summary>
-    /// Row data of a character and its Function for the Unicode chart, raising change notices for
+    /// Row data of a character and its KeyFunctionValue for the Unicode chart, raising change notices for
     /// binding.
     /// </summary>
     public sealed class UnicodeGridData : INotifyPropertyChanged{
 
         public UnicodeGridData() { }
 
-        public UnicodeGridData(char c, Function f) {
+        public UnicodeGridData(char c, KeyFunctionValue f) {
             Char = c;
-            Function = f;
+            KeyFunctionValue = f;
         }
 
         private char m_Char;
@@ -29,13 +30,13 @@ namespace GoTiengViet.WPF
             }
         }
 
-        private Function m_Function;
-        public Function Function {
-            get { return m_Function; }
+        private KeyFunctionValue m_KeyFunctionValue;
+        public KeyFunctionValue KeyFunctionValue {
+            get { return m_KeyFunctionValue; }
             set {
-                if (Object.Equals(m_Function, value) == false) {
-                    m_Function = value;
-                    OnPropertyChanged("Function");
+                if (Object.Equals(m_KeyFunctionValue, value) == false) {
+                    m_KeyFunctionValue = value;
+                    OnPropertyChanged("KeyFunctionValue");
                 }
             }
         }

@@ -6,11 +6,23 @@ namespace InputMethod.Presentation
     using System.Windows;
     using System.Windows.Markup;
     using System.Windows.Threading;
-    using Microsoft.Practices.Unity;
+    using A;
+    using GoTiengViet;
+    using GoTiengViet.Core;
+    using GoTiengViet.Utils;
+    using GoTiengViet.ViewModels;
+    using GoTiengViet.Win32;
+    using GoTiengViet.WPF;
+    using GoTiengViet.WPF.Services;
+    using GoTiengViet.WPF.ViewModels;
+    using GoTiengViet.WPF.Views;
+    using Unity;
+    using Unity.Lifetime;
+    using VietnameseInput;
 
     public sealed partial class App : Application, IActivationHandler
     {
-        private const string SingleInstanceMutexName = "GoTiengVietFx";
+        internal const string SingleInstanceMutexName = "GoTiengVietFx";
 
         private IUnityContainer _container;
 
@@ -49,34 +61,44 @@ namespace InputMethod.Presentation
 
             this._container = new UnityContainer();
             // Everything is registered as a container-wide singleton. SaveState and OnExit rely on
-            // this to resolve the same view model and store that the windows use.
-            this._container.RegisterType<ActivationWindow>(new ContainerControlledLifetimeManager());
-            this._container.RegisterType<IMainWindowController, MainWindow>(new ContainerControlledLifetimeManager());
-            this._container.RegisterType<IMacroEditorLauncher, MacroEditorLauncher>(new ContainerControlledLifetimeManager());
+            // this to resolve the same view model and store that the windows use. In Unity 5 a
+            // lifetime belongs to one registration, so a class serving several interfaces is
+            // registered once and each interface resolves that registration.
+            this._container.RegisterType<NotifyIconWindow>(new ContainerControlledLifetimeManager());
+            this._container.RegisterFactory<IMessageNotifier>(c => c.Resolve<NotifyIconWindow>());
+            this._container.RegisterFactory<IInputModeSetter>(c => c.Resolve<NotifyIconWindow>());
+            this._container.RegisterType<PopupWindow>(new ContainerControlledLifetimeManager());
+            this._container.RegisterFactory<IMainWindowController>(c => c.Resolve<PopupWindow>());
+            this._container.RegisterType<IMacroEditorLauncher, GoTatWindowService>(new ContainerControlledLifetimeManager());
             this._container.RegisterType<IKeyMapManagerLauncher, KeyMapManagerLauncher>(new ContainerControlledLifetimeManager());
             this._container.RegisterType<ICodeMapConverterLauncher, CodeMapConverterLauncher>(new ContainerControlledLifetimeManager());
-            this._container.RegisterType<IAboutWindowLauncher, AboutWindowLauncher>(new ContainerControlledLifetimeManager());
+            this._container.RegisterType<IAboutWindowLauncher, InfoWindowService>(new ContainerControlledLifetimeManager());
             this._container.RegisterType<IExitService, ExitService>(new ContainerControlledLifetimeManager());
-            this._container.RegisterType<IFileDialog, FileDialog>(new ContainerControlledLifetimeManager());
+            this._container.RegisterType<IFileDialog, FileDialogService>(new ContainerControlledLifetimeManager());
+            this._container.RegisterType<IFolderProvider, UserFolderProvider>(new ContainerControlledLifetimeManager());
+            this._container.RegisterType<DictionaryLoader, DictionaryUtils>(new ContainerControlledLifetimeManager());
+            this._container.RegisterType<ITextProvider, ClipboardTextProvider>(new ContainerControlledLifetimeManager());
+            this._container.RegisterFactory<WordProcessor>(
+                c => new WordProcessor(c.Resolve<DictionaryLoader>(), DictionaryFile.Read(), c.Resolve<ITextProvider>()),
+                new ContainerControlledLifetimeManager());
+            this._container.RegisterType<ISystemInputService, KeyboardHook>(new ContainerControlledLifetimeManager());
+            this._container.RegisterType<ISuggestionView, PopupWindowViewModel>(new ContainerControlledLifetimeManager());
+            this._container.RegisterType<IUsedKeywordsStore, UsedKeywordsFileStore>(new ContainerControlledLifetimeManager());
             this._container.RegisterType<ISuggestionService, SuggestionService>(new ContainerControlledLifetimeManager());
-            this._container.RegisterType<IKeyboardMonitor, KeyboardMonitor>(new ContainerControlledLifetimeManager());
-            this._container.RegisterType<IAppDataLocator, AppDataLocator>(new ContainerControlledLifetimeManager());
-            this._container.RegisterType<ITextOutput, TextOutput>(new ContainerControlledLifetimeManager());
+            this._container.RegisterType<TypingController>(new ContainerControlledLifetimeManager());
             this._container.RegisterType<IKeyMapStore, KeyMapRepository>(new ContainerControlledLifetimeManager());
-            this._container.RegisterType<IMacroStore, MacroRepository>(new ContainerControlledLifetimeManager());
+            this._container.RegisterType<IMacroStore, Config>(new ContainerControlledLifetimeManager());
             this._container.RegisterType<MainViewModel>(new ContainerControlledLifetimeManager());
             this._container.RegisterInstance(typeof(IIconSource), ApplicationIcon.Load(), new ContainerControlledLifetimeManager());
-            this._container.RegisterType<IDictionaryProvider, DictionaryProvider>(new ContainerControlledLifetimeManager());
             this._container.RegisterType<IShutdownService, ShutdownService>(new ContainerControlledLifetimeManager());
             this._container.RegisterType<IHotKeyFactory, HotKeyFactory>(new ContainerControlledLifetimeManager());
             this._container.RegisterType<IProcessWatcher, ProcessWatcher>(new ContainerControlledLifetimeManager());
-            this._container.RegisterType<IMessageNotifier, ActivationWindow>(new ContainerControlledLifetimeManager());
-            this._container.RegisterType<SettingsStore>(new ContainerControlledLifetimeManager());
+            this._container.RegisterType<OptionsStorage>(new ContainerControlledLifetimeManager());
 
-            var mainWindows = this._container.Resolve<MainWindow>();
+            var mainWindows = this._container.Resolve<PopupWindow>();
             var mainWindowViewModel = this._container.Resolve<MainViewModel>();
             mainWindows.DataContext = mainWindowViewModel;
-            var notificationIcon = this._container.Resolve<ActivationWindow>();
+            var notificationIcon = this._container.Resolve<NotifyIconWindow>();
             notificationIcon.DataContext = mainWindowViewModel;
 
             if (ArgumentsHelper.Contains(e.Args, "/ShowMainWindow"))
@@ -110,9 +132,9 @@ namespace InputMethod.Presentation
             mainWindowViewModel.SaveState();
             if (saveSettings)
             {
-                var objectStorageService = this._container.Resolve<SettingsStore>();
+                var objectStorageService = this._container.Resolve<OptionsStorage>();
                 // The key must match the one MainViewModel passes to TryRestore.
-                objectStorageService.Save(this._container.Resolve<MainViewModel>(), "MainWindowViewModel");
+                objectStorageService.SaveOptions(this._container.Resolve<MainViewModel>(), "MainWindowViewModel");
             }
         }
 

@@ -9,9 +9,9 @@ namespace InputMethod.Presentation
     {
         string[] GetKeyMapNames();
 
-        Dictionary<char, KeyFunction> GetKeyMap(string name);
+        Dictionary<char, A.KeyFunctionValue> GetKeyMap(string name);
 
-        void SaveKeyMaps(Dictionary<string, Dictionary<char, KeyFunction>> keyMaps);
+        void SaveKeyMaps(Dictionary<string, Dictionary<char, A.KeyFunctionValue>> keyMaps);
 
         IEnumerable<string> GetKeyMapNamesEnumerable();
     }

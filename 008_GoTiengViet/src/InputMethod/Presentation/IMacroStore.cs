@@ -5,8 +5,8 @@ namespace InputMethod.Presentation
     /// </summary>
     public interface IMacroStore
     {
-        Macro[] GetMacros();
+        A.ReplaceRule[] GetMacros();
 
-        void SetMacros(Macro[] macros);
+        void SetMacros(A.ReplaceRule[] macros);
     }
 }

@@ -4,6 +4,9 @@ namespace InputMethod.Presentation
     using System.Collections.Generic;
     using System.IO;
     using System.Security;
+    using A;
+    using GoTiengViet.Utils;
+    using VietnameseInput;
 
     /// <summary>
     /// Loads KieuGo.ini from the data directory once, in the constructor. Later calls work on that
@@ -11,36 +14,36 @@ namespace InputMethod.Presentation
     /// </summary>
     public sealed class KeyMapRepository : IKeyMapStore
     {
-        private readonly IAppDataLocator _objectStorageService;
-        private KeyMapTree _keyMapStorage;
+        private readonly IFolderProvider _objectStorageService;
+        private EditableKeyMappingStorage _keyMapStorage;
 
-        public KeyMapRepository(IAppDataLocator objectStorageService)
+        public KeyMapRepository(IFolderProvider objectStorageService)
         {
             this._objectStorageService = objectStorageService;
-            this._keyMapStorage = KeyMapSerializer.Load(this.GetStorageFilePath());
+            this._keyMapStorage = GoTiengVietUtils.GetKeyMappingStorage(this.GetStorageFilePath());
         }
 
         private string GetStorageFilePath()
         {
-            var localPath = Path.Combine(this._objectStorageService.DataDirectory, "KieuGo.ini");
+            var localPath = Path.Combine(this._objectStorageService.Folder, "KieuGo.ini");
             return localPath;
         }
 
         public string[] GetKeyMapNames()
         {
-            return this._keyMapStorage.GetKeyMapNames();
+            return this._keyMapStorage.GetInputMethodList();
         }
 
-        public Dictionary<char, KeyFunction> GetKeyMap(string name)
+        public Dictionary<char, KeyFunctionValue> GetKeyMap(string name)
         {
-            return this._keyMapStorage.GetKeyMap(name);
+            return this._keyMapStorage.GetKeyFunction(name);
         }
 
-        public void SaveKeyMaps(Dictionary<string, Dictionary<char, KeyFunction>> keyMaps)
+        public void SaveKeyMaps(Dictionary<string, Dictionary<char, KeyFunctionValue>> keyMaps)
         {
             // The in-memory tree is updated before the write. If access is denied, the changes
             // last for this session but are not persisted. Other IO errors propagate.
-            this._keyMapStorage.SetCustomKeyMaps(keyMaps);
+            this._keyMapStorage.SetInputMethodList(keyMaps);
 
             var path = this.GetStorageFilePath();
             var directory = Path.GetDirectoryName(path);
@@ -52,7 +55,7 @@ namespace InputMethod.Presentation
                 }
 
                 // Only the custom tree is written to the file.
-                KeyMapSerializer.Save(path, this._keyMapStorage.CustomSettingTree);
+                GoTiengVietUtils.InputMethodsStringToFile(path, this._keyMapStorage.CustomSettingTree);
             }
             catch (UnauthorizedAccessException)
             {
@@ -67,7 +70,7 @@ namespace InputMethod.Presentation
         /// </summary>
         public IEnumerable<string> GetKeyMapNamesEnumerable()
         {
-            return this._keyMapStorage.GetCustomKeyMapNames();
+            return this._keyMapStorage.GetCustomInputMethodList();
         }
     }
 }

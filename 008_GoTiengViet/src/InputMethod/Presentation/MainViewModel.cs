@@ -4,6 +4,14 @@ namespace InputMethod.Presentation
     using System.Collections.Generic;
     using System.Collections.ObjectModel;
     using System.Linq;
+    using A;
+    using GoTiengViet.Utils;
+    using GoTiengViet.Win32;
+    using GoTiengViet.WPF.ViewModels;
+    using MineLor;
+    using MineLor.ViewModelSupports;
+    using MineLor.Win32;
+    using VietnameseInput;
 
     /// <summary>
     /// View model bound to both the main window and the tray icon. It pushes every selection
@@ -21,13 +29,13 @@ namespace InputMethod.Presentation
         private readonly IKeyMapStore _keyMapService;
         private readonly IKeyMapManagerLauncher _keyMapManagementModalDialog;
         private readonly IMacroStore _macroService;
-        private readonly SettingsStore _objectStorageService;
+        private readonly OptionsStorage _objectStorageService;
 
         /// <summary>
         /// Built once in the constructor and handed to the converter, so the converter and the
         /// active code map read the same code maps.
         /// </summary>
-        private readonly SuggestionFilter _codeMapStorage;
+        private readonly BangMaMutable _codeMapStorage;
 
         // ReSharper disable InconsistentNaming
         private string _activeKeyMap;
@@ -55,7 +63,7 @@ namespace InputMethod.Presentation
             }
         }
 
-        [CodeBehindProperty]
+        [SettingMember]
         public string ActiveKeyMap
         {
             get { return this._activeKeyMap; }
@@ -78,13 +86,18 @@ namespace InputMethod.Presentation
             var keymap = this._keyMapService.GetKeyMap(this._activeKeyMap);
             if (keymap == null)
             {
-                this.ActiveKeyMap = "Telex 2";
+                // Falls back only once: without the default key map too, the active one stays
+                // unchanged.
+                if (this._activeKeyMap != GoTiengVietUtils.DefaultInputMethod)
+                {
+                    this.ActiveKeyMap = GoTiengVietUtils.DefaultInputMethod;
+                }
                 return;
             }
 
             // The description is computed only after the key map is found, so it never describes a
             // missing key map.
-            this.ActiveKeyMapDescription = KeyMapSerializer.ToDescription(keymap);
+            this.ActiveKeyMapDescription = GoTiengVietUtils.ToString(keymap);
             this.InputMethodService.InputProcessor.KeyMap = keymap;
         }
 
@@ -116,7 +129,7 @@ namespace InputMethod.Presentation
             }
         }
 
-        [CodeBehindProperty]
+        [SettingMember]
         public string ActiveCodeMap
         {
             get { return this._activeCodeMap; }
@@ -127,12 +140,12 @@ namespace InputMethod.Presentation
 
                 // This is the same storage the converter uses, so a name from CodeMapNames
                 // resolves the same way in both.
-                var codeMap = this._codeMapStorage.GetCodeMap(value);
+                var codeMap = this._codeMapStorage.GetBangMa(value);
                 this.InputMethodService.CodeMap = codeMap;
             }
         }
 
-        [CodeBehindProperty]
+        [SettingMember]
         public string CustomMiddleFinalSyllables
         {
             // ReSharper disable ConvertPropertyToExpressionBody
@@ -141,7 +154,7 @@ namespace InputMethod.Presentation
             {
                 // The composer is updated before the field is stored. If this call throws, the
                 // property keeps its old value and raises no change.
-                this.InputMethodService.InputProcessor.SyllableComposer.ChangeMiddleFinalSyllables(value);
+                this.InputMethodService.InputProcessor.SyllableComposer.SetCustomWords(value);
                 this._customMiddleFinalSyllables = value;
                 this.OnPropertyChanged("CustomMiddleFinalSyllables");
             }
@@ -149,7 +162,7 @@ namespace InputMethod.Presentation
         }
 
         private bool _isAdvancedOptionsVisible;
-        [CodeBehindProperty]
+        [SettingMember]
         public bool IsAdvancedOptionsVisible
         {
             get { return this._isAdvancedOptionsVisible; }
@@ -164,9 +177,9 @@ namespace InputMethod.Presentation
             }
         }
 
-        private TabsViewModel _visibleTabsViewModel;
-        [ViewModel]
-        public TabsViewModel VisibleTabsViewModel
+        private VisibleTabsViewModel _visibleTabsViewModel;
+        [SettingProperty]
+        public VisibleTabsViewModel VisibleTabsViewModel
         {
             get { return this._visibleTabsViewModel; }
             private set
@@ -180,9 +193,9 @@ namespace InputMethod.Presentation
             }
         }
 
-        private ConverterViewModel _codeMapConverterViewModel;
-        [ViewModel]
-        public ConverterViewModel CodeMapConverterViewModel
+        private BasicOptionsViewModel _codeMapConverterViewModel;
+        [SettingProperty]
+        public BasicOptionsViewModel CodeMapConverterViewModel
         {
             get { return this._codeMapConverterViewModel; }
             private set
@@ -196,9 +209,9 @@ namespace InputMethod.Presentation
             }
         }
 
-        private IInputMethod _inputMethodService;
-        [ViewModel]
-        public IInputMethod InputMethodService
+        private TypingController _inputMethodService;
+        [SettingProperty]
+        public TypingController InputMethodService
         {
             get { return this._inputMethodService; }
             private set
@@ -212,9 +225,15 @@ namespace InputMethod.Presentation
             }
         }
 
-        private IHotKey _convertCodeMapHotKey;
-        [CodeBehindProperty]
-        public IHotKey ConvertCodeMapHotKey
+        /// <summary>
+        /// Turns typing off while a program without Unicode input is in front.
+        /// </summary>
+        [SettingProperty]
+        public IProcessWatcher ProcessWatcher { get; private set; }
+
+        private IHotKeyItem _convertCodeMapHotKey;
+        [SettingMember]
+        public IHotKeyItem ConvertCodeMapHotKey
         {
             get { return this._convertCodeMapHotKey; }
             private set
@@ -233,7 +252,7 @@ namespace InputMethod.Presentation
         /// the restore below, because they write into it.
         /// </summary>
         public MainViewModel(
-            IInputMethod inputMethodService,
+            TypingController inputMethodService,
             IMainWindowController windowManager,
             IMacroEditorLauncher macroEditorModalDialog,
             IAboutWindowLauncher aboutDialogModalDialog,
@@ -243,10 +262,12 @@ namespace InputMethod.Presentation
             IKeyMapStore keyMapService,
             IKeyMapManagerLauncher keyMapManagementModalDialog,
             IMacroStore macroService,
-            SettingsStore objectStorageService,
-            IHotKeyFactory hotKeyService)
+            OptionsStorage objectStorageService,
+            IHotKeyFactory hotKeyService,
+            IProcessWatcher processWatcher)
         {
-            this._codeMapStorage = CodeMapFactory.Create(null);
+            this.ProcessWatcher = processWatcher;
+            this._codeMapStorage = BangMa.GetBangMaStorage(null);
             this._keyMapManagementModalDialog = keyMapManagementModalDialog;
             this._macroService = macroService;
             this._objectStorageService = objectStorageService;
@@ -262,13 +283,13 @@ namespace InputMethod.Presentation
 
             this.KeyMapNames = this._keyMapService.GetKeyMapNames();
 
-            this.CodeMapNames = this._codeMapStorage.GetNames();
+            this.CodeMapNames = this._codeMapStorage.GetCodeMapList();
 
             this.InputMethodService.InputProcessor.Macros = this._macroService.GetMacros();
 
-            this.VisibleTabsViewModel = new TabsViewModel();
+            this.VisibleTabsViewModel = new VisibleTabsViewModel();
 
-            this.CodeMapConverterViewModel = new ConverterViewModel(this._openFileDialog, this._windowService);
+            this.CodeMapConverterViewModel = new BasicOptionsViewModel(this._openFileDialog, this._windowService);
             // The converter receives the same name array and storage, so its lists match the main
             // window's.
             this.CodeMapConverterViewModel.CodeMapNames = this.CodeMapNames;
@@ -279,7 +300,7 @@ namespace InputMethod.Presentation
             this.ConvertCodeMapHotKey = hotKeyService.Create();
 
             // Hotkey dùng chung chuyển đổi bảng mã
-            this.InputMethodService.AddHotKey(new KeyMapHotKeyHandler(
+            this.InputMethodService.AddHotKey(new HotKeyBinding(
                 this.ConvertCodeMapHotKey,
                 () =>
                     {
@@ -289,10 +310,10 @@ namespace InputMethod.Presentation
 
             // The key "MainWindowViewModel" must match the one App saves under. Defaults apply
             // only when nothing could be restored.
-            if (!this._objectStorageService.TryRestore(this, "MainWindowViewModel"))
+            if (!this._objectStorageService.RestoreOptions(this, "MainWindowViewModel"))
             {
-                this.ActiveKeyMap = "Telex 2";
-                this.ActiveCodeMap = "Unicode";
+                this.ActiveKeyMap = GoTiengVietUtils.DefaultInputMethod;
+                this.ActiveCodeMap = BangMa.Unicode;
                 this.InputMethodService.IsEnabled = true;
             }
         }
@@ -312,7 +333,10 @@ namespace InputMethod.Presentation
                 this.UpdateKeyMapNames(keymaps);
                 this.SetActiveKeyMap();
             });
-            var window = new KeyMapManagerWindow(defaultKeyMaps, keymaps, command);
+            var window = new GoTiengViet.Views.KeyMapManagementWindow
+            {
+                DataContext = new GoTiengViet.ViewModels.KeyMapManagementWindowViewModel(defaultKeyMaps, keymaps, command)
+            };
             this._keyMapManagementModalDialog.Launch(window);
         }
 
@@ -320,27 +344,27 @@ namespace InputMethod.Presentation
         /// Copies each key map into editable entries, so the dialog never changes the stored
         /// dictionaries directly.
         /// </summary>
-        private ObservableCollection<KeyMapItem> ConvertKeyMapDictionaryToViewModel(IEnumerable<string> names)
+        private ObservableCollection<MapDefinitionViewModel> ConvertKeyMapDictionaryToViewModel(IEnumerable<string> names)
         {
-            var keyMapsCollection = new ObservableCollection<KeyMapItem>();
+            var keyMapsCollection = new ObservableCollection<MapDefinitionViewModel>();
             foreach (var name in names)
             {
                 var keys = this._keyMapService.GetKeyMap(name);
-                var keyMapCollection = new ObservableCollection<KeyMapEntry>();
+                var keyMapCollection = new ObservableCollection<MapKeyViewModel>();
                 foreach (var key in keys)
                 {
-                    keyMapCollection.Add(new KeyMapEntry { Char = key.Key, Function = key.Value });
+                    keyMapCollection.Add(new MapKeyViewModel(key.Key, key.Value));
                 }
 
-                keyMapsCollection.Add(new KeyMapItem { Name = name, Keys = keyMapCollection });
+                keyMapsCollection.Add(new MapDefinitionViewModel { Name = name, Keys = keyMapCollection });
             }
 
             return keyMapsCollection;
         }
 
-        private void UpdateKeyMapNames(IEnumerable<KeyMapItem> keymaps)
+        private void UpdateKeyMapNames(IEnumerable<MapDefinitionViewModel> keymaps)
         {
-            var names = new Dictionary<string, Dictionary<char, KeyFunction>>();
+            var names = new Dictionary<string, Dictionary<char, KeyFunctionValue>>();
             foreach (var keymap in keymaps)
             {
                 // An empty name is written back onto the item as "Không tên" before deduplication.
@@ -359,7 +383,7 @@ namespace InputMethod.Presentation
                     name = string.Format("{0} ({1})", keymap.Name, index);
                 }
 
-                var ckeys = new Dictionary<char, KeyFunction>();
+                var ckeys = new Dictionary<char, KeyFunctionValue>();
                 foreach (var key in keymap.Keys)
                 {
                     // Dictionary.Add throws ArgumentException on a repeated Char within one map,
@@ -383,18 +407,17 @@ namespace InputMethod.Presentation
         {
             // The editor works on duplicates, so live macros stay untouched until the apply
             // command runs.
-            var macros = new ObservableCollection<Macro>(this.InputMethodService.InputProcessor.Macros.Select(n => n.Duplicate()));
+            var macros = new ObservableCollection<ReplaceRule>(this.InputMethodService.InputProcessor.Macros.Select(n => n.Clone()));
             var command = new Microsoft.Expression.Interactivity.Core.ActionCommand(() =>
             {
                 // Macros that fail Validate are discarded, both for the live processor and for
                 // what is stored.
                 this.InputMethodService.InputProcessor.Macros =
-                    macros.Where(n => n.Validate()).ToArray();
+                    macros.Where(n => n.IsValid()).ToArray();
 
                 this._macroService.SetMacros(this.InputMethodService.InputProcessor.Macros);
             });
-            var window = new MacroEditorWindow(command, macros, this._openFileDialog);
-            this._macroEditorModalDialog.Launch(window);
+            this._macroEditorModalDialog.Launch(new MacrosViewModel(command, macros, this._openFileDialog));
         }
 
         /// <summary>
@@ -470,9 +493,10 @@ namespace InputMethod.Presentation
                 return new Microsoft.Expression.Interactivity.Core.ActionCommand(() =>
                 {
                     // Xóa cấu hình (có thể xóa file để được kết quả tương tự nhưng phiền hơn)
-                    this._objectStorageService.Reset();
+                    this._objectStorageService.RestoreDefaultOptions();
 
-                    // Gửi lệnh khởi động lại
+                    // Gửi lệnh khởi động lại, sau khi nhường quyền chạy cho tiến trình mới
+                    SingleInstance<App>.Release();
                     System.Diagnostics.Process.Start(System.Reflection.Assembly.GetEntryAssembly().Location, "/ShowMainWindow");
 
                     // Thoát (không lưu cấu hình trong bộ nhớ)
@@ -487,12 +511,12 @@ namespace InputMethod.Presentation
             {
                 // Offered only on Windows major version 6 or later when OsInfo reports a Limited
                 // elevation type.
-                return new ElevatedRestartCommand(
+                return new ActionCommand(
                     () =>
                     {
                         var startInfo = new System.Diagnostics.ProcessStartInfo
                         {
-                            FileName = ElevationHelper.GetApplicationPath(),
+                            FileName = AppPath.GetLocation(),
                             UseShellExecute = true,
                             WorkingDirectory = Environment.CurrentDirectory,
                             Verb = "runas"
@@ -501,18 +525,19 @@ namespace InputMethod.Presentation
                         {
                             // If the start fails, for instance because the elevation prompt is
                             // declined, this instance keeps running.
+                            SingleInstance<App>.Release();
                             System.Diagnostics.Process.Start(startInfo);
                         }
                         catch (Exception)
                         {
-                            // ignore
+                            SingleInstance<App>.Acquire(App.SingleInstanceMutexName);
                             return;
                         }
 
                         // Thoát (không lưu cấu hình trong bộ nhớ)
                         System.Windows.Application.Current.Shutdown();
                     },
-                    () => Environment.OSVersion.Version.Major >= 6 && OsInfo.GetElevationType() == WindowsVersionKind.Limited);
+                    () => Environment.OSVersion.Version.Major >= 6 && ProcessElevation.GetElevationType() == KK.C);
             }
         }
 
@@ -525,7 +550,7 @@ namespace InputMethod.Presentation
             var suggestionService = this.InputMethodService.SuggestionService;
             if (suggestionService != null && suggestionService.IsSuggestionEnabled)
             {
-                suggestionService.Reload();
+                suggestionService.SaveUsedKeywords();
             }
         }
 

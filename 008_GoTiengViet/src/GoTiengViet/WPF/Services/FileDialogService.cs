@@ -6,7 +6,7 @@ namespace GoTiengViet.WPF.Services
     /// Implementation of <see cref="IFileDialogService"/> that uses the standard <see cref="OpenFileDialog"/> and 
     /// <see cref="SaveFileDialog"/> classes.
     /// </summary>
-    public sealed class FileDialogService : IFileDialogService
+    public sealed class FileDialogService : IFileDialogService, InputMethod.Presentation.IFileDialog
     {
         #region Fields & Properties
 

@@ -5,16 +5,11 @@ using System.Diagnostics.CodeAnalysis;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
-using GoTiengViet.Macros.XikyDefinitionFile;
-using GoTiengViet.Utils;
-using GoTiengViet.WPF.ViewModels;
-using GoTiengViet.WPF.Views;
+using A;
+using InputMethod.Presentation;
+using MineLor;
 using Microsoft.Expression.Interactivity.Core;
 using Microsoft.Practices.Composite.Presentation.Commands;
-using MineLor.WPF;
-using MineLor.WPF.Helpers;
-using MineLor.Win32;
-using GoTiengViet.Platform.Win32;
 
 #endregion
 
@@ -26,12 +21,18 @@ namespace GoTiengViet.WPF.ViewModels
     /// </summary>
     public sealed class MacrosViewModel : ViewModelBase
     {
-        private readonly FileDialogService _fileDialog;
+        /// <summary>
+        /// Macro files are read as settings lines; comments, blank lines and lines without a
+        /// separator are left out.
+        /// </summary>
+        private const IniFile.LoadOptions MacroFileOptions = IniFile.LoadOptions.SkipComments | IniFile.LoadOptions.SkipBlankLines | IniFile.LoadOptions.SkipBareLines;
+
+        private readonly IFileDialog _fileDialog;
         private readonly ICommand _saveAndCloseCommand;
         private readonly ICommand _saveCommand;
-        private ObservableCollection<DefinitionViewModel> _Macros;
+        private ObservableCollection<ReplaceRule> _Macros;
 
-        public MacrosViewModel(ICommand saveCommand, ObservableCollection<DefinitionViewModel> macros, FileDialogService fileDialog)
+        public MacrosViewModel(ICommand saveCommand, ObservableCollection<ReplaceRule> macros, IFileDialog fileDialog)
         {
             _fileDialog = fileDialog;
             _saveCommand = saveCommand;
@@ -44,7 +45,7 @@ namespace GoTiengViet.WPF.ViewModels
             _saveAndCloseCommand = saveAndCloseCommand;
         }
 
-        public ObservableCollection<DefinitionViewModel> Macros
+        public ObservableCollection<ReplaceRule> Macros
         {
             get { return _Macros; }
             private set
@@ -54,7 +55,7 @@ namespace GoTiengViet.WPF.ViewModels
                 if(canUpdate)
                 {
                     _Macros = value;
-                    RaisePropertyChanged("Macros");
+                    OnPropertyChanged("Macros");
                 }
             }
         }
@@ -78,8 +79,8 @@ namespace GoTiengViet.WPF.ViewModels
             if(result)
             {
                 // This format separates name and value with ':' and is read one file at a time.
-                var unikeyLoader = new DefinitionFileLoader { Separator = ':' , MaxLineScan = DefinitionFileLoader.LineScan.Max};
-                var definitionSettings = unikeyLoader.LoadFile(_fileDialog.FileName);
+                var unikeyLoader = new IniFile(MacroFileOptions) { EqualSign = ':' };
+                var definitionSettings = unikeyLoader.Load(_fileDialog.FileName);
                 AddMacros(definitionSettings);
             }
         }
@@ -104,10 +105,10 @@ namespace GoTiengViet.WPF.ViewModels
             {
                 // This format separates name and value with '='. Several files may be picked, and
                 // each is read separately.
-                var winVnLoader = new DefinitionFileLoader { Separator = '=' , MaxLineScan = DefinitionFileLoader.LineScan.Max};
+                var winVnLoader = new IniFile(MacroFileOptions) { EqualSign = '=' };
                 foreach(var file in _fileDialog.FileNames)
                 {
-                    var definitionSettings = winVnLoader.LoadFile(file, "Macro Definitions");
+                    var definitionSettings = winVnLoader.LoadNode(file, "Macro Definitions");
                     // A file the loader returns null for is skipped, and the remaining files still
                     // import.
                     if(definitionSettings != null) AddMacros(definitionSettings);
@@ -115,13 +116,13 @@ namespace GoTiengViet.WPF.ViewModels
             }
         }
 
-        private void AddMacros(DefinitionSettings definitionSettings)
+        private void AddMacros(Node definitionSettings)
         {
-            foreach(Definition definition in definitionSettings.Settings)
+            foreach(Setting definition in definitionSettings.Settings)
             {
                 // Entries are appended, and existing shortcuts stay as they are, even duplicates.
                 // The value is cast to string, so a non-string value throws.
-                Macros.Add(new DefinitionViewModel(definition.Name, (string)definition.Value));
+                Macros.Add(new ReplaceRule(definition.Name, (string)definition.Value));
             }
         }
     }

@@ -1,13 +1,9 @@
 using System;
 using System.Windows.Input;
-using Hardcodet.Wpf.TaskbarNotification;
+using InputMethod.Presentation;
 using Microsoft.Expression.Interactivity.Core;
-using Microsoft.Practices.Unity;
-using GoTiengViet.Core;
-using GoTiengViet.Platform;
-using GoTiengViet.WPF.Services;
-using MineLor.IniManager;
-using GoTiengViet.WPF.Views;
+using GoTiengViet.Win32;
+using MineLor;
 
 namespace GoTiengViet.WPF.ViewModels
 {
@@ -17,14 +13,14 @@ namespace GoTiengViet.WPF.ViewModels
     /// </summary>
     public sealed class BasicOptionsViewModel : ViewModelBase
     {
-        private readonly IFileDialogService fileDialogService;
-        private readonly INotificationService mainBalloonService;
+        private readonly IFileDialog fileDialogService;
+        private readonly IMessageNotifier mainBalloonService;
 
-        public BasicOptionsViewModel( IFileDialogService fileDialogService, INotificationService mainBalloonService )
+        public BasicOptionsViewModel( IFileDialog fileDialogService, IMessageNotifier mainBalloonService )
         {
             this.fileDialogService = fileDialogService;
             this.mainBalloonService = mainBalloonService;
-            Converter = new CodeMapConverter();
+            Converter = new PlatformClipboard();
         }
 
         #region Properties
@@ -33,8 +29,8 @@ namespace GoTiengViet.WPF.ViewModels
         /// Saved as a nested INI node named after this property, so renaming it drops stored
         /// converter settings.
         /// </summary>
-        [SavedOptionGroup]
-        public CodeMapConverter Converter {
+        [SettingProperty]
+        public PlatformClipboard Converter {
             get;
             private set;
         }
@@ -57,7 +53,7 @@ namespace GoTiengViet.WPF.ViewModels
 
         bool m_IsAdvancedOptionsVisible;
 
-        [SavedOption]
+        [SettingMember]
         public bool IsAdvancedOptionsVisible {
             get { return m_IsAdvancedOptionsVisible; }
             set {
@@ -73,7 +69,7 @@ namespace GoTiengViet.WPF.ViewModels
 
         bool m_IsConvertFile;
 
-        [SavedOption]
+        [SettingMember]
         public bool IsConvertFile
         {
             get { return m_IsConvertFile; }
@@ -90,7 +86,7 @@ namespace GoTiengViet.WPF.ViewModels
 
         string m_SourceFile;
 
-        [SavedOption]
+        [SettingMember]
         public string SourceFile {
             get { return m_SourceFile; }
             set {
@@ -105,7 +101,7 @@ namespace GoTiengViet.WPF.ViewModels
 
         string m_DestinationFile;
 
-        [SavedOption]
+        [SettingMember]
         public string DestinationFile {
             get { return m_DestinationFile; }
             set {
@@ -180,8 +176,8 @@ namespace GoTiengViet.WPF.ViewModels
         void ExecuteDetectSourceCodeMapCommand() {
             // Both maps are set to the detected one, so a convert right after detection maps the
             // text onto itself until the destination is changed.
-            Converter.DestinationCodeMap = Converter.SoureCodeMap = Converter.DetectSourceCodeMap();
-            mainBalloonService.ShowBalloonTip("Bảng mã tìm được", Converter.DestinationCodeMap, BalloonIcon.Info);
+            Converter.SoureCodeMap = Converter.GetText();
+            mainBalloonService.ShowBalloon("Bảng mã tìm được", Converter.SoureCodeMap, BalloonIcon.Info);
         }
 
         /// <summary>
@@ -198,13 +194,13 @@ namespace GoTiengViet.WPF.ViewModels
 				{
 					Converter.Convert();
 				}
-                mainBalloonService.ShowBalloonTip("Đã chuyển mã xong", String.Format("{0} -> {1}", Converter.SoureCodeMap, Converter.DestinationCodeMap), BalloonIcon.Info);
+                mainBalloonService.ShowBalloon("Đã chuyển mã xong", String.Format("{0} -> {1}", Converter.SoureCodeMap, Converter.DestinationCodeMap), BalloonIcon.Info);
             }
             catch (System.IO.FileNotFoundException ex) {
-                mainBalloonService.ShowBalloonTip("Chuyển mã bị lỗi", ex.Message, BalloonIcon.Error);
+                mainBalloonService.ShowBalloon("Chuyển mã bị lỗi", ex.Message, BalloonIcon.Error);
             }
             catch (Exception) {
-                mainBalloonService.ShowBalloonTip("Chuyển mã bị lỗi", String.Format("{0} -> {1}", Converter.SoureCodeMap, Converter.DestinationCodeMap), BalloonIcon.Error);
+                mainBalloonService.ShowBalloon("Chuyển mã bị lỗi", String.Format("{0} -> {1}", Converter.SoureCodeMap, Converter.DestinationCodeMap), BalloonIcon.Error);
             }
         }
 
@@ -216,11 +212,11 @@ namespace GoTiengViet.WPF.ViewModels
 			try
 			{
 				Converter.Convert();
-				mainBalloonService.ShowBalloonTip("Đã chuyển mã xong", String.Format("{0} -> {1}", Converter.SoureCodeMap, Converter.DestinationCodeMap), BalloonIcon.Info);
+				mainBalloonService.ShowBalloon("Đã chuyển mã xong", String.Format("{0} -> {1}", Converter.SoureCodeMap, Converter.DestinationCodeMap), BalloonIcon.Info);
 			}
 			catch (Exception)
 			{
-				mainBalloonService.ShowBalloonTip("Chuyển mã bị lỗi", String.Format("{0} -> {1}", Converter.SoureCodeMap, Converter.DestinationCodeMap), BalloonIcon.Error);
+				mainBalloonService.ShowBalloon("Chuyển mã bị lỗi", String.Format("{0} -> {1}", Converter.SoureCodeMap, Converter.DestinationCodeMap), BalloonIcon.Error);
 			}
 		}
         /// <summary>

@@ -1,14 +1,6 @@
 using System;
 using System.Reflection;
-using System.Runtime.Remoting.Services;
 using System.Windows.Data;
-using Microsoft.Expression.Interactivity.Core;
-using Microsoft.Practices.Unity;
-using GoTiengViet.Core;
-using GoTiengViet.Platform;
-using GoTiengViet.WPF.Services;
-using MineLor.IniManager;
-using GoTiengViet.WPF.Views;
 
 namespace GoTiengViet.WPF.ViewModels
 {

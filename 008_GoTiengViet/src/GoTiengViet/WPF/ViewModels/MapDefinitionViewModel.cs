@@ -2,7 +2,6 @@
 
 using System.Collections.ObjectModel;
 using System.Windows;
-using GoTiengViet.Macros.XikyDefinitionFile;
 
 #endregion
 

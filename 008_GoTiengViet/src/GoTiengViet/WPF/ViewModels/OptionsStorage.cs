@@ -1,23 +1,20 @@
 using System;
 using System.Reflection;
 using System.Security;
-using Microsoft.Practices.Unity;
-using GoTiengViet.Core;
-using GoTiengViet.Platform;
-using GoTiengViet.WPF.Services;
-using MineLor.IniManager;
+using MineLor;
+using VietnameseInput;
 
 namespace GoTiengViet.WPF.ViewModels
 {
     public sealed class OptionsStorage
     {
-        readonly AppEnvironment env;
+        readonly IFolderProvider env;
         /// <summary>
         /// Serializers are tried in order before the IOptionValue and plain-value fallbacks.
         /// </summary>
         IValueSerializer[] serializers = new IValueSerializer[] { new IntCollectionSerializer() };
 
-        public OptionsStorage(AppEnvironment env)
+        public OptionsStorage(IFolderProvider env)
         {
             this.env = env;
         }
@@ -28,7 +25,7 @@ namespace GoTiengViet.WPF.ViewModels
         /// </summary>
         public void SaveOptions(object dataContext, string section)
         {
-            IniSection ini = new IniSection
+            Node ini = new Node
             {
                 Name = section
             };
@@ -42,7 +39,7 @@ namespace GoTiengViet.WPF.ViewModels
 				{
 					System.IO.Directory.CreateDirectory(directoryName);
 				}
-                writer.Write(ini, filePath, true);
+                writer.Save(ini, filePath, true);
             }
             catch (UnauthorizedAccessException)
             { }
@@ -52,14 +49,14 @@ namespace GoTiengViet.WPF.ViewModels
 
         string GetOptionsFilePath()
         {
-            return System.IO.Path.Combine(env.EnvironmentPath, "LuaChon.ini");
+            return System.IO.Path.Combine(env.Folder, "LuaChon.ini");
         }
 
         /// <summary>
         /// Walks public instance properties: groups recurse into a child node, readable and
         /// writable options become key/value pairs.
         /// </summary>
-        void SaveOptions(IniSection parentNode, object model)
+        void SaveOptions(Node parentNode, object model)
         {
             if (model == null) return;
 
@@ -67,17 +64,17 @@ namespace GoTiengViet.WPF.ViewModels
 
             foreach (var property in type.GetProperties(BindingFlags.Public | BindingFlags.Instance))
             {
-                if (property.IsDefined(typeof(SavedOptionGroupAttribute), false) && property.CanRead)
+                if (property.IsDefined(typeof(SettingPropertyAttribute), false) && property.CanRead)
                 {
                     var obj = property.GetValue(model, null);
 
                     // A group with a null value still adds an empty node, because the recursive
                     // call returns on null.
-                    var node = parentNode.Nodes.AddNode(property.Name);
+                    var node = parentNode.Nodes.AddNew(property.Name);
 
                     SaveOptions(node, obj);
                 }
-                else if (property.IsDefined(typeof(SavedOptionAttribute), false) && property.CanRead && property.CanWrite)
+                else if (property.IsDefined(typeof(SettingMemberAttribute), false) && property.CanRead && property.CanWrite)
                 {
                     var obj = property.GetValue(model, null);
                     bool isSuccess = false;
@@ -85,22 +82,22 @@ namespace GoTiengViet.WPF.ViewModels
                     {
                         if (serializer.Handles(obj))
                         {
-                            parentNode.AddPair(property.Name, serializer.ToStringValue(obj));
+                            parentNode.SetValue(property.Name, serializer.ToStringValue(obj));
                             isSuccess = true;
                             break;
                         }
                     }
                     if (isSuccess == false)
                     {
-                        if (obj is IOptionValue)
+                        if (obj is ITextConvertible)
                         {
-                            parentNode.AddPair(property.Name, ((IOptionValue)obj).ToPrimitive());
+                            parentNode.SetValue(property.Name, ((ITextConvertible)obj).ToText());
                         }
                         else
                         {
                             // Plain values are written as-is and rely on the INI writer to turn
                             // them into text.
-                            parentNode.AddPair(property.Name, obj);
+                            parentNode.SetValue(property.Name, obj);
                         }
                     }
                 }
@@ -108,18 +105,19 @@ namespace GoTiengViet.WPF.ViewModels
         }
 
         /// <summary>
-        /// Returns false when no options file exists, leaving the model at its defaults.
+        /// Returns false when no options file or no section of that name exists, leaving the model
+        /// at its defaults.
         /// </summary>
         public bool RestoreOptions(object dataContext, string section)
         {
-            IniFile iniFile = new IniFile(IniFile.ParseMode.Sections);
+            IniFile iniFile = new IniFile(IniFile.LoadOptions.SectionDot);
             string iniDatabasePath = GetOptionsFilePath();
             if (System.IO.File.Exists(iniDatabasePath))
             {
-                var node = iniFile.Read(iniDatabasePath).GetSection(section);
+                var node = iniFile.Load(iniDatabasePath).GetNode(section);
                 RestoreOptions(node, dataContext);
 
-                return true;
+                return node != null;
             }
             return false;
         }
@@ -128,7 +126,7 @@ namespace GoTiengViet.WPF.ViewModels
         /// Restore mutates the current object for serializer and IOptionValue cases, so those
         /// properties must already hold an instance; other types are replaced through the setter.
         /// </summary>
-        void RestoreOptions(IniSection parentNode, object model)
+        void RestoreOptions(Node parentNode, object model)
         {
             if (parentNode == null || model == null) return;
 
@@ -136,17 +134,17 @@ namespace GoTiengViet.WPF.ViewModels
 
             foreach (var property in type.GetProperties(BindingFlags.Public | BindingFlags.Instance))
             {
-                if (property.IsDefined(typeof(SavedOptionGroupAttribute), false))
+                if (property.IsDefined(typeof(SettingPropertyAttribute), false))
                 {
                     if (property.CanRead)
                     {
                         var obj = property.GetValue(model, null);
-                        var node = parentNode.GetSection(property.Name);
+                        var node = parentNode.GetNode(property.Name);
                         RestoreOptions(node, obj);
 
                     }
                 }
-                else if (property.IsDefined(typeof(SavedOptionAttribute), false) && property.CanRead && property.CanWrite)
+                else if (property.IsDefined(typeof(SettingMemberAttribute), false) && property.CanRead && property.CanWrite)
                 {
                     var obj = property.GetValue(model, null);
                     // A key missing from the file yields null and leaves the property unchanged.
@@ -165,9 +163,9 @@ namespace GoTiengViet.WPF.ViewModels
                         }
                         if (isSuccess == false)
                         {
-                            if (obj is IOptionValue)
+                            if (obj is ITextConvertible)
                             {
-                                ((IOptionValue)obj).FromString(options);
+                                ((ITextConvertible)obj).FromText(options);
                             }
                             else
                             {

@@ -52,7 +52,8 @@ namespace GoTiengViet.WPF.ViewModels
         public void VerifyPropertyName(string propertyName) {
             // Verify that the property name matches a real,  
             // public, instance property on this object.
-            if (TypeDescriptor.GetProperties(this)[propertyName] == null) {
+            // An indexer is named "Item", and "Item[]" tells WPF that every index changed.
+            if (TypeDescriptor.GetProperties(this)[propertyName] == null && GetType().GetProperty(propertyName.TrimEnd('[', ']')) == null) {
                 // Only runs in DEBUG builds; in release a wrong name passes silently and bindings
                 // on it never update.
                 string msg = "Invalid property name: " + propertyName;

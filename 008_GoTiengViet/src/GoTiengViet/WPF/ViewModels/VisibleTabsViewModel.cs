@@ -2,7 +2,6 @@ using System;
 using System.CodeDom.Compiler;
 using System.Collections.ObjectModel;
 using MineLor;
-using GoTiengViet.WPF.Services;
 namespace GoTiengViet.WPF.ViewModels
 {
     /// <summary>
@@ -21,7 +20,7 @@ namespace GoTiengViet.WPF.ViewModels
             VisibleTabs = tabs;
         }
 
-        [SavedOption]
+        [SettingMember]
         public ObservableCollection<int> VisibleTabs
         {
             get { return m_VisibleTabs; }
@@ -76,7 +75,7 @@ namespace GoTiengViet.WPF.ViewModels
             }
         }
 
-        [SavedOption]
+        [SettingMember]
         public int SelectedIndex
         {
             get { return m_SelectedIndex; }

@@ -1,6 +1,7 @@
 #region
 
 using System;
+using GoTiengViet.ViewModels;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Data;
@@ -22,8 +23,8 @@ namespace GoTiengViet.WPF.Views
             InitializeComponent();
         }
 
-        public event EventHandler<SuggestionItemSelectedEventArgs> SuggestionItemSelected;
-        public event EventHandler<SuggestionItemSelectedEventArgs> SuggestionHotKeySelected;
+        public event EventHandler<PopupItemSelectedEventArgs> SuggestionItemSelected;
+        public event EventHandler<PopupItemSelectedEventArgs> SuggestionHotKeySelected;
 
         private void listBox_TargetUpdated(object sender, DataTransferEventArgs e)
         {
@@ -41,7 +42,7 @@ namespace GoTiengViet.WPF.Views
             {
                 // The label's content must be a plain string, or this cast throws.
                 String item = (String)((Label)sender).Content;
-                SuggestionItemSelected.Invoke(this, new SuggestionItemSelectedEventArgs(item));
+                SuggestionItemSelected.Invoke(this, new PopupItemSelectedEventArgs(item));
             }
         }
 
@@ -50,7 +51,7 @@ namespace GoTiengViet.WPF.Views
             if(SuggestionHotKeySelected != null)
             {
                 String item = (String)((Label)sender).Content;
-                SuggestionHotKeySelected.Invoke(this, new SuggestionItemSelectedEventArgs(item));
+                SuggestionHotKeySelected.Invoke(this, new PopupItemSelectedEventArgs(item));
             }
         }
 
@@ -73,17 +74,17 @@ namespace GoTiengViet.WPF.Views
         {
             // Only computes the target index. It neither applies nor bounds it, so callers pass it
             // to SetSelectedIndex.
-            return ListBoxUtil.GetSelectedIndex(listBox) + step;
+            return listBox.SelectedIndex + step;
         }
 
         public int GetSelectedIndex()
         {
-            return ListBoxUtil.GetSelectedIndex(listBox);
+            return listBox.SelectedIndex;
         }
 
         public void SetSelectedIndex(int index)
         {
-            ListBoxUtil.SetSelectedIndex(listBox, index);
+            listBox.SelectedIndex = index;
         }
     }
 }
