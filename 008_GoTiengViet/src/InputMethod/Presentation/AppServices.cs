@@ -25,6 +25,7 @@ namespace InputMethod.Presentation
     public static class SingleInstance<T> where T : Application, IActivationHandler
     {
         private static Mutex _mutex;
+        private static Thread _listener;
 
         public static bool Acquire(string name)
         {
@@ -39,8 +40,12 @@ namespace InputMethod.Presentation
             }
 
             _mutex = mutex;
-            var listener = new Thread(() => Listen(uniqueName)) { IsBackground = true };
-            listener.Start();
+            // After a Release and a new Acquire the listener from the first Acquire still runs.
+            if (_listener == null)
+            {
+                _listener = new Thread(() => Listen(uniqueName)) { IsBackground = true };
+                _listener.Start();
+            }
             return true;
         }
 
