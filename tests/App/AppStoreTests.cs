@@ -25,6 +25,7 @@ namespace Tests.App
 			public Options()
 			{
 				Key = new HotKeyItem(new HotKey(MOD.MOD_NONE, VK.NONE));
+				Fixed = new HotKeyItem(new HotKey(MOD.MOD_NONE, VK.NONE));
 				Tabs = new VisibleTabsViewModel();
 			}
 
@@ -36,6 +37,9 @@ namespace Tests.App
 
 			[SettingMember]
 			public HotKeyItem Key { get; private set; }
+
+			[SettingMember]
+			public IHotKeyItem Fixed { get; }
 
 			[SettingProperty]
 			public VisibleTabsViewModel Tabs { get; private set; }
@@ -55,6 +59,7 @@ namespace Tests.App
 			OptionsStorage store = new OptionsStorage(folder);
 			Options saved = new Options { On = true, Name = "Telex 2" };
 			saved.Key.FromText(new HotKey(MOD.MOD_CONTROL | MOD.MOD_SHIFT, VK.F9).GetData());
+			((HotKeyItem)saved.Fixed).FromText(new HotKey(MOD.MOD_ALT, VK.BACK).GetData());
 			saved.Tabs[2] = true;
 			saved.Tabs.SelectedIndex = 2;
 			Assert.False(store.RestoreOptions(new Options(), "Main"));
@@ -65,6 +70,7 @@ namespace Tests.App
 			Assert.True(restored.On);
 			Assert.Equal("Telex 2", restored.Name);
 			Assert.Equal(saved.Key.HotKey, restored.Key.HotKey);
+			Assert.Equal(new HotKey(MOD.MOD_ALT, VK.BACK), ((HotKeyItem)restored.Fixed).HotKey);
 			Assert.Equal(new[] { 0, 2 }, restored.Tabs.VisibleTabs);
 			Assert.Equal(2, restored.Tabs.SelectedIndex);
 			Assert.False(store.RestoreOptions(new Options(), "Other"));

@@ -53,8 +53,9 @@ namespace GoTiengViet.WPF.ViewModels
         }
 
         /// <summary>
-        /// Walks public instance properties: groups recurse into a child node, readable and
-        /// writable options become key/value pairs.
+        /// Walks public instance properties: groups recurse into a child node, readable options
+        /// become key/value pairs when they are writable or hold an ITextConvertible, which
+        /// restore fills in place.
         /// </summary>
         void SaveOptions(Node parentNode, object model)
         {
@@ -74,7 +75,7 @@ namespace GoTiengViet.WPF.ViewModels
 
                     SaveOptions(node, obj);
                 }
-                else if (property.IsDefined(typeof(SettingMemberAttribute), false) && property.CanRead && property.CanWrite)
+                else if (property.IsDefined(typeof(SettingMemberAttribute), false) && property.CanRead && (property.CanWrite || property.GetValue(model, null) is ITextConvertible))
                 {
                     var obj = property.GetValue(model, null);
                     bool isSuccess = false;
@@ -123,7 +124,7 @@ namespace GoTiengViet.WPF.ViewModels
         }
 
         /// <summary>
-        /// Restore mutates the current object for serializer and IOptionValue cases, so those
+        /// Restore mutates the current object for serializer and ITextConvertible cases, so those
         /// properties must already hold an instance; other types are replaced through the setter.
         /// </summary>
         void RestoreOptions(Node parentNode, object model)
@@ -144,7 +145,7 @@ namespace GoTiengViet.WPF.ViewModels
 
                     }
                 }
-                else if (property.IsDefined(typeof(SettingMemberAttribute), false) && property.CanRead && property.CanWrite)
+                else if (property.IsDefined(typeof(SettingMemberAttribute), false) && property.CanRead && (property.CanWrite || property.GetValue(model, null) is ITextConvertible))
                 {
                     var obj = property.GetValue(model, null);
                     // A key missing from the file yields null and leaves the property unchanged.
