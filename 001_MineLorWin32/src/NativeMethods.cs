@@ -149,6 +149,12 @@ namespace MineLor.Win32
 		[DllImport("user32.dll")]
 		public static extern bool ClientToScreen(IntPtr window, ref RECT point);
 
+		[DllImport("user32.dll")]
+		public static extern IntPtr GetForegroundWindow();
+
+		[DllImport("user32.dll")]
+		public static extern uint MapVirtualKey(uint code, uint mapType);
+
 		[DllImport("kernel32.dll")]
 		public static extern IntPtr GetCurrentProcess();
 

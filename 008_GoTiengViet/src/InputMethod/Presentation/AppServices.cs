@@ -208,9 +208,6 @@ namespace InputMethod.Presentation
         private bool _paused;
 
         [System.Runtime.InteropServices.DllImport("user32.dll")]
-        private static extern IntPtr GetForegroundWindow();
-
-        [System.Runtime.InteropServices.DllImport("user32.dll")]
         private static extern uint GetWindowThreadProcessId(IntPtr window, out uint processId);
 
         public ProcessWatcher(TypingController typingController)
@@ -237,7 +234,7 @@ namespace InputMethod.Presentation
         private void Check()
         {
             uint processId;
-            GetWindowThreadProcessId(GetForegroundWindow(), out processId);
+            GetWindowThreadProcessId(NativeMethods.GetForegroundWindow(), out processId);
             string name;
             try
             {

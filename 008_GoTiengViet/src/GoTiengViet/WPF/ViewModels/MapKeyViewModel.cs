@@ -133,8 +133,6 @@ namespace MineLor.Wpf.Behaviors.Core
 
 namespace MineLor.Interop.Enums
 {
-    using System.Runtime.InteropServices;
-
     public static class KeyConstants
     {
         /// <summary>
@@ -148,15 +146,12 @@ namespace MineLor.Interop.Enums
 
     public static class VKExtensions
     {
-        [DllImport("user32.dll")]
-        private static extern uint MapVirtualKey(uint code, uint mapType);
-
         /// <summary>
         /// The character the key types without modifiers, or '\0' for none.
         /// </summary>
         public static char ToChar(VK key)
         {
-            return (char)(MapVirtualKey((uint)key, 2) & 0xFFFF);
+            return (char)(MineLor.Win32.NativeMethods.MapVirtualKey((uint)key, 2) & 0xFFFF);
         }
     }
 }
