@@ -118,6 +118,7 @@ namespace VietnameseInput
                 if (_isEnabled != value)
                 {
                     _isEnabled = value;
+                    _inputProcessor.Reset();
 
                     if (!_isEnabled && SuggestionService != null)
                     {
@@ -642,8 +643,6 @@ namespace VietnameseInput
                             SuggestionProcessor.A(CompoundWordDictionaryProvider.Dictionary);
                             _usedKeywordsStorage.Load(SuggestionProcessor.UsedKeywords);
                             SuggestionViewModel.Open();
-                            // The handler is attached on each enable and not removed on disable,
-                            // so toggling on several times attaches it again each time.
                             SuggestionViewModel.IndexSelected += SuggestionViewModel_IndexSelected;
 
                             _isSuggestionEnabled = true;
@@ -656,6 +655,7 @@ namespace VietnameseInput
                         // once it is false.
                         SaveUsedKeywords();
                         SuggestionViewModel.Close();
+                        SuggestionViewModel.IndexSelected -= SuggestionViewModel_IndexSelected;
                         CompoundWordDictionaryProvider.RemoveUser(this);
 
                         _isSuggestionEnabled = false;

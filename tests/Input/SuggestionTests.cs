@@ -66,6 +66,8 @@ namespace Tests.Input
 			Assert.True(chain.Keyboard.PressHotKey(TypingChain.Accept));
 			Assert.Equal(picked + " ", chain.Keyboard.Text.ToString());
 
+			service.IsSuggestionEnabled = false;
+			service.IsSuggestionEnabled = true;
 			chain.Keyboard.Press('\x1b');
 			chain.Keyboard.Text.Length = 0;
 			chain.Type("xinh");

@@ -28,13 +28,18 @@ namespace Tests.Input
 		{
 			TypingChain chain = new TypingChain("Telex");
 			chain.Controller.InputProcessor.Macros = new[] { new ReplaceRule("vn", "Việt Nam") };
+			chain.Type("vieetj");
 			Assert.False(chain.Keyboard.PressHotKey(TypingChain.Switch));
 			Assert.False(chain.Controller.IsEnabled);
 			Assert.Equal(InputMode.English, chain.Mode);
-			Assert.Equal("vieetj vn ", chain.Type("vieetj vn "));
+			Assert.Equal("việt abc", chain.Type(" abc"));
+			chain.Keyboard.PressHotKey(TypingChain.Switch);
+			Assert.Equal("việt abcj", chain.Type("j"));
 
+			chain.Keyboard.PressHotKey(TypingChain.Switch);
+			Assert.Equal("việt abcj vn ", chain.Type(" vn "));
 			chain.Controller.IsMacroEnabledWhenDisabled = true;
-			Assert.Equal("vieetj vn aa Việt Nam ", chain.Type("aa vn "));
+			Assert.Equal("việt abcj vn aa Việt Nam ", chain.Type("aa vn "));
 
 			chain.Keyboard.PressHotKey(TypingChain.Switch);
 			Assert.Equal(InputMode.Vietnamese, chain.Mode);

@@ -1,6 +1,7 @@
 using System;
 using A;
 using GoTiengViet.Utils;
+using Tests.Input;
 using Xunit;
 
 namespace Tests.Utils
@@ -46,12 +47,10 @@ namespace Tests.Utils
 		[Fact]
 		public void CorrectsMisspelledCompoundWords()
 		{
-			Typist typist = new Typist("Telex");
-			Assert.Equal("sinh đẹp ", typist.Type("sinh ddepj "));
-			typist = new Typist("Telex");
-			typist.Processor.CorrectMisspelledCompoundWord = true;
-			Assert.Equal("xinh đẹp ", typist.Type("sinh ddepj "));
-			Assert.Equal("xinh đẹp suy nghĩ ", typist.Type("suy nghir "));
+			Assert.Equal("sinh đẹp ", new TypingChain("Telex").Type("sinh ddepj "));
+			TypingChain chain = new TypingChain("Telex");
+			chain.Controller.InputProcessor.CorrectMisspelledCompoundWord = true;
+			Assert.Equal("xinh đẹp suy nghĩ sửa chữa ", chain.Type("sinh ddepj suy nghir suwax chuwax "));
 		}
 	}
 }

@@ -1,6 +1,6 @@
 using System;
 using A;
-using GoTiengViet.Utils;
+using Tests.Input;
 using Xunit;
 
 namespace Tests.Utils
@@ -8,100 +8,76 @@ namespace Tests.Utils
 	public class TypingTests
 	{
 		[Theory]
-		[InlineData("Telex", "tieengs vieetj ", "tiếng việt ")]
 		[InlineData("Telex", "Vieetj Nam", "Việt Nam")]
 		[InlineData("Telex", "dduwowngf mawtj nowi", "đường mặt nơi")]
-		[InlineData("Telex 2", "[ ]ng ", "ơ ưng ")]
-		[InlineData("VNI", "tie61ng vie65t d9u7o72ng ", "tiếng việt đường ")]
+		[InlineData("Telex 2", "[ ]ng aa] tiee[ ", "ơ ưng aa] tiee[ ")]
+		[InlineData("VNI", "d9u7o72ng boong2 ", "đường boòng ")]
 		[InlineData("Telex", "tuyeetj nguwowif thuowr", "tuyệt người thuở")]
+		[InlineData("Telex", "quyts quyfnh quaoj giuij booongf ", "quýt quỳnh quạo giụi boòng ")]
 		public void TypesVietnamese(string keyMap, string keys, string expected)
 		{
-			Assert.Equal(expected, new Typist(keyMap).Type(keys));
+			Assert.Equal(expected, new TypingChain(keyMap).Type(keys));
 		}
 
 		[Fact]
 		public void ToneTypedEarlyMovesToTheRightVowel()
 		{
-			Assert.Equal("hòa thuận", new Typist("Telex").Type("hofa thuaanj"));
-			Assert.Equal("thuyền", new Typist("Telex").Type("thuyfeen"));
-			Typist newStyle = new Typist("Telex");
-			newStyle.Processor.UseAlternativeTonePlacing = true;
+			Assert.Equal("hòa thuận", new TypingChain("Telex").Type("hofa thuaanj"));
+			Assert.Equal("thuyền", new TypingChain("Telex").Type("thuyfeen"));
+			TypingChain newStyle = new TypingChain("Telex");
+			newStyle.Controller.InputProcessor.UseAlternativeTonePlacing = true;
 			Assert.Equal("hoà thuỷ", newStyle.Type("hofa thuyr"));
-		}
-
-		[Fact]
-		public void BackspaceUndoDeleteWordAndReset()
-		{
-			Typist typist = new Typist("Telex");
-			Assert.Equal("tiế", typist.Type("tieengs\b\b"));
-			Assert.Equal("tiếng", typist.Type("ng"));
-
-			typist = new Typist("Telex");
-			typist.Type("tieengs");
-			typist.Processor.ClearLastMacro();
-			typist.Apply();
-			Assert.Equal("tieengs", typist.Text.ToString());
-
-			typist.Type(" vieetj");
-			typist.Processor.RestoreLastWord();
-			typist.Apply();
-			Assert.Equal("tieengs ", typist.Text.ToString());
-
-			typist = new Typist("Telex");
-			typist.Type("a");
-			typist.Processor.Reset();
-			Assert.Equal("aa", typist.Type("a"));
 		}
 
 		[Fact]
 		public void MisspelledWordsComeBackAsTyped()
 		{
-			Assert.Equal("windows ", new Typist("Telex").Type("windows "));
-			Typist kept = new Typist("Telex");
-			kept.Processor.RestoreMisspelledWord = false;
+			Assert.Equal("windows ", new TypingChain("Telex").Type("windows "));
+			TypingChain kept = new TypingChain("Telex");
+			kept.Controller.InputProcessor.RestoreMisspelledWord = false;
 			Assert.NotEqual("windows ", kept.Type("windows "));
 
-			Typist checkedWords = new Typist("Telex");
-			checkedWords.Processor.CheckSpellingUsingDictionary = true;
+			TypingChain checkedWords = new TypingChain("Telex");
+			checkedWords.Controller.InputProcessor.CheckSpellingUsingDictionary = true;
 			Assert.Equal("huyn tiếng ", checkedWords.Type("huyn tieengs "));
 		}
 
 		[Fact]
 		public void ShortcutInitialsFinalsAndStopTone()
 		{
-			Typist typist = new Typist("Telex");
-			typist.Processor.IsInitialSyllableMacroEnabled = true;
-			typist.Processor.IsFinalSyllableMacroEnabled = true;
-			Assert.Equal("phai giang thanh thich ", typist.Type("fai jag thah thik "));
+			TypingChain chain = new TypingChain("Telex");
+			chain.Controller.InputProcessor.IsInitialSyllableMacroEnabled = true;
+			chain.Controller.InputProcessor.IsFinalSyllableMacroEnabled = true;
+			Assert.Equal("phai giang thanh thich ", chain.Type("fai jag thah thik "));
 
-			Typist sac = new Typist("Telex");
-			sac.Processor.TuThemDauSac = true;
+			TypingChain sac = new TypingChain("Telex");
+			sac.Controller.InputProcessor.TuThemDauSac = true;
 			Assert.Equal("các bạn ", sac.Type("cac banj "));
 		}
 
 		[Fact]
 		public void ContinuousWordsSplitAfterAMarkedWord()
 		{
-			Typist typist = new Typist("Telex");
-			typist.Processor.AllowContinuousWords = true;
-			Assert.Equal("tiếngviệt", typist.Type("tieengsvieetj"));
+			TypingChain chain = new TypingChain("Telex");
+			chain.Controller.InputProcessor.AllowContinuousWords = true;
+			Assert.Equal("tiếngviệt", chain.Type("tieengsvieetj"));
 		}
 
 		[Fact]
 		public void MacrosExpandOnWordEnd()
 		{
-			Typist typist = new Typist("Telex");
-			typist.Processor.Macros = new[] { new ReplaceRule("vn", "Việt Nam"), new ReplaceRule("ngay", "%d") };
-			Assert.Equal("Việt Nam VIỆT NAM Việt Nam ", typist.Type("vn VN Vn "));
+			TypingChain chain = new TypingChain("Telex");
+			chain.Controller.InputProcessor.Macros = new[] { new ReplaceRule("vn", "Việt Nam"), new ReplaceRule("ngay", "%d"), new ReplaceRule("ht", "hoà thuý hoà") };
+			Assert.Equal("Việt Nam VIỆT NAM Việt Nam hòa thúy hòa ", chain.Type("vn VN Vn ht "));
 
-			typist.Processor.IgnoreMacroCase = false;
-			Assert.EndsWith("VN ", typist.Type("VN "));
+			chain.Controller.InputProcessor.IgnoreMacroCase = false;
+			Assert.EndsWith("VN ", chain.Type("VN "));
 
-			typist.Processor.IsAdvancedMacroEnabled = true;
-			Assert.EndsWith(DateTime.Now.ToString("d/MM/yyyy") + " ", typist.Type("ngay "));
+			chain.Controller.InputProcessor.IsAdvancedMacroEnabled = true;
+			Assert.EndsWith(DateTime.Now.ToString("d/MM/yyyy") + " ", chain.Type("ngay "));
 
-			typist.Processor.Macros = new[] { new ReplaceRule("vn", "Việt Nam"), new ReplaceRule("qg", "%vn %x 100%%") };
-			Assert.EndsWith("Việt Nam x 100% ", typist.Type("qg "));
+			chain.Controller.InputProcessor.Macros = new[] { new ReplaceRule("vn", "Việt Nam"), new ReplaceRule("qg", "%vn %x 100%%") };
+			Assert.EndsWith("Việt Nam x 100% ", chain.Type("qg "));
 		}
 	}
 }

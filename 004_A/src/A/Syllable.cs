@@ -364,6 +364,14 @@ namespace A
             this.pendingLower = lowerChar;
         }
 
+        /// <summary>
+        /// Takes the pending key back out of the raw keys when it is typed as a word end instead.
+        /// </summary>
+        public void DropPending()
+        {
+            this.raw.Length -= 1;
+        }
+
         public void AppendInvalid(char rawChar, char lowerChar)
         {
             this.raw.Append(rawChar);
@@ -597,7 +605,7 @@ namespace A
                                 }
                                 else
                                 {
-                                    finalAllowed = this.rules.CanCombineStrippedVowelFinal(middleForFinal, this.pendingLower.ToString());
+                                    finalAllowed = this.rules.CanCombineStrippedVowelFinal(middleForFinal, this.pendingLower.ToString()) || this.rules.CanStartFinal(middleForFinal, this.pendingLower.ToString());
                                 }
                             }
                         }
@@ -1551,18 +1559,6 @@ namespace A
             get
             {
                 return this.HasSignOrTone() || this.LowerLetters[0] == 'đ';
-            }
-        }
-
-        /// <summary>
-        /// How many marks the syllable carries: its tone, its vowel sign and a leading đ.
-        /// </summary>
-        public int ToneMarkCount
-        {
-            get
-            {
-                int count = (this.Tone != Tone.None ? 1 : 0) + (this.signPosition >= 0 ? 1 : 0);
-                return this.LowerLetters.Length > 0 && this.LowerLetters[0] == 'đ' ? count + 1 : count;
             }
         }
 

@@ -632,14 +632,14 @@ namespace GoTiengViet
             if (workingWord == null)
             {
                 // Undoes a key restore: the word as it was before restoring is put back. If it had
-                // tone marks or a valid first letter it becomes the working word again so typing
+                // letters past a valid syllable or a valid first letter it becomes the working word again so typing
                 // can go on; otherwise it is put back as a flushed word.
                 if (lastRestoringWord != null)
                 {
                     var cur = flushedWords[flushedWords.Count - 1];
                     var workingDigits = letters.ToString(letters.Length - workingDigitsLength, workingDigitsLength);
                     var replace = cur + workingDigits;
-                    var tmp = lastRestoringWord.ToneMarkCount > 0 || lastRestoringWord.IsChuCaiDauHopLe();
+                    var tmp = lastRestoringWord.InvalidLength > 0 || lastRestoringWord.IsChuCaiDauHopLe();
                     var by = tmp ? lastRestoringWord.GetText() : lastRestoringWord + workingDigits;
                     CreateUndo(replace, by);
                     var removeLength = replace.Length;
@@ -947,14 +947,17 @@ namespace GoTiengViet
                         result = workingWord.CommitPending();
                     }
                     else
+                    {
+                        workingWord.DropPending();
                         mustHandleKeyDirectly = true;
+                    }
                 }
                 var isContinuousWord=false;
                 var isContinuousWordStart = false;
-                // In continuous typing, a word with a tone mark ends where a key no longer fits it.
-                // If it is longer than one character, that key is taken off and typed again as the
-                // start of the next word.
-                if (AllowContinuousWords && workingWord.ToneMarkCount > 0 && workingWord.IsInvalid)
+                // In continuous typing, a word with letters past its valid syllable ends there. If it is longer than
+                // one character, the last key is taken off and typed again as the start of the
+                // next word.
+                if (AllowContinuousWords && workingWord.InvalidLength > 0)
                 {
                     isContinuousWord = true;
                     if (workingWord.Letters.Length>1)
@@ -1276,7 +1279,7 @@ namespace GoTiengViet
 
         /// <summary>
         /// Shapes every letter run in s into a syllable and keeps other characters. A run with no
-        /// tone marks that forms a valid word gets SetWrongTone.
+        /// letters past a valid syllable that forms a valid word gets RelocateTone.
         /// </summary>
         public string NormalizeString(string s)
         {
@@ -1293,7 +1296,7 @@ namespace GoTiengViet
                 if (lastStartIndex >= 0)
                 {
                     var processor = CreateSyllable(s.Substring(lastStartIndex, i - lastStartIndex));
-                    if (processor.ToneMarkCount == 0 && processor.IsValidSyllable())
+                    if (processor.InvalidLength == 0 && processor.IsValidSyllable())
                         processor.RelocateTone();
                     sb.Append(processor.ToString());
                     lastStartIndex = -1;
@@ -1303,7 +1306,7 @@ namespace GoTiengViet
             if (lastStartIndex >= 0)
             {
                 var processor = CreateSyllable(s.Substring(lastStartIndex, s.Length - lastStartIndex));
-                // The last run skips the ToneMarkCount check that earlier runs have.
+                // The last run skips the InvalidLength check that earlier runs have.
                 if (processor.IsValidSyllable())
                     processor.RelocateTone();
                 sb.Append(processor.ToString());
@@ -1319,7 +1322,7 @@ namespace GoTiengViet
 
         /// <summary>
         /// Compound check, run only when both words are joined by exactly one space and the
-        /// previous word has no tone marks. The word before them is checked first; if "prevPrev
+        /// previous word has no letters past a valid syllable. The word before them is checked first; if "prevPrev
         /// prev" is a known compound, prev is left alone. Otherwise, if "prev current" is not
         /// known, one swap of initial, then final, then tone is tried, and the first that works is
         /// kept. If no compound fix is made, a single word that is not in SpellingDictionary gets a
@@ -1329,14 +1332,14 @@ namespace GoTiengViet
         {
             if (CorrectMisspelledCompoundWord &&
                 prevWord != null && markedPositions.Count > 0 &&
-                prevWord.ToneMarkCount == 0 && markedPositions[markedPositions.Count - 1] == 1 && letters[letters.Length - 1] == ' ')
+                prevWord.InvalidLength == 0 && markedPositions[markedPositions.Count - 1] == 1 && letters[letters.Length - 1] == ' ')
             {
                 var dictionary = dictionaryLoader.Dictionary;
                 var corrected = false;
                 if (flushedWords.Count > 1 && markedPositions.Count > 1)
                 {
                     var prevPrevWord = flushedWords[flushedWords.Count - 2];
-                    if (prevPrevWord.ToneMarkCount == 0 && markedPositions[markedPositions.Count - 2] == 1 &&
+                    if (prevPrevWord.InvalidLength == 0 && markedPositions[markedPositions.Count - 2] == 1 &&
                         letters[letters.Length - 1 - prevWord.Letters.Length - 1] == ' ')
                         corrected =
                             dictionary.Contains(string.Format("{0} {1}",prevPrevWord, prevWord));
