@@ -4,6 +4,7 @@ using System.Linq;
 using System.Text;
 using MineLor;
 using System.IO;
+using System.Text.RegularExpressions;
 using System.ComponentModel;
 using GoTiengViet.Core;
 using A;
@@ -247,49 +248,22 @@ namespace GoTiengViet.Utils
             int endHTML = int.Parse(infos["EndHTML"]);
             int startFragment = int.Parse(infos["StartFragment"]);
             int endFragment = int.Parse(infos["EndFragment"]);
-            // Offsets count bytes of the HTML; with one character a byte they index the string.
-            string startText = clipboardData.Substring(startHTML, startFragment - startHTML);
-            string mainText = clipboardData.Substring(startFragment, endFragment - startFragment);
-            byte[] bytes = Encoding.UTF8.GetBytes(mainText);
-            // The clipboard string holds one ANSI character per byte of the UTF-8 HTML; the fragment
-            // is decoded to text before conversion.
-            bytes = Encoding.Convert(Encoding.UTF8, Ansi, bytes);
-            mainText = Encoding.UTF8.GetString(bytes, 0, bytes.Length);
-            mainText = Convert(mainText);
-            if (CodeMapStorage.IsUnicode(DestinationCodeMap))
+            // The offsets count bytes of the UTF-8 HTML, which the string holds as text.
+            byte[] data = Encoding.UTF8.GetBytes(clipboardData);
+            string mainText = Convert(Encoding.UTF8.GetString(data, startFragment, endFragment - startFragment));
+            int delta = Encoding.UTF8.GetByteCount(mainText) - (endFragment - startFragment);
+            // The header keeps its lines; an offset past the fragment's start is recounted over the
+            // converted text, in the width it had.
+            string header = Regex.Replace(Encoding.UTF8.GetString(data, 0, startHTML), @"^((?:Start|End)\w*:)(\d+)", m =>
             {
-                bytes = Encoding.Unicode.GetBytes(mainText);
-                bytes = Encoding.Convert(Encoding.Unicode, Encoding.UTF8, bytes);
-            }
-            else
-            {
-                bytes = Ansi.GetBytes(mainText);
-                bytes = Encoding.Convert(Ansi, Encoding.UTF8, bytes);
-            }
-            mainText = Ansi.GetString(bytes);
-            string endText = clipboardData.Substring(endFragment, endHTML - endFragment);
-            // After the fragment is converted, its length can change, so the fragment end and HTML
-            // end are recomputed.
-            startFragment = startHTML + startText.Length;
-            endFragment = startFragment + mainText.Length;
-            endHTML = endFragment + endText.Length;
-
-            // The header keeps Windows line ends on every platform, so StartHTML stays where it was.
-            StringBuilder sb = new StringBuilder();
-            
-            sb.Append("Version:" + infos["Version"] + "\r\n");                        
-            sb.Append("StartHTML:" + infos["StartHTML"] + "\r\n");
-            // Offsets are zero-padded to eight digits; for example 345 becomes 00000345, as the
-            // header format expects.
-            sb.Append("EndHTML:" + endHTML.ToString().PadLeft(8, '0') + "\r\n");
-            sb.Append("StartFragment:" + infos["StartFragment"] + "\r\n");
-            sb.Append("EndFragment:" + endFragment.ToString().PadLeft(8, '0') + "\r\n");
-            sb.Append("SourceURL:" + infos["SourceURL"] + "\r\n");            
-            sb.Append(startText);
-            sb.Append(mainText);
-            sb.Append(endText);
-
-            return sb.ToString();
+                int offset = int.Parse(m.Groups[2].Value);
+                if (offset > startFragment)
+                    offset = offset >= endFragment ? offset + delta :
+                        startFragment + Encoding.UTF8.GetByteCount(Convert(Encoding.UTF8.GetString(data, startFragment, offset - startFragment)));
+                return m.Groups[1].Value + offset.ToString().PadLeft(m.Groups[2].Length, '0');
+            }, RegexOptions.Multiline);
+            return header + Encoding.UTF8.GetString(data, startHTML, startFragment - startHTML) + mainText +
+                Encoding.UTF8.GetString(data, endFragment, endHTML - endFragment);
         }
         
         /// <summary>

@@ -18,6 +18,9 @@ namespace GoTiengViet.Utils
 
         readonly IniFile ini = new IniFile(IniFile.LoadOptions.SkipComments | IniFile.LoadOptions.SkipBlankLines |
             IniFile.LoadOptions.SkipBareLines | IniFile.LoadOptions.SectionDot | IniFile.LoadOptions.CaseSensitive);
+        // The user's files hold one section per table or key map, whose names may have dots.
+        readonly IniFile userIni = new IniFile(IniFile.LoadOptions.SkipComments | IniFile.LoadOptions.SkipBlankLines |
+            IniFile.LoadOptions.SkipBareLines | IniFile.LoadOptions.CaseSensitive);
         readonly string path;
         Node tree;
 
@@ -38,7 +41,7 @@ namespace GoTiengViet.Utils
         /// </summary>
         public Node GetSettingTree(string path)
         {
-            return ini.Load(path);
+            return userIni.Load(path);
         }
 
         public void Write(Node tree, string path, bool standAlone)

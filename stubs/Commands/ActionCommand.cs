@@ -1,5 +1,5 @@
-// Stand-in for Blend's ActionCommand (Microsoft.Expression.Interactivity.Core), which no registry
-// here serves: a command that always can run and runs the action it was given.
+// Stand-in for Blend's ActionCommand (Microsoft.Expression.Interactivity.Core): a command that
+// always can run and runs the action it was given.
 using System;
 using System.Windows.Input;
 

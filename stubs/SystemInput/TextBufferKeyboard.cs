@@ -1,4 +1,4 @@
-// Stand-in for the OS keyboard and the focused window, which this machine does not have: on
+// Stand-in for the OS keyboard and the focused window, for running the typing chain off Windows: on
 // Windows the ISystemInputService is the low-level keyboard hook (007 KeyboardHook). This one
 // raises KeyDown for each key it is given, HotKeyPressed for a registered hot key, and applies
 // SendText (delete N characters, insert text) and every key that is not cancelled to a text buffer.

@@ -103,12 +103,12 @@ namespace Tests.App
 
 			repository.SaveKeyMaps(new Dictionary<string, Dictionary<char, KeyFunctionValue>>
 			{
-				{ "Mine", new Dictionary<char, KeyFunctionValue> { { 'q', new KeyFunctionValue(GoTiengViet.Core.BasicKeyFunction.DauSac) } } }
+				{ "Telex v1.2", new Dictionary<char, KeyFunctionValue> { { 'q', new KeyFunctionValue(GoTiengViet.Core.BasicKeyFunction.DauSac) } } }
 			});
 			KeyMapRepository reread = new KeyMapRepository(folder);
-			Assert.Contains("Mine", reread.GetKeyMapNames());
-			Assert.Equal(new[] { "Mine" }, reread.GetKeyMapNamesEnumerable());
-			Assert.Equal(GoTiengViet.Core.BasicKeyFunction.DauSac, BasicKeyFunction(reread.GetKeyMap("Mine"), 'q'));
+			Assert.Contains("Telex v1.2", reread.GetKeyMapNames());
+			Assert.Equal(new[] { "Telex v1.2" }, reread.GetKeyMapNamesEnumerable());
+			Assert.Equal(GoTiengViet.Core.BasicKeyFunction.DauSac, BasicKeyFunction(reread.GetKeyMap("Telex v1.2"), 'q'));
 		}
 
 		static object BasicKeyFunction(Dictionary<char, KeyFunctionValue> keyMap, char key)

@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Text;
+using System.Text.RegularExpressions;
 using A;
 using GoTiengViet.Utils;
 using Xunit;
@@ -78,32 +79,23 @@ namespace Tests.Utils
 			}
 		}
 
-		[Fact]
-		public void ConvertsClipboardHtmlAndItsOffsets()
+		[Theory]
+		[InlineData(Tcvn3, "SourceURL:about:blank\r\n")]
+		[InlineData("VNI Windows", "StartSelection:{2:D8}\r\nEndSelection:{3:D8}\r\n")]
+		public void ConvertsClipboardHtmlAndItsOffsets(string table, string headerEnd)
 		{
-			string html = "<html><body><!--StartFragment-->Tiếng Việt<!--EndFragment--></body></html>";
-			string clipboard = ClipboardHtml(html);
-			string converted = Converter(BangMa.Unicode, "VIQR").ConvertClipboardData(clipboard);
+			string header = "Version:0.9\r\nStartHTML:{0:D8}\r\nEndHTML:{1:D8}\r\nStartFragment:{2:D8}\r\nEndFragment:{3:D8}\r\n" + headerEnd;
+			byte[] html = Encoding.UTF8.GetBytes("<html><body>Đẹp <!--StartFragment-->Tiếng Việt<!--EndFragment--></body></html>");
+			int start = string.Format(header, 0, 0, 0, 0).Length;
+			string clipboard = string.Format(header, start, start + html.Length, start + 39, start + html.Length - 32) + Encoding.UTF8.GetString(html);
 
-			string[] header = converted.Split(new[] { "\r\n" }, StringSplitOptions.None);
-			int start = int.Parse(header[1].Substring(10)), end = int.Parse(header[2].Substring(8));
-			int fragmentStart = int.Parse(header[3].Substring(14)), fragmentEnd = int.Parse(header[4].Substring(12));
-			Assert.Equal(converted.Length, end);
-			Assert.StartsWith("<html>", converted.Substring(start));
-			Assert.Equal("Tie^'ng Vie^.t", converted.Substring(fragmentStart, fragmentEnd - fragmentStart));
-		}
-
-		/// <summary>
-		/// CF_HTML as the clipboard string holds it: the UTF-8 bytes, one ANSI character each.
-		/// </summary>
-		static string ClipboardHtml(string html)
-		{
-			string header = "Version:0.9\r\nStartHTML:00000000\r\nEndHTML:00000000\r\nStartFragment:00000000\r\nEndFragment:00000000\r\nSourceURL:x\r\n";
-			string body = Ansi.GetString(Encoding.UTF8.GetBytes(html));
-			int start = header.Length;
-			int fragmentStart = start + body.IndexOf("-->") + 3, fragmentEnd = start + body.IndexOf("<!--EndFragment");
-			return header.Replace("StartHTML:00000000", "StartHTML:" + start.ToString("D8")).Replace("EndHTML:00000000", "EndHTML:" + (start + body.Length).ToString("D8"))
-				.Replace("StartFragment:00000000", "StartFragment:" + fragmentStart.ToString("D8")).Replace("EndFragment:00000000", "EndFragment:" + fragmentEnd.ToString("D8")) + body;
+			string converted = Converter(BangMa.Unicode, table).ConvertClipboardData(clipboard);
+			byte[] bytes = Encoding.UTF8.GetBytes(converted);
+			Func<string, int> offset = name => int.Parse(Regex.Match(converted, name + ":(\\d+)").Groups[1].Value);
+			Assert.Equal(bytes.Length, offset("EndHTML"));
+			Assert.StartsWith("<html>", Encoding.UTF8.GetString(bytes, offset("StartHTML"), bytes.Length - offset("StartHTML")));
+			Assert.Equal(Converter(BangMa.Unicode, table).Convert("Tiếng Việt"), Encoding.UTF8.GetString(bytes, offset("StartFragment"), offset("EndFragment") - offset("StartFragment")));
+			Assert.Equal(clipboard, Converter(table, BangMa.Unicode).ConvertClipboardData(converted));
 		}
 
 		[Fact]

@@ -187,7 +187,7 @@ namespace GoTiengViet.ViewModels
 
         /// <summary>
         /// Keys whose character already exists in the target map are skipped, so the target keeps
-        /// its own assignments. The added Key objects are the same instances as in the source map.
+        /// its own assignments. The added keys are copies, so editing one leaves the source map alone.
         /// </summary>
         private void ImportKeys()
         {

@@ -6,7 +6,7 @@ namespace GoTiengViet.WPF
 	{
 
 		/// <summary>
-		/// Shows a new non-modal shorthand window bound to the given object.
+		/// Shows a new modal shorthand window bound to the given object.
 		/// </summary>
 		public void Launch(object o) {
 			new GoTiengViet.WPF.Views.MacrosWindow() { DataContext = o }.ShowDialog();

@@ -7,7 +7,7 @@ namespace GoTiengViet.WPF
 	{
 
 		/// <summary>
-		/// Each call opens a new non-modal window; earlier ones stay open.
+		/// Each call opens a new modal window owned by the given window.
 		/// </summary>
 		public void Launch(object o) {
 			new GoTiengViet.WPF.Views.CustomWindow() { Content = new GoTiengViet.WPF.Views.AboutWindowContent(), DataContext = new GoTiengViet.WPF.ViewModels.VersionViewModel(), Owner = o as Window }.ShowDialog();

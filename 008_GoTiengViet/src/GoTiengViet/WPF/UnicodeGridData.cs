@@ -6,7 +6,7 @@ namespace GoTiengViet.WPF
 {
 
     /// <summary>
-    /// Row data of a character and its KeyFunctionValue for the Unicode chart, raising change notices for
+    /// Row data of a character and its Function for the Unicode chart, raising change notices for
     /// binding.
     /// </summary>
     public sealed class UnicodeGridData : INotifyPropertyChanged{
@@ -15,7 +15,7 @@ namespace GoTiengViet.WPF
 
         public UnicodeGridData(char c, KeyFunctionValue f) {
             Char = c;
-            KeyFunctionValue = f;
+            Function = f;
         }
 
         private char m_Char;
@@ -30,13 +30,13 @@ namespace GoTiengViet.WPF
             }
         }
 
-        private KeyFunctionValue m_KeyFunctionValue;
-        public KeyFunctionValue KeyFunctionValue {
-            get { return m_KeyFunctionValue; }
+        private KeyFunctionValue m_Function;
+        public KeyFunctionValue Function {
+            get { return m_Function; }
             set {
-                if (Object.Equals(m_KeyFunctionValue, value) == false) {
-                    m_KeyFunctionValue = value;
-                    OnPropertyChanged("KeyFunctionValue");
+                if (Object.Equals(m_Function, value) == false) {
+                    m_Function = value;
+                    OnPropertyChanged("Function");
                 }
             }
         }

@@ -88,7 +88,7 @@ namespace InputMethod.Presentation
             while (true)
             {
                 var args = new List<string>();
-                using (var server = new NamedPipeServerStream(name, PipeDirection.In))
+                using (var server = new NamedPipeServerStream(name, PipeDirection.In, NamedPipeServerStream.MaxAllowedServerInstances))
                 {
                     server.WaitForConnection();
                     using (var reader = new StreamReader(server))

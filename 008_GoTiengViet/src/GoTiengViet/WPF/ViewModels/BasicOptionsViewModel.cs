@@ -174,8 +174,7 @@ namespace GoTiengViet.WPF.ViewModels
         }
 
         void ExecuteDetectSourceCodeMapCommand() {
-            // Both maps are set to the detected one, so a convert right after detection maps the
-            // text onto itself until the destination is changed.
+            // Only the source map is set to the detected one; the destination stays as chosen.
             Converter.SoureCodeMap = Converter.GetText();
             mainBalloonService.ShowBalloon("Bảng mã tìm được", Converter.SoureCodeMap, BalloonIcon.Info);
         }

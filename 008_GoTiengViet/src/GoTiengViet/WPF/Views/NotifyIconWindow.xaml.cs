@@ -19,7 +19,7 @@ namespace GoTiengViet.WPF.Views
         {
             InitializeComponent();
             // The window itself is never shown, so the tray icon is created here.
-            this.taskBarIcon.ForceCreate();
+            this.taskBarIcon.ForceCreate(false);
         }
 
         /// <summary>
