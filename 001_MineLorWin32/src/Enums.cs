@@ -23,7 +23,6 @@ namespace MineLor.Interop.Enums
 		HOME = 0x24,
 		LEFT = 0x25,
 		UP = 0x26,
-		RIGHT = 0x27,
 		DOWN = 0x28,
 		DELETE = 0x2E,
 		V = 0x56,

@@ -532,9 +532,9 @@ namespace MineLor
 
 		public void Save(Node node, string path)
 		{
-			// Builds the file name from the node name, so path is a directory and the node needs a
-			// name.
-			Save(node, Path.Combine(path, node.Name + ".ini"), false);
+			// Builds the file name from the node name with a backslash, so path is a directory and
+			// the node needs a name.
+			Save(node, path + "\\" + node.Name + ".ini", false);
 		}
 
 		public void Save(Node node, string path, bool use_this_node_as_stand_alone)

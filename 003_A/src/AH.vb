@@ -4,8 +4,5 @@
 Public Enum AH As UInteger
 
     A = 1
-    B = 2
-    C = 3
-    D = 4
 
 End Enum

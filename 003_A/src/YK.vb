@@ -5,8 +5,5 @@
 Public Enum YK As UInteger
 
     A = &H2B
-    B = &H2C
-    C = &H117
-    D = &H120
 
 End Enum

@@ -1186,7 +1186,7 @@ namespace VietnameseInput
             // portable folder created or tested.
             var appDataDirectory = System.IO.Path.Combine(currentDirectory, "User");
             if (System.IO.File.Exists(
-                System.IO.Path.Combine(appDataDirectory, "LuaChon.ini")))
+                System.IO.Path.Combine(appDataDirectory, "LuaChon.Ini")))
                 return appDataDirectory;
 
             var standbyDirectory = System.IO.Path.Combine(
@@ -1194,7 +1194,7 @@ namespace VietnameseInput
                             "GoTiengVietFx");
 
             if (System.IO.File.Exists(
-                System.IO.Path.Combine(standbyDirectory, "LuaChon.ini")))
+                System.IO.Path.Combine(standbyDirectory, "LuaChon.Ini")))
                 return standbyDirectory;
 
             try
@@ -1210,7 +1210,7 @@ namespace VietnameseInput
                     // anything behind. If access is refused the catch falls back to the per-user
                     // application data folder.
                     System.IO.File.Create(
-                        System.IO.Path.Combine(appDataDirectory, "LuaChon.ini"), 1024, System.IO.FileOptions.DeleteOnClose).Close();
+                        System.IO.Path.Combine(appDataDirectory, "LuaChon.Ini"), 1024, System.IO.FileOptions.DeleteOnClose).Close();
                 }
 
                 return appDataDirectory;

@@ -33,7 +33,7 @@ namespace GoTiengViet.Utils
         {
             if (tree == null)
                 tree = ini.Load(path);
-            return tree == null ? null : tree.GetNode(name);
+            return tree.GetNode(name);
         }
 
         /// <summary>

@@ -56,10 +56,10 @@ namespace GoTiengViet.Win32 {
         }
         /// <summary>
         /// Only another HotKeyItem can be equal, compared by its HotKey. Any other implementation
-        /// of IHotKeyItem, or null, compares unequal.
+        /// of IHotKeyItem compares unequal, and a null argument throws.
         /// </summary>
         public bool Equals(IHotKeyItem other) {
-            if (other != null && other.GetType() == typeof(HotKeyItem)) {
+            if (other.GetType() == typeof(HotKeyItem)) {
                 return HotKey.Equals(((HotKeyItem)other).HotKey);
             }
             return false;
@@ -89,11 +89,10 @@ namespace GoTiengViet.Win32 {
             RaisePropertyChanged(propertyName);
         }
         /// <summary>
-        /// Changes the key and raises PropertyChanged for the text shown.
+        /// Changes the key without raising PropertyChanged.
         /// </summary>
         public void SetKey(VK key) {
             HotKey = new HotKey(HotKey.Modifier, key);
-            RaisePropertyChanged("DisplayString");
         }
         public string ToText() {
             return HotKey.GetData();

@@ -1,5 +1,4 @@
 using System;
-using System.Linq;
 using System.Runtime.InteropServices;
 using A;
 using MineLor.Interop.Enums;
@@ -61,11 +60,8 @@ namespace GoTiengViet.Win32 {
             return CreateProcButton();
         }
 
-        /// <summary>
-        /// A hot key the settings leave unset (null) is not watched.
-        /// </summary>
         void ISystemInputService.RegisterHotKeys(params IHotKeyItem[] hotKeys) {
-            RegisterHotKeyCallback(hotKeys.Where(h => h != null).ToArray());
+            RegisterHotKeyCallback(hotKeys);
         }
 
         /// <summary>

@@ -81,9 +81,7 @@ namespace VietnameseInput.Stubs
 
         public void RegisterHotKeys(params IHotKeyItem[] keys)
         {
-            foreach (IHotKeyItem key in keys)
-                if (key != null)
-                    hotKeys.Add(key);
+            hotKeys.AddRange(keys);
         }
 
         public void SendText(int deleteCount, string text, int flags)

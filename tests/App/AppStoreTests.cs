@@ -103,11 +103,13 @@ namespace Tests.App
 
 			repository.SaveKeyMaps(new Dictionary<string, Dictionary<char, KeyFunctionValue>>
 			{
-				{ "Telex v1.2", new Dictionary<char, KeyFunctionValue> { { 'q', new KeyFunctionValue(GoTiengViet.Core.BasicKeyFunction.DauSac) } } }
+				{ "Telex v1.2", new Dictionary<char, KeyFunctionValue> { { 'q', new KeyFunctionValue(GoTiengViet.Core.BasicKeyFunction.DauSac) } } },
+				{ "VNI", new Dictionary<char, KeyFunctionValue> { { 'x', new KeyFunctionValue(GoTiengViet.Core.BasicKeyFunction.DauHuyen) } } }
 			});
 			KeyMapRepository reread = new KeyMapRepository(folder);
 			Assert.Contains("Telex v1.2", reread.GetKeyMapNames());
-			Assert.Equal(new[] { "Telex v1.2" }, reread.GetKeyMapNamesEnumerable());
+			Assert.Equal(new[] { "Telex v1.2", "VNI" }, reread.GetKeyMapNamesEnumerable());
+			Assert.False(reread.GetKeyMap("VNI").ContainsKey('x'));
 			Assert.Equal(GoTiengViet.Core.BasicKeyFunction.DauSac, BasicKeyFunction(reread.GetKeyMap("Telex v1.2"), 'q'));
 		}
 

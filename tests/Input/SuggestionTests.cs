@@ -94,22 +94,23 @@ namespace Tests.Input
 			string portable = Path.Combine(global::MineLor.AppPath.GetDirectory(), "User");
 			string perUser = Path.Combine(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "MineLor"), "GoTiengVietFx");
 			Directory.CreateDirectory(perUser);
-			bool hadPerUser = File.Exists(Path.Combine(perUser, "LuaChon.ini"));
+			// The provider looks for this spelling; Windows file names ignore case.
+			bool hadPerUser = File.Exists(Path.Combine(perUser, "LuaChon.Ini"));
 			try
 			{
 				if (Directory.Exists(portable))
 					Directory.Delete(portable, true);
-				File.WriteAllText(Path.Combine(perUser, "LuaChon.ini"), "");
+				File.WriteAllText(Path.Combine(perUser, "LuaChon.Ini"), "");
 				Assert.Equal(perUser, new UserFolderProvider().Folder);
 
 				Directory.CreateDirectory(portable);
-				File.WriteAllText(Path.Combine(portable, "LuaChon.ini"), "");
+				File.WriteAllText(Path.Combine(portable, "LuaChon.Ini"), "");
 				Assert.Equal(portable, new UserFolderProvider().Folder);
 			}
 			finally
 			{
 				if (!hadPerUser)
-					File.Delete(Path.Combine(perUser, "LuaChon.ini"));
+					File.Delete(Path.Combine(perUser, "LuaChon.Ini"));
 				Directory.Delete(portable, true);
 			}
 		}

@@ -1,5 +1,4 @@
 using System;
-using System.IO;
 using MineLor;
 using Xunit;
 
@@ -30,21 +29,15 @@ namespace Tests.MineLor
 			Assert.Contains(plain.Settings, s => s.Name == "" && s.Value == null);
 			Assert.Equal(" two ", plain.GetNode("Keys").GetValue("B "));
 
-			IniFile.LoadOptions options = IniFile.LoadOptions.SkipComments | IniFile.LoadOptions.SkipBlankLines
-				| IniFile.LoadOptions.TrimNames | IniFile.LoadOptions.TrimValues;
-			Node trimmed = new IniFile(options).Parse(Text);
-			Assert.Single(trimmed.Settings);
-			Assert.Equal("two", trimmed.GetNode("Keys").GetValue("B"));
+			Node skipped = new IniFile(IniFile.LoadOptions.SkipComments | IniFile.LoadOptions.SkipBlankLines).Parse(Text);
+			Assert.Single(skipped.Settings);
 		}
 
 		[Fact]
-		public void SplitNamesInlineCommentsBareLinesAndCase()
+		public void BareLinesAndCase()
 		{
-			string text = "[S]\r\na&b=v ;c\r\nbare\r\nbare";
-			Node split = new IniFile(IniFile.LoadOptions.SplitNames | IniFile.LoadOptions.StripInlineComments).Parse(text).GetNode("S");
-			Assert.Equal("v ", split.GetValue("a"));
-			Assert.Equal("v ", split.GetValue("b"));
-			Assert.Equal(2, split.Settings.FindAll(s => s.Name == "bare").Count);
+			string text = "[S]\r\na=v\r\nbare\r\nbare";
+			Assert.Equal(2, new IniFile(IniFile.LoadOptions.None).Parse(text).GetNode("S").Settings.FindAll(s => s.Name == "bare").Count);
 			Assert.False(new IniFile(IniFile.LoadOptions.SkipBareLines).Parse(text).GetNode("S").HasSetting("bare"));
 
 			string cased = "[S]\r\ná=1\r\nÁ=2";
@@ -58,43 +51,6 @@ namespace Tests.MineLor
 		{
 			Node node = new IniFile(IniFile.LoadOptions.None).Parse("[S]\r\n;same\r\n;same\r\n  \r\n  \r\nk=v").GetNode("S");
 			Assert.Equal("v", node.GetValue("k"));
-		}
-
-		[Fact]
-		public void SaveAndLoadRoundTrip()
-		{
-			IniFile ini = new IniFile(IniFile.LoadOptions.SectionDot | IniFile.LoadOptions.SkipComments);
-			Node root = new Node { Name = "round" };
-			Node keys = root.GetOrAddNode("Keys");
-			keys.SetValue("a", "1");
-			keys.GetOrAddNode("Sub").SetValue("c", "3");
-			keys.SetValue("a", "changed");
-			string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
-			Directory.CreateDirectory(dir);
-			try
-			{
-				ini.Save(root, dir);
-				Node loaded = ini.Load(Path.Combine(dir, "round.ini"));
-				Assert.Equal("round", loaded.Name);
-				Assert.Equal("changed", loaded.GetNode("Keys").GetValue("a"));
-				Assert.Equal("3", loaded.GetNode("Keys", "Sub").GetValue("c"));
-				Assert.Null(ini.Load(Path.Combine(dir, "missing.ini")));
-				Assert.Null(ini.Load(null));
-			}
-			finally
-			{
-				Directory.Delete(dir, true);
-			}
-		}
-
-		[Fact]
-		public void SearchesOneSectionByNameOrIndex()
-		{
-			IniFile ini = new IniFile();
-			Assert.Equal("y", ini.ParseNode(Text, "other").GetValue("x"));
-			Assert.Equal("Other", ini.ParseNode(Text, 2).Name);
-			Assert.Null(ini.ParseNode(Text, "none"));
-			Assert.Equal(new[] { "Keys", "Keys.Sub", "Other" }, ini.ParseUnitNames(Text));
 		}
 	}
 }

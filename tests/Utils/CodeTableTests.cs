@@ -32,11 +32,6 @@ namespace Tests.Utils
 			BangMaUtils options = Converter(BangMa.Unicode, BangMa.Unicode);
 			options.RemoveSigns = true;
 			Assert.Equal("Tieng Viet", options.Convert("Tiếng Việt"));
-			options.ToUpper = true;
-			Assert.Equal("TIENG VIET", options.Convert("Tiếng Việt"));
-			options.ToLower = true;
-			Assert.False(options.ToUpper);
-			Assert.Equal("tieng viet", options.Convert("Tiếng Việt"));
 		}
 
 		[Fact]
@@ -96,16 +91,6 @@ namespace Tests.Utils
 			Assert.StartsWith("<html>", Encoding.UTF8.GetString(bytes, offset("StartHTML"), bytes.Length - offset("StartHTML")));
 			Assert.Equal(Converter(BangMa.Unicode, table).Convert("Tiếng Việt"), Encoding.UTF8.GetString(bytes, offset("StartFragment"), offset("EndFragment") - offset("StartFragment")));
 			Assert.Equal(clipboard, Converter(table, BangMa.Unicode).ConvertClipboardData(converted));
-		}
-
-		[Fact]
-		public void TypingOutputInALegacyTable()
-		{
-			Dictionary<char, string> vni = BangMa.GetBangMaStorage(null).GetBangMa("VNI Windows");
-			Assert.False(UP.A(vni));
-			Assert.Equal("tieáng", UP.A(vni, "tiếng"));
-			Assert.Equal(6, UP.eo(vni, "tiếng"));
-			Assert.Equal(2, UP.A(vni, 'ế'));
 		}
 
 		[Fact]

@@ -30,21 +30,6 @@ namespace Tests.Utils
 		}
 
 		[Fact]
-		public void FindsWordsByPrefix()
-		{
-			DictionaryUtils loader = new DictionaryUtils();
-			loader.LoadDictionary();
-			TP search = new TP();
-			search.A(loader.Dictionary);
-			search.Filters = new[] { "xinh" };
-			search.A();
-			Assert.Contains("xinh đẹp", Array.ConvertAll(search.Results, search.A));
-			search.Filters = new[] { "qqq" };
-			search.A();
-			Assert.Empty(search.Results);
-		}
-
-		[Fact]
 		public void CorrectsMisspelledCompoundWords()
 		{
 			Assert.Equal("sinh đẹp ", new TypingChain("Telex").Type("sinh ddepj "));

@@ -9,11 +9,8 @@ public static class WordList
     public static bool Contains(string word)
     {
         if (words == null) {
-            // Sorted before it is published, so a caller on another thread never searches it
-            // unsorted.
-            string[] list = Resources.TuDien.Split('\n');
-            Array.Sort(list);
-            words = list;
+            words = Resources.TuDien.Split('\n');
+            Array.Sort(words);
         }
         return Array.BinarySearch(words, word) >= 0;
     }

@@ -603,8 +603,8 @@ namespace GoTiengViet
         {
             while (undoMacroStack.Count > 0)
             {
-                var lastUndoReplaceRule = undoMacroStack.Pop();
-                var by = lastUndoReplaceRule.By;
+                var lastUndoMacroInfo = undoMacroStack.Pop();
+                var by = lastUndoMacroInfo.By;
                 // When the expansion ends in a letter or digit, the characters typed after it are
                 // carried over so they are not lost.
                 var isLetterOrDigit = char.IsLetterOrDigit(by[by.Length - 1]);
@@ -616,12 +616,12 @@ namespace GoTiengViet
                     {
                         var tmp = letters.ToString(letters.Length - workingDigitsLength, workingDigitsLength);
                         key = by + tmp;
-                        value = lastUndoReplaceRule.Replace + tmp;
+                        value = lastUndoMacroInfo.Replace + tmp;
                     }
                     else
                     {
                         key = by;
-                        value = lastUndoReplaceRule.Replace;
+                        value = lastUndoMacroInfo.Replace;
                     }
                     CreateUndo(key, value);
                     RemoveCurrentLetters(key.Length);

@@ -86,12 +86,7 @@ namespace InputMethod.Presentation
             var keymap = this._keyMapService.GetKeyMap(this._activeKeyMap);
             if (keymap == null)
             {
-                // Falls back only once: without the default key map too, the active one stays
-                // unchanged.
-                if (this._activeKeyMap != GoTiengVietUtils.DefaultInputMethod)
-                {
-                    this.ActiveKeyMap = GoTiengVietUtils.DefaultInputMethod;
-                }
+                this.ActiveKeyMap = "Telex 2";
                 return;
             }
 
@@ -312,8 +307,8 @@ namespace InputMethod.Presentation
             // only when nothing could be restored.
             if (!this._objectStorageService.RestoreOptions(this, "MainWindowViewModel"))
             {
-                this.ActiveKeyMap = GoTiengVietUtils.DefaultInputMethod;
-                this.ActiveCodeMap = BangMa.Unicode;
+                this.ActiveKeyMap = "Telex 2";
+                this.ActiveCodeMap = "Unicode";
                 this.InputMethodService.IsEnabled = true;
             }
         }

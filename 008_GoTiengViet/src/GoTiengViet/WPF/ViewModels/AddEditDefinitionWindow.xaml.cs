@@ -5,11 +5,15 @@ using System.Diagnostics.CodeAnalysis;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
+using GoTiengViet.Utils;
+using GoTiengViet.WPF.ViewModels;
+using GoTiengViet.WPF.Views;
 using A;
 using InputMethod.Presentation;
 using MineLor;
 using Microsoft.Expression.Interactivity.Core;
 using Microsoft.Practices.Composite.Presentation.Commands;
+using MineLor.Win32;
 
 #endregion
 

@@ -2,8 +2,12 @@ using System;
 using System.Windows.Input;
 using InputMethod.Presentation;
 using Microsoft.Expression.Interactivity.Core;
+using GoTiengViet.Core;
+using GoTiengViet.Platform;
+using GoTiengViet.WPF.Services;
 using GoTiengViet.Win32;
 using MineLor;
+using GoTiengViet.WPF.Views;
 
 namespace GoTiengViet.WPF.ViewModels
 {

@@ -1,6 +1,12 @@
 using System;
 using System.Reflection;
+using System.Runtime.Remoting.Services;
 using System.Windows.Data;
+using Microsoft.Expression.Interactivity.Core;
+using GoTiengViet.Core;
+using GoTiengViet.Platform;
+using GoTiengViet.WPF.Services;
+using GoTiengViet.WPF.Views;
 
 namespace GoTiengViet.WPF.ViewModels
 {

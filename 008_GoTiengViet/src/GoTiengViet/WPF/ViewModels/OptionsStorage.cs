@@ -1,6 +1,9 @@
 using System;
 using System.Reflection;
 using System.Security;
+using GoTiengViet.Core;
+using GoTiengViet.Platform;
+using GoTiengViet.WPF.Services;
 using MineLor;
 using VietnameseInput;
 

@@ -2,6 +2,7 @@ using System;
 using System.CodeDom.Compiler;
 using System.Collections.ObjectModel;
 using MineLor;
+using GoTiengViet.WPF.Services;
 namespace GoTiengViet.WPF.ViewModels
 {
     /// <summary>
