@@ -754,9 +754,6 @@ namespace MineLor
 		{
 			using (IEnumerator<char> enumerator = other.GetEnumerator())
 			{
-				// Reset on some enumerators throws NotSupportedException, so other must support
-				// it.
-				enumerator.Reset();
 				foreach (char c in chars)
 				{
 					if (enumerator.MoveNext())
@@ -1332,9 +1329,8 @@ namespace MineLor
 			{
 				node = new Node();
 				node.Name = name;
-				// Unlike AddUnique, this does not set the node's Parent, so parsed sections have a
-				// null Parent and Depth of zero.
 				this.Add(node);
+				node.Parent = this.owner;
 			}
 			return node;
 		}

@@ -17,6 +17,7 @@ namespace Tests.MineLor
 			Assert.Equal(new[] { "Keys", "Other" }, root.NodeNames());
 			Assert.Equal("1", root.GetNode("Keys").GetValue("A"));
 			Assert.Equal("3", root.GetNode("Keys", "Sub").GetValue("c"));
+			Assert.Equal(new[] { null, "Keys", "Sub" }, root.GetNode("Keys", "Sub").FullPath);
 			Assert.Equal("y", root.GetNode("Other").GetValue("x"));
 		}
 
@@ -49,7 +50,7 @@ namespace Tests.MineLor
 		[Fact]
 		public void RepeatedCommentAndBlankLinesLoad()
 		{
-			Node node = new IniFile(IniFile.LoadOptions.None).Parse("[S]\r\n;same\r\n;same\r\n  \r\n  \r\nk=v").GetNode("S");
+			Node node = new IniFile(IniFile.LoadOptions.None).Parse("[S]\r\n;same\r\n;same\r\n\r\n\r\n  \r\n  \r\nk=v").GetNode("S");
 			Assert.Equal("v", node.GetValue("k"));
 		}
 	}
