@@ -11,7 +11,7 @@ Imports System.Runtime.InteropServices
     ''' regardless of CharSet.
     ''' </summary>
     <PreserveSig()> Function GetIconLocation(ByVal uFlags As LL.JL,
-                                             <MarshalAs(UnmanagedType.LPWStr)> ByVal szIconFile As String, ByVal cchMax As Integer, ByRef piIndex As Integer, ByRef pwFlags As LL.KL) As IntPtr
+                                             <MarshalAs(UnmanagedType.LPWStr)> ByVal szIconFile As System.Text.StringBuilder, ByVal cchMax As Integer, ByRef piIndex As Integer, ByRef pwFlags As LL.KL) As IntPtr
     <PreserveSig()> Function Extract(<MarshalAs(UnmanagedType.LPWStr)> ByVal pszFile As String,
                                      ByVal nIconIndex As Integer, ByRef phiconLarge As IntPtr, ByRef phiconSmall As IntPtr, ByVal nIconSize As Integer) As IntPtr
 
