@@ -431,9 +431,12 @@ namespace GoTiengViet.Win32 {
             if (useClipboard) {
                 if (RestoreClipboard) {
                     // Backs up only when no restore is pending, so quick repeated sends keep the
-                    // user's original clipboard, not this program's earlier paste.
-                    if (mClipboardTimerBackup == null || !mClipboardTimerBackup.Enabled) {
-                        mClippyBackup.BackupCurrentClipboard();
+                    // user's original clipboard, not this program's earlier paste. The lock keeps a
+                    // backup from clearing the list while the timer's restore reads it.
+                    lock (mClippyBackup) {
+                        if (mClipboardTimerBackup == null || !mClipboardTimerBackup.Enabled) {
+                            mClippyBackup.BackupCurrentClipboard();
+                        }
                     }
                 }
 
@@ -484,8 +487,10 @@ namespace GoTiengViet.Win32 {
         /// Runs on a thread-pool thread from System.Timers.
         /// </summary>
         private void OnBackupClipboardTimeEvent(object source, ElapsedEventArgs e) {
-            mClipboardTimerBackup.Enabled = false;
-            mClippyBackup.RestoreClipboard();
+            lock (mClippyBackup) {
+                mClipboardTimerBackup.Enabled = false;
+                mClippyBackup.RestoreClipboard();
+            }
         }
 
         private bool IsFireHotKeyEvent(VK key, ref bool increaseBlockedKeysState) {
@@ -581,10 +586,10 @@ namespace GoTiengViet.Win32 {
 
                     int iSize = dataSize;
                     Marshal.Copy(hBuffer, buffer, 0, iSize);
-                    MemoryMethods.GlobalUnlock(data);
                 } else {
                     buffer = new byte[0];
                 }
+                MemoryMethods.GlobalUnlock(data);
                 ClipboardBackupData clipboardData = new ClipboardBackupData(Format, formatName, buffer);
                 formatsList.Add(clipboardData);
                 Format = NativeMethods.EnumClipboardFormats(Format);
