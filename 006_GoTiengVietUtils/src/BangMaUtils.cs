@@ -232,10 +232,11 @@ namespace GoTiengViet.Utils
 
             StringReader sr = new StringReader(clipboardData);
             // Reads up to keys.Length + 1 lines and stops at the first line without a colon, which
-            // ends the header.
+            // ends the header, or at the end of the text.
             for (int i = 0; i <= keys.Length; i++)
             {
                 String line = sr.ReadLine();
+                if (line == null) break;
                 int idx = line.IndexOf(":");
                 if (idx < 0) break;
                 string key = line.Substring(0, idx);
