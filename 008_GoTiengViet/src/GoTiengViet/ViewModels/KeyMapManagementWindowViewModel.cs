@@ -335,11 +335,13 @@ namespace GoTiengViet.ViewModels
         }
 
         /// <summary>
-        /// The editing fields keep their values after removal; SelectedKey is not reset here.
+        /// The editing fields keep their values after removal; SelectedKey is reset to null, so
+        /// the draft can be added again.
         /// </summary>
         private void RemoveSelectedKey()
         {
             SelectedKeyMap.Keys.Remove(SelectedKey);
+            SelectedKey = null;
         }
 
         private bool CanRemoveSelectedKey()
@@ -350,6 +352,7 @@ namespace GoTiengViet.ViewModels
         private void ClearKeys()
         {
             SelectedKeyMap.Keys.Clear();
+            SelectedKey = null;
         }
 
         private bool CanClearKeys()
@@ -359,14 +362,14 @@ namespace GoTiengViet.ViewModels
 
         private bool CanImportKeys()
         {
-            return SelectedImportKeyMap != null;
+            return SelectedImportKeyMap != null && SelectedKeyMap != null;
         }
 
         private bool CanAddKey()
         {
             // Add and Replace exclude each other: a character with no key can only be added, and
             // one that already has a key can only be replaced.
-            return SelectedKey == null && IsValidKeyChar();
+            return SelectedKey == null && SelectedKeyMap != null && IsValidKeyChar();
         }
 
         private bool CanReplaceKey()

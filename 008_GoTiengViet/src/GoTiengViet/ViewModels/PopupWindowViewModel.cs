@@ -382,14 +382,15 @@ namespace GoTiengViet.ViewModels
             EnsureMeasured();
 
             // With no saved location, the popup goes in the bottom-right corner of the work area,
-            // for example at 1200,700 for a 1280x800 area and an 80x100 control.
+            // for example at 1200,700 for a 1280x800 area and an 80x100 control; otherwise it goes
+            // back to the saved location.
             if (!suggestionPopupHideLocation.HasValue)
             {
                 var workingArea = System.Windows.SystemParameters.WorkArea;
                 suggestionPopupHideLocation = new Point(workingArea.Right - suggestionControl.ActualWidth,
                                                         workingArea.Bottom - suggestionControl.ActualHeight);
-                PopupLocation = suggestionPopupHideLocation.Value;
             }
+            PopupLocation = suggestionPopupHideLocation.Value;
         }
 
         private void ShowAtHotLocation()

@@ -66,8 +66,9 @@ namespace GoTiengViet.WPF.Views
 
         protected bool IsThisMyRoom(FrameworkElement source)
         {
-            // True when the pressed element is not inside border.
-            return !border.IsAncestorOf(source);
+            // True when the pressed element is not inside border; a content element, such as
+            // inline text, gives null here and is never inside it.
+            return source == null || !border.IsAncestorOf(source);
         }
 
         private void Ellipse_MouseLeftButtonUp(object sender, MouseButtonEventArgs e)
