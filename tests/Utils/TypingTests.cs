@@ -40,6 +40,15 @@ namespace Tests.Utils
 			TypingChain checkedWords = new TypingChain("Telex");
 			checkedWords.Controller.InputProcessor.CheckSpellingUsingDictionary = true;
 			Assert.Equal("huyn tiếng ", checkedWords.Type("huyn tieengs "));
+
+			TypingChain erased = new TypingChain("Telex");
+			erased.Type("ab windows \b\b\b\b\b\b\b\b");
+			erased.Keyboard.PressHotKey(TypingChain.Undo);
+			Assert.Equal("ab ", erased.Keyboard.Text.ToString());
+			erased.Type("windows ");
+			erased.Keyboard.PressHotKey(TypingChain.DeleteWord);
+			erased.Keyboard.PressHotKey(TypingChain.Undo);
+			Assert.Equal("ab ", erased.Keyboard.Text.ToString());
 		}
 
 		[Fact]

@@ -7,7 +7,7 @@ using MineLor;
 
 public sealed class SyllableRules
 {
-    readonly Dictionary<string, string> customFinals = new Dictionary<string, string>();
+    readonly Dictionary<string, List<string>> customFinals = new Dictionary<string, List<string>>();
     readonly Dictionary<string, string> initialAliases = new Dictionary<string, string>();
 
     string[][] vowels;
@@ -133,7 +133,10 @@ public sealed class SyllableRules
             {
                 string vowel = word.Remove(i);
                 string final = word.Substring(i);
-                customFinals.Add(vowel, final);
+                if (!customFinals.ContainsKey(vowel)) {
+                    customFinals.Add(vowel, new List<string>());
+                }
+                customFinals[vowel].Add(final);
                 return;
             }
         }
@@ -210,8 +213,8 @@ public sealed class SyllableRules
 
     bool IsCustomFinal(string final)
     {
-        foreach (KeyValuePair<string, string> pair in customFinals) {
-            if (pair.Value == final) {
+        foreach (KeyValuePair<string, List<string>> pair in customFinals) {
+            if (pair.Value.Contains(final)) {
                 return true;
             }
         }
@@ -233,6 +236,9 @@ public sealed class SyllableRules
     public bool CanCombineInitialStrippedVowel(string initial, string vowel)
     {
         int initialGroup = FindInitial(initial);
+        if (initialGroup < 0) {
+            return false;
+        }
         foreach (int vowelGroup in initialVowels[initialGroup])
         {
             if (strippedVowels[vowelGroup].Has(vowel)) {
@@ -244,7 +250,7 @@ public sealed class SyllableRules
 
     public bool CanCombineVowelFinal(string vowel, string final)
     {
-        if (customFinals.ContainsKey(vowel) && customFinals[vowel] == final) {
+        if (customFinals.ContainsKey(vowel) && customFinals[vowel].Contains(final)) {
             return true;
         }
         int vowelGroup = FindVowel(vowel);
@@ -267,7 +273,7 @@ public sealed class SyllableRules
 
     public bool CanStartFinal(string vowel, string finalPrefix)
     {
-        if (customFinals.ContainsKey(vowel) && customFinals[vowel].StartsWith(finalPrefix)) {
+        if (customFinals.ContainsKey(vowel) && customFinals[vowel].Exists(f => f.StartsWith(finalPrefix))) {
             return true;
         }
         int vowelGroup = FindVowel(vowel);
@@ -293,7 +299,7 @@ public sealed class SyllableRules
 
     public bool CanCombineStrippedVowelFinal(string vowel, string final)
     {
-        if (customFinals.ContainsKey(vowel) && customFinals[vowel] == final) {
+        if (customFinals.ContainsKey(vowel) && customFinals[vowel].Contains(final)) {
             return true;
         }
         int finalGroup = FindFinal(final);

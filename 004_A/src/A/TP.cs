@@ -320,10 +320,10 @@ namespace A
                     //Initial search part1
                     for (int i = indexX; i <= indexN; i++)
                     {
-                        // Items no longer than the filter are marked up front so the initials
-                        // passes skip them; these marks are not results and later passes skip the
-                        // items too.
-                        if (this.dictionaryPlainText[i].Length <= filterLength)
+                        // Items shorter than the filter are marked up front so the initials passes
+                        // skip them; these marks are not results and later passes skip the items
+                        // too. An item as long as the filter can still match it as one word.
+                        if (this.dictionaryPlainText[i].Length < filterLength)
                             this.dictionaryPlainTextMarkedDict[i] = true;
                     }
                     //Initial search part2

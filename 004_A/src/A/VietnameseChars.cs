@@ -121,6 +121,9 @@ public static class VietnameseChars
 
     public static char ApplyTone(char c, Tone tone)
     {
+        if (tone == Tone.None) {
+            return c;
+        }
         int index = BaseVowels.IndexOf(c);
         if (index >= 0) {
             return "áàảãạấầẩẫậắằẳẵặéèẻẽẹếềểễệíìỉĩịóòỏõọốồổỗộớờởỡợúùủũụứừửữựýỳỷỹỵ"[index * 5 + (int)tone];

@@ -28,6 +28,7 @@ public sealed class WordDictionary
     public void Load(string[] list)
     {
         words = list;
+        hashes = null;
         firstLetterIndex.Clear();
         char lastKey = '\0';
         char lastFirst = '\0';

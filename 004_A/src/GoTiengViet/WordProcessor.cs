@@ -758,6 +758,7 @@ namespace GoTiengViet
                 {
                     numChars -= workingWord.Letters.Length;
                     workingWord = null;
+                    lastRestoringWord = null;
                     GetLastMarkedPosition();
                 }
             }
@@ -821,6 +822,8 @@ namespace GoTiengViet
                     GetLastFlushedWord();
                 if (workingWord != null)
                 {
+                    // An edited word leaves no key restore for ClearLastMacro to undo.
+                    lastRestoringWord = null;
                     workingWord.ResetModification();
                     lastWorkingWord = workingWord.Clone();
 
