@@ -9,7 +9,7 @@ namespace MineLor.Win32
 	/// <summary>
 	/// Standard clipboard formats. Registered formats, which have names, lie above CF_NONTEXT_TYPE.
 	/// </summary>
-	public enum HG : uint
+	public enum ClipboardFormat : uint
 	{
 		CLIPBRD_ZERO = 0,
 		Text = 1,
@@ -20,7 +20,7 @@ namespace MineLor.Win32
 	/// <summary>
 	/// The token information classes queried through GetTokenInformation.
 	/// </summary>
-	public enum LK
+	public enum TokenInformationClass
 	{
 		TokenElevationType = 18
 	}
@@ -106,16 +106,16 @@ namespace MineLor.Win32
 		public static extern bool EmptyClipboard();
 
 		[DllImport("user32.dll", SetLastError = true)]
-		public static extern IntPtr SetClipboardData(HG uFormat, IntPtr hMem);
+		public static extern IntPtr SetClipboardData(ClipboardFormat uFormat, IntPtr hMem);
 
 		[DllImport("user32.dll", SetLastError = true)]
-		public static extern IntPtr GetClipboardData(HG uFormat);
+		public static extern IntPtr GetClipboardData(ClipboardFormat uFormat);
 
 		[DllImport("user32.dll", SetLastError = true)]
-		public static extern HG EnumClipboardFormats(HG format);
+		public static extern ClipboardFormat EnumClipboardFormats(ClipboardFormat format);
 
 		[DllImport("user32.dll", CharSet = CharSet.Unicode, SetLastError = true)]
-		public static extern int GetClipboardFormatName(HG format, StringBuilder formatName, int maxCount);
+		public static extern int GetClipboardFormatName(ClipboardFormat format, StringBuilder formatName, int maxCount);
 
 		public delegate IntPtr HookProc(int nCode, IntPtr wParam, IntPtr lParam);
 
@@ -165,6 +165,6 @@ namespace MineLor.Win32
 		public static extern bool OpenProcessToken(IntPtr processHandle, IJ desiredAccess, ref IntPtr tokenHandle);
 
 		[DllImport("advapi32.dll", SetLastError = true)]
-		public static extern bool GetTokenInformation(IntPtr tokenHandle, LK tokenInformationClass, IntPtr tokenInformation, int tokenInformationLength, ref int returnLength);
+		public static extern bool GetTokenInformation(IntPtr tokenHandle, TokenInformationClass tokenInformationClass, IntPtr tokenInformation, int tokenInformationLength, ref int returnLength);
 	}
 }

@@ -8,13 +8,13 @@ namespace MineLor.Win32
 {
 	public static class ClipboardHelper
 	{
-		public static HG[] GetFormats()
+		public static ClipboardFormat[] GetFormats()
 		{
 			NativeMethods.OpenClipboard(IntPtr.Zero);
-			List<HG> list = new List<HG>(5);
-			// Starts from default(HG) and feeds each result back in; stops at the first value not
-			// above default(HG).
-			for (HG format = NativeMethods.EnumClipboardFormats(default(HG)); format > default(HG); format = NativeMethods.EnumClipboardFormats(format))
+			List<ClipboardFormat> list = new List<ClipboardFormat>(5);
+			// Starts from default(ClipboardFormat) and feeds each result back in; stops at the first value not
+			// above default(ClipboardFormat).
+			for (ClipboardFormat format = NativeMethods.EnumClipboardFormats(default(ClipboardFormat)); format > default(ClipboardFormat); format = NativeMethods.EnumClipboardFormats(format))
 			{
 				list.Add(format);
 			}
@@ -22,10 +22,10 @@ namespace MineLor.Win32
 			return list.ToArray();
 		}
 
-		public static bool ContainsFormat(HG format)
+		public static bool ContainsFormat(ClipboardFormat format)
 		{
 			NativeMethods.OpenClipboard(IntPtr.Zero);
-			for (HG current = NativeMethods.EnumClipboardFormats(default(HG)); current > default(HG); current = NativeMethods.EnumClipboardFormats(current))
+			for (ClipboardFormat current = NativeMethods.EnumClipboardFormats(default(ClipboardFormat)); current > default(ClipboardFormat); current = NativeMethods.EnumClipboardFormats(current))
 			{
 				if (current == format)
 				{
@@ -42,7 +42,7 @@ namespace MineLor.Win32
 		{
 			NativeMethods.OpenClipboard(IntPtr.Zero);
 			NativeMethods.EmptyClipboard();
-			NativeMethods.SetClipboardData(HG.UnicodeText, Marshal.StringToHGlobalAuto(text));
+			NativeMethods.SetClipboardData(ClipboardFormat.UnicodeText, Marshal.StringToHGlobalAuto(text));
 			NativeMethods.CloseClipboard();
 		}
 
@@ -50,7 +50,7 @@ namespace MineLor.Win32
 		{
 			NativeMethods.OpenClipboard(IntPtr.Zero);
 			// The clipboard hands out a memory handle, which must be locked to be read.
-			IntPtr data = NativeMethods.GetClipboardData(HG.UnicodeText);
+			IntPtr data = NativeMethods.GetClipboardData(ClipboardFormat.UnicodeText);
 			string result = Marshal.PtrToStringUni(MemoryMethods.GlobalLock(data));
 			MemoryMethods.GlobalUnlock(data);
 			NativeMethods.CloseClipboard();
@@ -61,7 +61,7 @@ namespace MineLor.Win32
 		{
 			NativeMethods.OpenClipboard(IntPtr.Zero);
 			NativeMethods.EmptyClipboard();
-			NativeMethods.SetClipboardData(HG.Text, Marshal.StringToHGlobalAnsi(text));
+			NativeMethods.SetClipboardData(ClipboardFormat.Text, Marshal.StringToHGlobalAnsi(text));
 			NativeMethods.CloseClipboard();
 		}
 	}
@@ -93,7 +93,7 @@ namespace MineLor.Win32
 				try
 				{
 					int num2 = 0;
-					flag = NativeMethods.GetTokenInformation(intPtr, LK.TokenElevationType, intPtr3, num, ref num2);
+					flag = NativeMethods.GetTokenInformation(intPtr, TokenInformationClass.TokenElevationType, intPtr3, num, ref num2);
 					// Throws unless the call succeeded and reported exactly an int's worth, so a
 					// short write is never read as a value.
 					if (!flag | num != num2)

@@ -559,13 +559,13 @@ namespace GoTiengViet.Win32 {
                 return;
             }
 
-            HG Format = HG.CLIPBRD_ZERO;
+            ClipboardFormat Format = ClipboardFormat.CLIPBRD_ZERO;
             Format = NativeMethods.EnumClipboardFormats(Format);
-            while (Format != HG.CLIPBRD_ZERO) {
+            while (Format != ClipboardFormat.CLIPBRD_ZERO) {
                 string formatName = "0";
                 // Only registered formats above CF_NONTEXT_TYPE have names. Standard formats keep
                 // the name "0".
-                if (Format > HG.CF_NONTEXT_TYPE) {
+                if (Format > ClipboardFormat.CF_NONTEXT_TYPE) {
                     StringBuilder formatBuffer = new StringBuilder(100);
                     if (NativeMethods.GetClipboardFormatName(Format, formatBuffer, 100) > 0) {
                         formatName = formatBuffer.ToString();
@@ -623,7 +623,7 @@ namespace GoTiengViet.Win32 {
 
             private readonly int format;
 
-            public ClipboardBackupData(HG format, string formatName, byte[] bffer) {
+            public ClipboardBackupData(ClipboardFormat format, string formatName, byte[] bffer) {
                 this.Format = format;
                 this.FormatName = formatName;
                 this.Buffer = bffer;
@@ -631,7 +631,7 @@ namespace GoTiengViet.Win32 {
             }
 
 
-            public HG Format { get; set; }
+            public ClipboardFormat Format { get; set; }
             public string FormatName { get; set; }
             public byte[] Buffer { get; set; }
 
