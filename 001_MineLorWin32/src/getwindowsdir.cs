@@ -29,7 +29,6 @@ namespace MineLor.Win32
 			{
 				if (current == format)
 				{
-					// Repeats NativeMethods.CloseClipboard() so this early exit matches the path after the loop.
 					NativeMethods.CloseClipboard();
 					return true;
 				}
@@ -69,49 +68,47 @@ namespace MineLor.Win32
 	{
 		public static KK GetElevationType()
 		{
-			// Versions below 6 throw before any handle is obtained.
 			if (Environment.OSVersion.Version.Major < 6)
 			{
 				throw new NotSupportedException("Function requires Vista or higher");
 			}
-			bool flag = false;
-			IntPtr intPtr = IntPtr.Zero;
-			IntPtr intPtr2 = NativeMethods.GetCurrentProcess();
-			if (intPtr2 == IntPtr.Zero)
+			bool succeeded = false;
+			IntPtr tokenHandle = IntPtr.Zero;
+			IntPtr processHandle = NativeMethods.GetCurrentProcess();
+			if (processHandle == IntPtr.Zero)
 			{
 				throw new Win32Exception();
 			}
-			if (!NativeMethods.OpenProcessToken(intPtr2, IJ.B, ref intPtr))
+			if (!NativeMethods.OpenProcessToken(processHandle, IJ.B, ref tokenHandle))
 			{
 				throw new Win32Exception();
 			}
 			try
 			{
 				KK result = KK.A;
-				int num = Marshal.SizeOf(typeof(int));
-				IntPtr intPtr3 = Marshal.AllocHGlobal(num);
+				int infoSize = Marshal.SizeOf(typeof(int));
+				IntPtr tokenInformation = Marshal.AllocHGlobal(infoSize);
 				try
 				{
-					int num2 = 0;
-					flag = NativeMethods.GetTokenInformation(intPtr, TokenInformationClass.TokenElevationType, intPtr3, num, ref num2);
+					int returnLength = 0;
+					succeeded = NativeMethods.GetTokenInformation(tokenHandle, TokenInformationClass.TokenElevationType, tokenInformation, infoSize, ref returnLength);
 					// Throws unless the call succeeded and reported exactly an int's worth, so a
 					// short write is never read as a value.
-					if (!flag | num != num2)
+					if (!succeeded | infoSize != returnLength)
 					{
 						throw new Win32Exception();
 					}
-					result = (KK)Marshal.ReadInt32(intPtr3);
+					result = (KK)Marshal.ReadInt32(tokenInformation);
 				}
 				finally
 				{
-					Marshal.FreeHGlobal(intPtr3);
+					Marshal.FreeHGlobal(tokenInformation);
 				}
 				return result;
 			}
 			finally
 			{
-				// Runs whether the query succeeds or throws.
-				NativeMethods.CloseHandle(intPtr);
+				NativeMethods.CloseHandle(tokenHandle);
 			}
 		}
 	}
