@@ -63,7 +63,7 @@ namespace MineLor.Interop.Enums
 	/// <summary>
 	/// keybd_event flags: a press, or a release.
 	/// </summary>
-	public enum PackageOperators
+	public enum KeyEventFlags
 	{
 		iKeyDown = 0,
 		iKeyUp = 0x02

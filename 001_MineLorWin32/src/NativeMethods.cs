@@ -132,9 +132,9 @@ namespace MineLor.Win32
 		public static extern bool GetKeyboardState([Out] KeyState[] keyState);
 
 		[DllImport("user32.dll", EntryPoint = "keybd_event")]
-		public static extern void SendKeyboardInput(byte key, byte scanCode, PackageOperators flags, IntPtr extraInfo);
+		public static extern void SendKeyboardInput(byte key, byte scanCode, KeyEventFlags flags, IntPtr extraInfo);
 
-		public static void SendKeyboardInput(VK key, byte scanCode, PackageOperators flags, IntPtr extraInfo)
+		public static void SendKeyboardInput(VK key, byte scanCode, KeyEventFlags flags, IntPtr extraInfo)
 		{
 			SendKeyboardInput((byte)key, scanCode, flags, extraInfo);
 		}

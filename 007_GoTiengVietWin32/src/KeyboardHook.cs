@@ -466,20 +466,20 @@ namespace GoTiengViet.Win32 {
             // A held Shift is lifted during Ctrl+V and pressed again afterwards, so the target
             // sees a plain paste and the user's Shift stays down.
             if ((mKeyState[(int)VK.LSHIFT] & KeyState.Down) != 0) {
-                PressSingleKey(VK.LSHIFT, PackageOperators.iKeyUp);
+                PressSingleKey(VK.LSHIFT, KeyEventFlags.iKeyUp);
             }
             if ((mKeyState[(int)VK.RSHIFT] & KeyState.Down) != 0) {
-                PressSingleKey(VK.RSHIFT, PackageOperators.iKeyUp);
+                PressSingleKey(VK.RSHIFT, KeyEventFlags.iKeyUp);
             }
-            PressSingleKey(VK.CONTROL, PackageOperators.iKeyDown);
-            PressSingleKey(VK.V, PackageOperators.iKeyDown);
-            PressSingleKey(VK.V, PackageOperators.iKeyUp);
-            PressSingleKey(VK.CONTROL, PackageOperators.iKeyUp);
+            PressSingleKey(VK.CONTROL, KeyEventFlags.iKeyDown);
+            PressSingleKey(VK.V, KeyEventFlags.iKeyDown);
+            PressSingleKey(VK.V, KeyEventFlags.iKeyUp);
+            PressSingleKey(VK.CONTROL, KeyEventFlags.iKeyUp);
             if ((mKeyState[(int)VK.LSHIFT] & KeyState.Down) != 0) {
-                PressSingleKey(VK.LSHIFT, PackageOperators.iKeyDown);
+                PressSingleKey(VK.LSHIFT, KeyEventFlags.iKeyDown);
             }
             if ((mKeyState[(int)VK.RSHIFT] & KeyState.Down) != 0) {
-                PressSingleKey(VK.RSHIFT, PackageOperators.iKeyDown);
+                PressSingleKey(VK.RSHIFT, KeyEventFlags.iKeyDown);
             }
         }
 
@@ -529,12 +529,12 @@ namespace GoTiengViet.Win32 {
             return m_CharacterCode > 0xFF;
         }
 
-        private static void PressSingleKey(VK key, PackageOperators keyPressType) {
+        private static void PressSingleKey(VK key, KeyEventFlags keyPressType) {
             NativeMethods.SendKeyboardInput(key, 0, keyPressType, IntPtr.Zero);
         }
         private void PressSingleKey(VK key) {
-            PressSingleKey(key, PackageOperators.iKeyDown);
-            PressSingleKey(key, PackageOperators.iKeyUp);
+            PressSingleKey(key, KeyEventFlags.iKeyDown);
+            PressSingleKey(key, KeyEventFlags.iKeyUp);
         }
 
         private void SendKeyRepeatedly(VK key, int count) {
