@@ -1,8 +1,6 @@
 using System;
 using System.Collections.Generic;
-using System.ComponentModel;
 using System.Runtime.InteropServices;
-using A;
 
 namespace MineLor.Win32
 {
@@ -62,82 +60,6 @@ namespace MineLor.Win32
 			NativeMethods.EmptyClipboard();
 			NativeMethods.SetClipboardData(ClipboardFormat.Text, Marshal.StringToHGlobalAnsi(text));
 			NativeMethods.CloseClipboard();
-		}
-	}
-	public sealed class ProcessElevation
-	{
-		public static KK GetElevationType()
-		{
-			if (Environment.OSVersion.Version.Major < 6)
-			{
-				throw new NotSupportedException("Function requires Vista or higher");
-			}
-			bool succeeded = false;
-			IntPtr tokenHandle = IntPtr.Zero;
-			IntPtr processHandle = NativeMethods.GetCurrentProcess();
-			if (processHandle == IntPtr.Zero)
-			{
-				throw new Win32Exception();
-			}
-			if (!NativeMethods.OpenProcessToken(processHandle, IJ.B, ref tokenHandle))
-			{
-				throw new Win32Exception();
-			}
-			try
-			{
-				KK result = KK.A;
-				int infoSize = Marshal.SizeOf(typeof(int));
-				IntPtr tokenInformation = Marshal.AllocHGlobal(infoSize);
-				try
-				{
-					int returnLength = 0;
-					succeeded = NativeMethods.GetTokenInformation(tokenHandle, TokenInformationClass.TokenElevationType, tokenInformation, infoSize, ref returnLength);
-					// Throws unless the call succeeded and reported exactly an int's worth, so a
-					// short write is never read as a value.
-					if (!succeeded | infoSize != returnLength)
-					{
-						throw new Win32Exception();
-					}
-					result = (KK)Marshal.ReadInt32(tokenInformation);
-				}
-				finally
-				{
-					Marshal.FreeHGlobal(tokenInformation);
-				}
-				return result;
-			}
-			finally
-			{
-				NativeMethods.CloseHandle(tokenHandle);
-			}
-		}
-	}
-	public sealed class NamedHandle
-	{
-		private readonly IntPtr handle;
-
-		private readonly string name;
-
-		public string Name
-		{
-			get
-			{
-				return name;
-			}
-		}
-
-		public IntPtr Handle
-		{
-			get
-			{
-				return handle;
-			}
-		}
-
-		public NamedHandle(string name, IntPtr handle)
-		{
-			this.name = name;
-			this.handle = handle;
 		}
 	}
 }
