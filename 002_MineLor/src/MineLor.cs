@@ -45,7 +45,7 @@ namespace MineLor
 		public const char COMMENT = ';';
 		public const char SPLIT = '&';
 
-		private static IniFile g_Stance;
+		private static IniFile sharedInstance;
 
 		public Encoding Encoding;
 		public LoadOptions Options = LoadOptions.SkipBlankLines;
@@ -74,11 +74,11 @@ namespace MineLor
 		{
 			get
 			{
-				if (g_Stance == null)
+				if (sharedInstance == null)
 				{
-					g_Stance = new IniFile();
+					sharedInstance = new IniFile();
 				}
-				return g_Stance;
+				return sharedInstance;
 			}
 		}
 		#endregion
@@ -208,7 +208,7 @@ namespace MineLor
 			int line_num = 0;
 			// Settings placed before the first section line belong to the root node itself;
 			// line_num is left on the last line consumed.
-			File_ParseContent(node, lines, count, ref line_num);  // Load node's content
+			ParseContent(node, lines, count, ref line_num);  // Load node's content
 
 			for (int i = 0; i <= count; i++)
 			{
@@ -224,7 +224,7 @@ namespace MineLor
 					if (secEnd >= 0)
 					{
 						// Turn section string into node
-						string securName = line.Substring(1, secEnd - 1);
+						string sectionName = line.Substring(1, secEnd - 1);
 
 						Node child = null;
 						try
@@ -233,11 +233,11 @@ namespace MineLor
 							{
 								// With SectionDot on, "[a.b]" is placed as child b under a,
 								// reusing a when it already exists.
-								child = node.Nodes.GetOrAddPath(securName.Split(SectionSeparator));
+								child = node.Nodes.GetOrAddPath(sectionName.Split(SectionSeparator));
 							}
 							else
 							{
-								child = node.Nodes.GetOrAdd(securName);
+								child = node.Nodes.GetOrAdd(sectionName);
 							}
 						}
 						catch (IOException)
@@ -246,10 +246,10 @@ namespace MineLor
 							// throw; an empty path part still reaches GetOrAdd as an empty name.
 							continue;
 						}
-						// Content starts on the line after the section header; File_ParseContent
+						// Content starts on the line after the section header; ParseContent
 						// leaves i on the last line it consumed.
 						i++;
-						File_ParseContent(child, lines, count, ref i);  // Load node file content
+						ParseContent(child, lines, count, ref i);  // Load node file content
 					}
 				}
 			}
@@ -259,20 +259,20 @@ namespace MineLor
 		#endregion
 
 		#region LOAD_USING_NAME
-		public string[] LoadUnitNames(string path)
+		public string[] LoadSectionNames(string path)
 		{
-			return FileUnitNames(FileLines(path));
+			return GetSectionNames(FileLines(path));
 		}
 
-		public string[] ParseUnitNames(string ini)
+		public string[] ParseSectionNames(string ini)
 		{
-			return FileUnitNames(ini.SplitLines());
+			return GetSectionNames(ini.SplitLines());
 		}
 
-		public string[] FileUnitNames(string[] lines)
+		public string[] GetSectionNames(string[] lines)
 		{
 			int count = lines.Length - 1;
-			List<string> collecter = new List<string>();
+			List<string> sectionNames = new List<string>();
 			for (int i = 0; i <= count; i++)
 			{
 				string line = lines[i].Trim();
@@ -287,24 +287,24 @@ namespace MineLor
 					if (secEnd >= 0)
 					{
 						// add section name into collection
-						collecter.Add(line.Substring(1, secEnd - 1));
+						sectionNames.Add(line.Substring(1, secEnd - 1));
 					}
 				}
 			}
-			return collecter.ToArray();
+			return sectionNames.ToArray();
 		}
 
 		public Node LoadNode(string path, string name)
 		{
-			return File_Search(FileLines(path), name);
+			return FindNode(FileLines(path), name);
 		}
 
 		public Node ParseNode(string ini, string name)
 		{
-			return File_Search(ini.SplitLines(), name);
+			return FindNode(ini.SplitLines(), name);
 		}
 
-		public Node File_Search(string[] lines, string name)
+		public Node FindNode(string[] lines, string name)
 		{
 			int count = lines.Length - 1;
 
@@ -321,19 +321,19 @@ namespace MineLor
 					int secEnd = line.IndexOf(SectionClose);
 					if (secEnd >= 0)
 					{
-						string securName = line.Substring(1, secEnd - 1);
+						string sectionName = line.Substring(1, secEnd - 1);
 						// if name is same give create node and give back
-						if (string.Compare(securName, name, StringComparison.CurrentCultureIgnoreCase) == 0)
+						if (string.Compare(sectionName, name, StringComparison.CurrentCultureIgnoreCase) == 0)
 						{
 							node = new Node();
 							if ((Options & LoadOptions.CaseSensitive) != 0)
 							{
 								node.Settings.Comparison = StringComparison.CurrentCulture;
 							}
-							node.Name = securName;
+							node.Name = sectionName;
 						
 							i++;		// move pointer to next line
-							File_ParseContent(node, lines, count, ref i);  // Load node file content
+							ParseContent(node, lines, count, ref i);  // Load node file content
 
 							return node;
 						}
@@ -346,10 +346,10 @@ namespace MineLor
 
 		public Node ParseNode(string ini, int index)
 		{
-			return File_Search(ini.SplitLines(), index);
+			return FindNode(ini.SplitLines(), index);
 		}
 
-		public Node File_Search(string[] lines, int index)
+		public Node FindNode(string[] lines, int index)
 		{
 			// Seek and find node
 			int found = 0;
@@ -370,16 +370,16 @@ namespace MineLor
 						// if index is match give create node and give back
 						if (index == found)
 						{
-							string securName = line.Substring(1, secEnd - 1);
+							string sectionName = line.Substring(1, secEnd - 1);
 							Node node = new Node();
 							if ((Options & LoadOptions.CaseSensitive) != 0)
 							{
 								node.Settings.Comparison = StringComparison.CurrentCulture;
 							}
-							node.Name = securName;
+							node.Name = sectionName;
 
 							i++;		// move pointer to next line
-							File_ParseContent(node, lines, count, ref i);  // Load node file content
+							ParseContent(node, lines, count, ref i);  // Load node file content
 							return node;
 						}
 
@@ -399,7 +399,7 @@ namespace MineLor
 		/// the section open sign and holds a close sign. Lines here are not trimmed, so an indented
 		/// section line is read as a setting.
 		/// </summary>
-		private void File_ParseContent(Node node, string[] lines, int end, ref int start)
+		private void ParseContent(Node node, string[] lines, int end, ref int start)
 		{
 			//Parse start from 'start' position to end or | meet another node |.
 			if ((Options & LoadOptions.CaseSensitive) != 0) {
@@ -444,18 +444,18 @@ namespace MineLor
 					continue;
 				}
 
-				int IndexEqual = line.IndexOf(EqualSign);
+				int equalIndex = line.IndexOf(EqualSign);
 				// A line that starts with the equal sign has no name and falls through to the bare
 				// line branch below.
-				if (IndexEqual > 0)
+				if (equalIndex > 0)
 				{
 					// has equal sign
-					string name = line.Substring(0, IndexEqual); // Setting name
+					string name = line.Substring(0, equalIndex); // Setting name
 					if ((Options & LoadOptions.TrimNames) != 0)
 					{
-						name = line.Substring(0, IndexEqual).Trim();
+						name = line.Substring(0, equalIndex).Trim();
 					}
-					string rest = line.Substring(IndexEqual + 1);
+					string rest = line.Substring(equalIndex + 1);
 					if ((Options & LoadOptions.TrimValues) != 0)
 					{
 						rest = rest.Trim();
@@ -480,10 +480,10 @@ namespace MineLor
 					if ((Options & LoadOptions.SplitNames) != 0)
 					{
 						// split. seperate and add
-						foreach (string settName in name.Split(SplitSign)) {
+						foreach (string settingName in name.Split(SplitSign)) {
 							// Every name in the list gets the same value string; a duplicate name
 							// among them throws from AddUnique.
-							node.Settings.AddUnique(new Setting() { Name = settName, Value = rest });
+							node.Settings.AddUnique(new Setting() { Name = settingName, Value = rest });
 						}
 					}
 					else
@@ -517,14 +517,14 @@ namespace MineLor
 			if (use_this_node_as_stand_alone && !string.IsNullOrEmpty(title))
 			{
 				// save() serve one node
-				File_NodeToString(sb, node, null);
+				NodeToString(sb, node, null);
 			}
 			else
 			{
 				// save() serve nodes
 				foreach (Node child in node.Nodes)
 				{
-					File_NodeToString(sb, child, null);
+					NodeToString(sb, child, null);
 				}
 			}
 			return sb.ToString();
@@ -545,7 +545,7 @@ namespace MineLor
 	        	File.WriteAllText(path, ToIniString(node, use_this_node_as_stand_alone), Encoding);
 		}
 
-		private void File_NodeToString(StringBuilder sb, Node node, string upper)
+		private void NodeToString(StringBuilder sb, Node node, string upper)
 		{
 			string title;
 
@@ -567,7 +567,7 @@ namespace MineLor
 			// Setting content
 			foreach (Setting item in node.Settings)
 			{
-				sb.AppendLine(File_ItemToString(item));
+				sb.AppendLine(SettingToString(item));
 			}
 
 			// Set one line space
@@ -576,11 +576,11 @@ namespace MineLor
 			// Child node content
 			foreach (Node child in node.Nodes)
 			{
-				File_NodeToString(sb, child, title);	// process into string
+				NodeToString(sb, child, title);	// process into string
 			}
 		}
 
-		public string File_ItemToString(Setting item)
+		public string SettingToString(Setting item)
 		{
 			if (item.IsComment)
 			{
