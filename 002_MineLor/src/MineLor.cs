@@ -642,14 +642,14 @@ namespace MineLor
 		public static T[] SubArray<T>(this T[] source, int start)
 		{
 			T[] array = new T[source.Length - start];
-			global::System.Array.Copy(source, start, array, 0, source.Length - start);
+			Array.Copy(source, start, array, 0, source.Length - start);
 			return array;
 		}
 
 		public static T[] SubArray<T>(this T[] source, int start, int count)
 		{
 			T[] array = new T[count];
-			global::System.Array.Copy(source, start, array, 0, count);
+			Array.Copy(source, start, array, 0, count);
 			return array;
 		}
 
@@ -701,14 +701,14 @@ namespace MineLor
 		public static T[] AppendItems<T>(this T[] source, params T[] items)
 		{
 			T[] array = new T[source.Length + items.Length];
-			global::System.Array.Copy(source, array, source.Length);
+			Array.Copy(source, array, source.Length);
 			items.CopyTo(array, source.Length);
 			return array;
 		}
 
 		public static T[] RemoveItem<T>(this T[] source, T item)
 		{
-			int index = global::System.Array.IndexOf<T>(source, item);
+			int index = Array.IndexOf<T>(source, item);
 			if (index < 0)
 			{
 				throw new ArgumentException();
@@ -723,15 +723,15 @@ namespace MineLor
 				throw new ArgumentOutOfRangeException();
 			}
 			// The new array is one shorter than source; a negative index is not checked here.
-			T[] array = new T[source.Length - 2 + 1];
+			T[] array = new T[source.Length - 1];
 			if (index > 0)
 			{
-				global::System.Array.Copy(source, array, index);
+				Array.Copy(source, array, index);
 			}
 			// Copies the tail after the removed slot unless the removed item was last.
 			if (index < array.Length)
 			{
-				global::System.Array.Copy(source, index + 1, array, index, array.Length - index);
+				Array.Copy(source, index + 1, array, index, array.Length - index);
 			}
 			return array;
 		}
@@ -992,10 +992,9 @@ namespace MineLor
 		public static bool IsBetween<T>(this T element, T value_1, T value_2) where T : System.IComparable<T>
 		{
 			// Bounds may come in either order; IsBetween(5, 10, 1) checks 1 to 10 inclusive.
-			int num = value_1.CompareTo(value_2);
 			T lower;
 			T upper;
-			if (num < 0)
+			if (value_1.CompareTo(value_2) < 0)
 			{
 				lower = value_1;
 				upper = value_2;
@@ -1017,10 +1016,9 @@ namespace MineLor
 		/// <returns></returns>
 		public static bool IsBetweenComparable<T>(this T element, T value_1, T value_2) where T : IComparable
 		{
-			int num = value_1.CompareTo(value_2);
 			T lower;
 			T upper;
-			if (num < 0)
+			if (value_1.CompareTo(value_2) < 0)
 			{
 				lower = value_1;
 				upper = value_2;
@@ -1045,16 +1043,14 @@ namespace MineLor
 		/// <returns></returns>
 		public static T DeepClone<T>(this T element)
 		{
-			T result;
 			using (MemoryStream memoryStream = new MemoryStream())
 			{
 				BinaryFormatter binaryFormatter = new BinaryFormatter();
 				// The type must be marked serializable for BinaryFormatter, or Serialize throws.
 				binaryFormatter.Serialize(memoryStream, element);
 				memoryStream.Seek(0L, SeekOrigin.Begin);
-				result = (T)((object)binaryFormatter.Deserialize(memoryStream));
+				return (T)binaryFormatter.Deserialize(memoryStream);
 			}
-			return result;
 		}
 
 		/// <summary>
@@ -1119,7 +1115,7 @@ namespace MineLor
 
 		public IEnumerator<TResult> GetEnumerator()
 		{
-			return new SelectEnumerable<TSource, TResult>.Enumerator(this.source, this.selector);
+			return new Enumerator(this.source, this.selector);
 		}
 
 		IEnumerator IEnumerable.GetEnumerator()
@@ -1160,7 +1156,7 @@ namespace MineLor
 
 			public TResult Current {
                 get{
-    				return this.selector.Invoke(this.inner.Current);
+    				return this.selector(this.inner.Current);
     			}
 			}
 
@@ -1431,7 +1427,7 @@ namespace MineLor
 				}
 				while (node != null);
 				string[] array = list.ToArray();
-				global::System.Array.Reverse(array);
+				Array.Reverse(array);
 				return array;
 			}
 		}
@@ -1482,7 +1478,7 @@ namespace MineLor
 
 		public object GetValue(string name)
 		{
-			return this.GetValue(name, (object)null);
+			return this.GetValue(name, null);
 		}
 
 		public object GetValue(string name, object def)
@@ -1509,11 +1505,11 @@ namespace MineLor
 				// mismatched type falls back to def.
 				if (setting.Value is T)
 				{
-					return (T)((object)setting.Value);
+					return (T)setting.Value;
 				}
 				try
 				{
-					return (T)((object)setting.Value);
+					return (T)setting.Value;
 				}
 				catch (InvalidCastException)
 				{
