@@ -177,9 +177,9 @@ namespace MineLor
 		{
 			return Parse(ini.SplitLines(), null);
 		}
-		public Node Parse(string ini, string node)
+		public Node Parse(string ini, string name)
 		{
-			return Parse(ini.SplitLines(), node);
+			return Parse(ini.SplitLines(), name);
 		}
 
 		/// <summary>
