@@ -1,0 +1,8 @@
+namespace MineLor
+{
+	public interface ITextConvertible
+	{
+		string ToText();
+		void FromText(string text);
+	}
+}

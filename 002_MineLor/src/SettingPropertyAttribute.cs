@@ -1,0 +1,12 @@
+using System;
+
+namespace MineLor
+{
+	[AttributeUsage(AttributeTargets.Property)]
+	public sealed class SettingPropertyAttribute : Attribute
+	{
+		public SettingPropertyAttribute()
+		{
+		}
+	}
+}
