@@ -57,7 +57,7 @@ namespace GoTiengViet.Win32 {
         }
 
         VirtualKeyCodes ISystemInputService.GetKeyCodes() {
-            return CreateProcButton();
+            return CreateKeyCodes();
         }
 
         void ISystemInputService.RegisterHotKeys(params IHotKeyItem[] hotKeys) {
@@ -68,7 +68,7 @@ namespace GoTiengViet.Win32 {
         /// Deletes deleteCount characters, types text and moves the caret back by caretBack.
         /// </summary>
         void ISystemInputService.SendText(int deleteCount, string text, int caretBack) {
-            RaiseKeyPressedEvent(deleteCount, text, caretBack);
+            ReplaceText(deleteCount, text, caretBack);
         }
     }
 }

@@ -21,7 +21,7 @@ namespace GoTiengViet.Win32 {
         private NativeMethods.HookProc mMouseProc;
         private MOD mActualModifier;
         private bool bIsPassingKey;
-        private Timer mClipboardTimerBackup;
+        private Timer mClipboardRestoreTimer;
         private AppInfo mTarget;
         private readonly List<IHotKeyItem> mHotkeys;
         private bool mCtrlShiftAltStillDownCanOnlyCallOneEvent;
@@ -36,7 +36,7 @@ namespace GoTiengViet.Win32 {
         /// modifiers.
         /// </summary>
         private readonly KeyState[] mKeyState = new KeyState[256];
-        private readonly ClipboardBackup mClippyBackup = new ClipboardBackup();
+        private readonly ClipboardBackup mClipboardBackup = new ClipboardBackup();
 
         /// <summary>
         /// Ordered Shift, Control, Menu to match the left/right pairs in VK order, so (key -
@@ -68,34 +68,34 @@ namespace GoTiengViet.Win32 {
             mHotkeys.AddRange(hotkeys);
         }
         /// <summary>
-        /// Replaces typed text: sends keyguard backspaces, types guardName, then moves the caret
-        /// left by the backspace count. bIsPassingKey is set for the whole sequence so the hook
+        /// Replaces typed text: sends backspaceCount backspaces, types newText, then moves the caret
+        /// left by the caretBack count. bIsPassingKey is set for the whole sequence so the hook
         /// ignores the keys this method injects.
         /// </summary>
-        public void RaiseKeyPressedEvent(int keyguard, string guardName, int backspace) {
+        public void ReplaceText(int backspaceCount, string newText, int caretBack) {
             bIsPassingKey = true;
-            VK[] increasedKeysStillDown = null;
+            VK[] heldModifiers = null;
             // Held modifiers are re-pressed first and released at the end, so the injected keys
             // see the same modifier state the user has.
             if (mActualModifier != MOD.MOD_NONE) {
-                increasedKeysStillDown = this.RefreshHotKey();
+                heldModifiers = this.PressHeldModifiers();
             }
-            if (keyguard > 0) {
+            if (backspaceCount > 0) {
                 // In these window classes a Delete is sent before the backspaces.
                 if (AppInfo.IsDifferent(mTarget, AppInfo.None) && mDeleteBeforeBackspaceClasses.Contains(mTarget.ClassName)) {
                     Keyb.Send(VK.DELETE);
                 }
-                Keyb.Send(VK.BACK, keyguard);
+                Keyb.Send(VK.BACK, backspaceCount);
             }
-            if (! String.IsNullOrEmpty(guardName)) {
-                SendStringBasedOnForegroundProgram(guardName);
+            if (! String.IsNullOrEmpty(newText)) {
+                SendStringBasedOnForegroundProgram(newText);
             }
-            if (backspace > 0) {
-                SendKeyRepeatedly(VK.LEFT, backspace);
+            if (caretBack > 0) {
+                SendKeyRepeatedly(VK.LEFT, caretBack);
             }
 
-            if (increasedKeysStillDown != null) {
-                foreach (VK key in increasedKeysStillDown) {
+            if (heldModifiers != null) {
+                foreach (VK key in heldModifiers) {
                     // The modifier that triggered the current key-down is left down while it is
                     // still physically held.
                     if (this.bIsKeyDown || this.mLastKey == null || this.mLastKey.KeyCode != (int)key) {
@@ -150,7 +150,7 @@ namespace GoTiengViet.Win32 {
         /// The key codes the typing controller compares with. The numpad Enter has the Enter code
         /// here, and the suggestion picks run F1 to F12.
         /// </summary>
-        public VirtualKeyCodes CreateProcButton() {
+        public VirtualKeyCodes CreateKeyCodes() {
             VirtualKeyCodes result = new VirtualKeyCodes();
             result.Backspace = (int)VK.BACK;
             result.Space = (int)VK.SPACE;
@@ -281,7 +281,7 @@ namespace GoTiengViet.Win32 {
             if (nCode >= 0 && ! bIsPassingKey) {
                 bool increaseBlockedKeysState = false;
                 VK vkCode = (VK)Marshal.ReadInt32(lParam);
-                char charCode = Keyb.GetKeyNameText(vkCode, mKeyState);
+                char charCode = Keyb.GetKeyChar(vkCode, mKeyState);
                 bool isModifierKey = mModifiersKeysLeftRight.Contains(vkCode);
                 bool isNumpadKey = ! isModifierKey && (VK.NUMPAD0 <= vkCode && vkCode <= VK.NUMPAD9);
                 KeyInfo keyArg = new KeyInfo((int)vkCode, charCode, isModifierKey, isNumpadKey);
@@ -296,7 +296,7 @@ namespace GoTiengViet.Win32 {
                         SetTarget(activeProgram);
                     }
                     if (isModifierKey) {
-                        this.UpdateHotKeyState(vkCode);
+                        this.PressKeyState(vkCode);
                     } else {
                         keyDownArg.Cancel = IsFireHotKeyEvent((VK)keyArg.KeyCode, ref increaseBlockedKeysState);
                         // Once any modifier is down, releasing it later will not fire a
@@ -367,7 +367,7 @@ namespace GoTiengViet.Win32 {
             return NativeMethods.CallNextHookEx(hKeyboardHook, nCode, wParam, lParam);
         }
 
-        private void UpdateHotKeyState(VK key) {
+        private void PressKeyState(VK key) {
             // The toggle bit flips on each press, and the Down bit is set on both the
             // side-specific key and its generic key.
             mKeyState[(int)key] = (mKeyState[(int)key] ^ KeyState.Toggled) | KeyState.Down;
@@ -399,7 +399,7 @@ namespace GoTiengViet.Win32 {
         /// Sends a key-down for each left/right modifier that the mirror marks as down, and returns
         /// them so the caller can release them.
         /// </summary>
-        private VK[] RefreshHotKey() {
+        private VK[] PressHeldModifiers() {
             List<VK> justPressedKeys = new List<VK>();
             foreach (var key in mModifiersKeysLeftRight) {
                 if ((mKeyState[(int)key] & KeyState.Down) != 0) {
@@ -433,24 +433,24 @@ namespace GoTiengViet.Win32 {
                     // Backs up only when no restore is pending, so quick repeated sends keep the
                     // user's original clipboard, not this program's earlier paste. The lock keeps a
                     // backup from clearing the list while the timer's restore reads it.
-                    lock (mClippyBackup) {
-                        if (mClipboardTimerBackup == null || !mClipboardTimerBackup.Enabled) {
-                            mClippyBackup.BackupCurrentClipboard();
+                    lock (mClipboardBackup) {
+                        if (mClipboardRestoreTimer == null || !mClipboardRestoreTimer.Enabled) {
+                            mClipboardBackup.BackupCurrentClipboard();
                         }
                     }
                 }
 
-                SendStringInVirtualPackageBehaviour(plainText);
+                PasteString(plainText);
 
                 if (RestoreClipboard) {
-                    if (mClipboardTimerBackup == null) {
-                        mClipboardTimerBackup = new Timer(500);
-                        mClipboardTimerBackup.Elapsed += OnBackupClipboardTimeEvent;
+                    if (mClipboardRestoreTimer == null) {
+                        mClipboardRestoreTimer = new Timer(500);
+                        mClipboardRestoreTimer.Elapsed += OnClipboardRestoreTimerElapsed;
                     }
                     // Turning the timer off and on again restarts the 500 ms wait, so the restore
                     // runs 500 ms after the last paste.
-                    mClipboardTimerBackup.Enabled = false;
-                    mClipboardTimerBackup.Enabled = true;
+                    mClipboardRestoreTimer.Enabled = false;
+                    mClipboardRestoreTimer.Enabled = true;
                 }
             } else {
                 Keyb.Send(plainText);
@@ -461,7 +461,7 @@ namespace GoTiengViet.Win32 {
             return plainStr.Any(NeedSpecialConsideration);
         }
 
-        private void SendStringInVirtualPackageBehaviour(string plainStr) {
+        private void PasteString(string plainStr) {
             WinHelper.SetClipboardText(plainStr);
             // A held Shift is lifted during Ctrl+V and pressed again afterwards, so the target
             // sees a plain paste and the user's Shift stays down.
@@ -486,10 +486,10 @@ namespace GoTiengViet.Win32 {
         /// <summary>
         /// Runs on a thread-pool thread from System.Timers.
         /// </summary>
-        private void OnBackupClipboardTimeEvent(object source, ElapsedEventArgs e) {
-            lock (mClippyBackup) {
-                mClipboardTimerBackup.Enabled = false;
-                mClippyBackup.RestoreClipboard();
+        private void OnClipboardRestoreTimerElapsed(object source, ElapsedEventArgs e) {
+            lock (mClipboardBackup) {
+                mClipboardRestoreTimer.Enabled = false;
+                mClipboardBackup.RestoreClipboard();
             }
         }
 
@@ -523,10 +523,10 @@ namespace GoTiengViet.Win32 {
             return hotkeyArg.Cancel;
         }
 
-        private static bool NeedSpecialConsideration(char m_CharacterCode) {
+        private static bool NeedSpecialConsideration(char typedChar) {
             // Characters beyond Latin-1 may not type reliably by keystroke, so they go through the
             // clipboard.
-            return m_CharacterCode > 0xFF;
+            return typedChar > 0xFF;
         }
 
         private static void PressSingleKey(VK key, PackageOperators keyPressType) {
@@ -623,10 +623,10 @@ namespace GoTiengViet.Win32 {
 
             private readonly int format;
 
-            public ClipboardBackupData(HG format, string formatName, byte[] bffer) {
+            public ClipboardBackupData(HG format, string formatName, byte[] formatBytes) {
                 this.Format = format;
                 this.FormatName = formatName;
-                this.Buffer = bffer;
+                this.Buffer = formatBytes;
                 this.format = 0;
             }
 
