@@ -24,34 +24,34 @@ namespace GoTiengViet.Win32 {
         }
         public bool HasControl {
             get {
-                return IsModifierExist(MOD.MOD_CONTROL);
+                return HasModifier(MOD.MOD_CONTROL);
             }
             set {
-                SetModifierExist(value, MOD.MOD_CONTROL, "HasControl");
+                SetModifier(value, MOD.MOD_CONTROL, "HasControl");
             }
         }
         public bool HasShift {
             get {
-                return IsModifierExist(MOD.MOD_SHIFT);
+                return HasModifier(MOD.MOD_SHIFT);
             }
             set {
-                SetModifierExist(value, MOD.MOD_SHIFT, "HasShift");
+                SetModifier(value, MOD.MOD_SHIFT, "HasShift");
             }
         }
         public bool HasAlt {
             get {
-                return IsModifierExist(MOD.MOD_ALT);
+                return HasModifier(MOD.MOD_ALT);
             }
             set {
-                SetModifierExist(value, MOD.MOD_ALT, "HasAlt");
+                SetModifier(value, MOD.MOD_ALT, "HasAlt");
             }
         }
         public bool HasWin {
             get {
-                return IsModifierExist(MOD.MOD_WIN);
+                return HasModifier(MOD.MOD_WIN);
             }
             set {
-                SetModifierExist(value, MOD.MOD_WIN, "HasWin");
+                SetModifier(value, MOD.MOD_WIN, "HasWin");
             }
         }
         /// <summary>
@@ -73,14 +73,14 @@ namespace GoTiengViet.Win32 {
         /// <summary>
         /// True only when every bit of m is set, so a combined mask asks for all of its modifiers.
         /// </summary>
-        private bool IsModifierExist(MOD m) {
+        private bool HasModifier(MOD m) {
             return (HotKey.Modifier & m) == m;
         }
         /// <summary>
         /// Only the flag's own name is raised, not HotKey or DisplayString, so bindings to those do
         /// not refresh on a modifier change.
         /// </summary>
-        private void SetModifierExist(bool exists, MOD mod, string propertyName) {
+        private void SetModifier(bool exists, MOD mod, string propertyName) {
             if (exists) {
                 HotKey = new HotKey(HotKey.Modifier | mod, HotKey.Key);
             } else {

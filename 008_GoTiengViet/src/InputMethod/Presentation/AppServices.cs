@@ -302,27 +302,27 @@ namespace InputMethod.Presentation
 
         public IHotKeyItem GetSwitchHotKey()
         {
-            return _scheme.Off();
+            return _scheme.Switch();
         }
 
         public IHotKeyItem GetDeleteWordHotKey()
         {
-            return _scheme.Backspacing();
+            return _scheme.DeleteWord();
         }
 
         public IHotKeyItem GetUndoHotKey()
         {
-            return _scheme.Escaping();
+            return _scheme.Undo();
         }
 
         public IHotKeyItem GetClearStateHotKey()
         {
-            return _scheme.Composing();
+            return _scheme.ClearState();
         }
 
         public IHotKeyItem GetAcceptSuggestionHotKey()
         {
-            return _scheme.Referencing();
+            return _scheme.AcceptSuggestion();
         }
 
         public IHotKeyItem GetToggleMacroHotKey()
