@@ -298,7 +298,7 @@ namespace GoTiengViet.Win32 {
                     if (isModifierKey) {
                         this.PressKeyState(vkCode);
                     } else {
-                        keyDownArg.Cancel = IsFireHotKeyEvent((VK)keyArg.KeyCode, ref increaseBlockedKeysState);
+                        keyDownArg.Cancel = IsFireHotKeyEvent(vkCode, ref increaseBlockedKeysState);
                         // Once any modifier is down, releasing it later will not fire a
                         // modifier-only hotkey.
                         mCtrlShiftAltStillDownCanOnlyCallOneEvent = mCtrlShiftAltStillDownCanOnlyCallOneEvent || mActualModifier != MOD.MOD_NONE;
@@ -510,7 +510,7 @@ namespace GoTiengViet.Win32 {
             List<IHotKeyItem> actives = new List<IHotKeyItem>();
 
             foreach (IHotKeyItem item in mHotkeys) {
-                if (((IEquatable<IHotKeyItem>)item).Equals(currentKey)) {
+                if (item.Equals(currentKey)) {
                     if (mActualModifier != MOD.MOD_NONE) {
                         mCtrlShiftAltStillDownCanOnlyCallOneEvent = true;
                     }
@@ -583,9 +583,7 @@ namespace GoTiengViet.Win32 {
                 byte[] buffer;
                 if (dataSize > 0) {
                     buffer = new byte[dataSize];
-
-                    int iSize = dataSize;
-                    Marshal.Copy(hBuffer, buffer, 0, iSize);
+                    Marshal.Copy(hBuffer, buffer, 0, dataSize);
                 } else {
                     buffer = new byte[0];
                 }

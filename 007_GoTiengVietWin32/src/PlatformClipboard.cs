@@ -57,7 +57,7 @@ namespace GoTiengViet.Win32 {
             // dropped.
             System.Windows.Clipboard.SetDataObject(newData);
         }
-        public string GetText() {
+        public string DetectClipboardCodeMap() {
             return DetectCodeMap(System.Windows.Clipboard.GetText());
         }
     }

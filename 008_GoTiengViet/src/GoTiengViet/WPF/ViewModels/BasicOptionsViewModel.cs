@@ -179,7 +179,7 @@ namespace GoTiengViet.WPF.ViewModels
 
         void ExecuteDetectSourceCodeMapCommand() {
             // Only the source map is set to the detected one; the destination stays as chosen.
-            Converter.SoureCodeMap = Converter.GetText();
+            Converter.SoureCodeMap = Converter.DetectClipboardCodeMap();
             mainBalloonService.ShowBalloon("Bảng mã tìm được", Converter.SoureCodeMap, BalloonIcon.Info);
         }
 
