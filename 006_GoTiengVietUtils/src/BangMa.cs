@@ -24,7 +24,7 @@ namespace GoTiengViet.Utils
         /// Reverses a table from character-to-code into code-to-character; when two characters
         /// share a code, the first one met wins.
         /// </summary>
-        public static Dictionary<string, string> GetCodeMap2(Dictionary<char, string> codeMap)
+        public static Dictionary<string, string> GetDecodingMap(Dictionary<char, string> codeMap)
         {
             Dictionary<string, string> codeMap2 = new Dictionary<string, string>(codeMap.Count);
             foreach (char c in codeMap.Keys)
@@ -37,7 +37,7 @@ namespace GoTiengViet.Utils
         /// Builds a direct table-to-table map that is keyed on the source code; characters missing
         /// from the destination table are dropped.
         /// </summary>
-        public static Dictionary<string, string> GetCodeMap2(Dictionary<char, string> codeMap, Dictionary<char, string> destCodeMap)
+        public static Dictionary<string, string> GetDecodingMap(Dictionary<char, string> codeMap, Dictionary<char, string> destCodeMap)
         {
             Dictionary<string, string> codeMap2 = new Dictionary<string, string>(codeMap.Count);
             foreach (char c in codeMap.Keys)

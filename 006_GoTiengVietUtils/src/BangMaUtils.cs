@@ -200,14 +200,14 @@ namespace GoTiengViet.Utils
                 else if (SoureCodeMap == BangMa.Unicode)
                     return Convert(text, CodeMapStorage.GetBangMa(DestinationCodeMap));
                 else if (DestinationCodeMap == BangMa.Unicode)
-                    return Convert(ref text, BangMa.GetCodeMap2(CodeMapStorage.GetBangMa(SoureCodeMap)));
-                else return Convert(ref text, BangMa.GetCodeMap2(CodeMapStorage.GetBangMa(SoureCodeMap), CodeMapStorage.GetBangMa(DestinationCodeMap)));
+                    return Convert(text, BangMa.GetDecodingMap(CodeMapStorage.GetBangMa(SoureCodeMap)));
+                else return Convert(text, BangMa.GetDecodingMap(CodeMapStorage.GetBangMa(SoureCodeMap), CodeMapStorage.GetBangMa(DestinationCodeMap)));
             }
             
             // Case changes and sign removal work only on Unicode text, so the text is decoded
             // first and re-encoded last.
             if (SoureCodeMap != BangMa.Unicode)
-                text = Convert(ref text, BangMa.GetCodeMap2(CodeMapStorage.GetBangMa(SoureCodeMap)));
+                text = Convert(text, BangMa.GetDecodingMap(CodeMapStorage.GetBangMa(SoureCodeMap)));
 
             if (ToLower)
                 text = text.ToLower();
@@ -289,7 +289,7 @@ namespace GoTiengViet.Utils
         /// Decodes by greedy longest match: at each position it tries the longest key first, so "a"
         /// plus a mark maps as one unit instead of a bare "a".
         /// </summary>
-        static string Convert(ref string text, IDictionary<string, string> codeMap)
+        static string Convert(string text, IDictionary<string, string> codeMap)
         {
             int maxKeyLength = 0;
             int minKeyLength = Int32.MaxValue;
@@ -346,8 +346,8 @@ namespace GoTiengViet.Utils
             {
                 if (codeMap == BangMa.Unicode) continue;
                 var bm = CodeMapStorage.GetBangMa(codeMap);
-                var codeMap2 = BangMa.GetCodeMap2(bm);
-                string convertedText = Convert(ref text, codeMap2);
+                var codeMap2 = BangMa.GetDecodingMap(bm);
+                string convertedText = Convert(text, codeMap2);
                 double ratio2 = GetPrecise(convertedText);
                 if (ratio2 >= PreciseRatio)
                 {
