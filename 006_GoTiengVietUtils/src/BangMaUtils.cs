@@ -17,7 +17,7 @@ namespace GoTiengViet.Utils
     /// </summary>
     public class BangMaUtils : INotifyPropertyChanged
     {
-        bool tl, th;
+        bool toLower, toUpper;
         BangMaMutable bangMaStorage;
         string nguonBangMa, kieuBangMa;
         bool tuDongNhanBangMa;
@@ -35,8 +35,8 @@ namespace GoTiengViet.Utils
             // Default threshold: DetectCodeMap accepts a table once at least 70% of the letter
             // runs are valid Vietnamese words.
             PreciseRatio = 0.7;
-            SoureCodeMap = "Unicode";
-            DestinationCodeMap = "Unicode";
+            SoureCodeMap = BangMa.Unicode;
+            DestinationCodeMap = BangMa.Unicode;
         }
 
         public BangMaMutable CodeMapStorage
@@ -109,18 +109,18 @@ namespace GoTiengViet.Utils
         [SettingMember]
         public bool ToLower
         {
-            get { return tl; }
+            get { return toLower; }
             set
             {
-                if (!Object.Equals(tl, value))
+                if (!Object.Equals(toLower, value))
                 {
-                    tl = value;
+                    toLower = value;
                     // This raises PropertyChanged once here and again below, so listeners see
                     // ToLower twice per change.
                     RaisePropertyChanged("ToLower");
                     // ToLower and ToUpper are kept mutually exclusive; the nested setter stops
                     // recursing because the equality check skips an unchanged value.
-                    if (tl) ToUpper = false;
+                    if (toLower) ToUpper = false;
                     NotifyPropertyChanged("ToLower");
                 }
             }
@@ -129,15 +129,15 @@ namespace GoTiengViet.Utils
         [SettingMember]
         public bool ToUpper
         {
-            get { return th; }
+            get { return toUpper; }
             set
             {
-                if (!Object.Equals(th, value))
+                if (!Object.Equals(toUpper, value))
                 {
-                    th = value;
+                    toUpper = value;
                     RaisePropertyChanged("ToUpper");
                     // Mirrors ToLower: turning upper case on clears lower case.
-                    if (th) ToLower = false;
+                    if (toUpper) ToLower = false;
                     NotifyPropertyChanged("ToUpper");
                 }
             }
@@ -228,7 +228,7 @@ namespace GoTiengViet.Utils
             string[] keys = { "Version", "StartHTML", "EndHTML", "StartFragment", "EndFragment", "StartSelection", "EndSelection", "SourceURL" };
             var infos = new Dictionary<string, string>();
             foreach (string key in keys)
-                infos.Add(key, 0.ToString());
+                infos.Add(key, "0");
 
             StringReader sr = new StringReader(clipboardData);
             // Reads up to keys.Length + 1 lines and stops at the first line without a colon, which
@@ -339,7 +339,7 @@ namespace GoTiengViet.Utils
         public string DetectCodeMap(string text)
         {
             double ratio = GetPrecise(text);
-            if (ratio >= PreciseRatio) return "Unicode";
+            if (ratio >= PreciseRatio) return BangMa.Unicode;
 
             string ret = BangMa.Unicode;
             foreach (string codeMap in CodeMapStorage.GetCodeMapList())
