@@ -40,9 +40,8 @@ namespace GoTiengViet.Utils
 
         private static int[][] GetData(Node file, string section, int count)
         {
-            int count2 = count - 1;
-            var result = new int[count2 + 1][];
-            for (int i = 0; i <= count2; i++)
+            var result = new int[count][];
+            for (int i = 0; i < count; i++)
             {
                 string s = file.GetValue<string>(section + "." + i);
                 // An empty value means a row with no indexes; splitting it would give one empty

@@ -32,7 +32,7 @@ namespace GoTiengViet.Utils
             string sourceFile = GetFileName();
             if (File.Exists(sourceFile))
             {
-                // A dictionary with CacPAD set counts as loaded, so it is read only once.
+                // A dictionary with Words set counts as loaded, so it is read only once.
                 if (Dictionary.Words == null)
                 {
                     string[] lines;

@@ -42,9 +42,9 @@ namespace GoTiengViet.Utils
             return result.ToString();
         }
 
-        public static void InputMethodsStringToFile(string inputMethods, Node settingFile)
+        public static void InputMethodsStringToFile(string path, Node settingTree)
         {
-            treeReader.Write(settingFile, inputMethods, false);
+            treeReader.Write(settingTree, path, false);
         }
     }
 }
