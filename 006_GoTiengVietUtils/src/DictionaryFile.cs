@@ -29,9 +29,9 @@ namespace GoTiengViet.Utils
         private static string[][] GetData(Node file, string section)
         {
             // The stored ".Count" is the number of rows; entries are numbered from 0 to Count - 1.
-            int count = int.Parse(file.GetValue<string>(section + ".Count")) - 1;
-            var result = new string[count + 1][];
-            for (int i = 0; i <= count; i++)
+            int count = int.Parse(file.GetValue<string>(section + ".Count"));
+            var result = new string[count][];
+            for (int i = 0; i < count; i++)
             {
                 result[i] = file.GetValue<string>(section + "." + i).Split(new char[] { ' ' });
             }
