@@ -162,7 +162,7 @@ namespace MineLor.Win32
 		public static extern bool CloseHandle(IntPtr hObject);
 
 		[DllImport("advapi32.dll", SetLastError = true)]
-		public static extern bool OpenProcessToken(IntPtr processHandle, IJ desiredAccess, ref IntPtr tokenHandle);
+		public static extern bool OpenProcessToken(IntPtr processHandle, TokenAccessRights desiredAccess, ref IntPtr tokenHandle);
 
 		[DllImport("advapi32.dll", SetLastError = true)]
 		public static extern bool GetTokenInformation(IntPtr tokenHandle, LK tokenInformationClass, IntPtr tokenInformation, int tokenInformationLength, ref int returnLength);

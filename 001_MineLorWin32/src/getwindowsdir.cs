@@ -67,7 +67,7 @@ namespace MineLor.Win32
 	}
 	public sealed class ProcessElevation
 	{
-		public static KK GetElevationType()
+		public static ElevationType GetElevationType()
 		{
 			// Versions below 6 throw before any handle is obtained.
 			if (Environment.OSVersion.Version.Major < 6)
@@ -81,13 +81,13 @@ namespace MineLor.Win32
 			{
 				throw new Win32Exception();
 			}
-			if (!NativeMethods.OpenProcessToken(intPtr2, IJ.B, ref intPtr))
+			if (!NativeMethods.OpenProcessToken(intPtr2, TokenAccessRights.B, ref intPtr))
 			{
 				throw new Win32Exception();
 			}
 			try
 			{
-				KK result = KK.A;
+				ElevationType result = ElevationType.A;
 				int num = Marshal.SizeOf(typeof(int));
 				IntPtr intPtr3 = Marshal.AllocHGlobal(num);
 				try
@@ -100,7 +100,7 @@ namespace MineLor.Win32
 					{
 						throw new Win32Exception();
 					}
-					result = (KK)Marshal.ReadInt32(intPtr3);
+					result = (ElevationType)Marshal.ReadInt32(intPtr3);
 				}
 				finally
 				{

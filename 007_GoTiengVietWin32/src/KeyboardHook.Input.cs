@@ -30,7 +30,7 @@ namespace GoTiengViet.Win32 {
                     handler = MouseButtonDown;
                 }
                 if (handler != null) {
-                    HN data = (HN)Marshal.PtrToStructure(lParam, typeof(HN));
+                    MSLLHOOKSTRUCT data = (MSLLHOOKSTRUCT)Marshal.PtrToStructure(lParam, typeof(MSLLHOOKSTRUCT));
                     int wheelDelta = message == WM.WM_MOUSEWHEEL ? (short)(data.C >> 16) : 0;
                     handler(this, new MouseHookEventArgs(data.A, data.B, wheelDelta));
                 }

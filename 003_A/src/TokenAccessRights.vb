@@ -1,4 +1,4 @@
-Public Enum IJ
+Public Enum TokenAccessRights
 
     A = 2
     B = 8

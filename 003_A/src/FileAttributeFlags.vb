@@ -1,7 +1,7 @@
 ''' <summary>
 ''' A, D, G, H and O are all 0, so they compare equal and ToString may return any of them.
 ''' </summary>
-Public Enum MK
+Public Enum FileAttributeFlags
 
     A = &H0
     B = &H20

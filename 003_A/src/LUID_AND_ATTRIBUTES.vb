@@ -2,11 +2,11 @@
 ''' Dim in a Structure declares a Public field. Value types use sequential layout by default, so the
 ''' field order fixes the offsets.
 ''' </summary>
-Public Structure GO
+Public Structure LUID_AND_ATTRIBUTES
 
     Dim A As Integer
     Dim B As Integer
 
-    Public ga As HJ
+    Public ga As PrivilegeAttributes
 
 End Structure

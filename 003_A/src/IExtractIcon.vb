@@ -4,23 +4,23 @@ Imports System.Runtime.InteropServices
 ''' The Guid selects the native interface, and the methods must be declared in the same order as its
 ''' vtable.
 ''' </summary>
-<ComImport()> <InterfaceType(ComInterfaceType.InterfaceIsIUnknown)> <Guid("000214fa-0000-0000-c000-000000000046")> Public Interface LL
+<ComImport()> <InterfaceType(ComInterfaceType.InterfaceIsIUnknown)> <Guid("000214fa-0000-0000-c000-000000000046")> Public Interface IExtractIcon
 
     ''' <summary>
     ''' cchMax is the capacity of szIconFile in characters, and LPWStr marshals the string as UTF-16
     ''' regardless of CharSet.
     ''' </summary>
-    <PreserveSig()> Function GetIconLocation(ByVal uFlags As LL.JL,
-                                             <MarshalAs(UnmanagedType.LPWStr)> ByVal szIconFile As System.Text.StringBuilder, ByVal cchMax As Integer, ByRef piIndex As Integer, ByRef pwFlags As LL.KL) As IntPtr
+    <PreserveSig()> Function GetIconLocation(ByVal uFlags As IExtractIcon.InFlags,
+                                             <MarshalAs(UnmanagedType.LPWStr)> ByVal szIconFile As System.Text.StringBuilder, ByVal cchMax As Integer, ByRef piIndex As Integer, ByRef pwFlags As IExtractIcon.OutFlags) As IntPtr
     <PreserveSig()> Function Extract(<MarshalAs(UnmanagedType.LPWStr)> ByVal pszFile As String,
                                      ByVal nIconIndex As Integer, ByRef phiconLarge As IntPtr, ByRef phiconSmall As IntPtr, ByVal nIconSize As Integer) As IntPtr
 
 #Region "Enum"
 
     ''' <summary>
-    ''' Nested enums are referred to from outside as LL.JL and LL.KL.
+    ''' Nested enums are referred to from outside as IExtractIcon.InFlags and IExtractIcon.OutFlags.
     ''' </summary>
-    <Flags()> Enum JL
+    <Flags()> Enum InFlags
 
         A = &H1
         B = &H2
@@ -31,7 +31,7 @@ Imports System.Runtime.InteropServices
 
     End Enum
 
-    <Flags()> Enum KL
+    <Flags()> Enum OutFlags
 
         A = &H1
         B = &H2

@@ -1,4 +1,4 @@
-<Flags()> Public Enum JG
+<Flags()> Public Enum ContextMenuFlags
 
     A = &H0
     B = &H1

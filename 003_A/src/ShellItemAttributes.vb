@@ -1,4 +1,4 @@
-<Flags()> Public Enum JJ
+<Flags()> Public Enum ShellItemAttributes
 
     A = &H1
     B = &H2

@@ -2,7 +2,7 @@
 ''' Negative and non-negative members share this type, so a check for value &gt;= 0 would reject A
 ''' through G.
 ''' </summary>
-Public Enum IH
+Public Enum WindowLongIndex
 
     A = -20
     B = -6

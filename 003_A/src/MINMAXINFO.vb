@@ -1,12 +1,12 @@
 ''' <summary>
 ''' Layout is sequential, so moving any field changes the offset of every field after it.
 ''' </summary>
-Public Structure LN
+Public Structure MINMAXINFO
 
-    Dim A As DP
-    Dim dp As EP
-    Dim B As DP
-    Dim dq As EP
-    Dim C As EP
+    Dim A As POINT
+    Dim dp As SIZE
+    Dim B As POINT
+    Dim dq As SIZE
+    Dim C As SIZE
 
 End Structure

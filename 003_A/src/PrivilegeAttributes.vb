@@ -1,4 +1,4 @@
-<Flags()> Public Enum HJ
+<Flags()> Public Enum PrivilegeAttributes
 
     A = 1
     B = 2

@@ -2,7 +2,7 @@
 ''' Every value is explicit, so the order of members does not matter. All members except LD lie
 ''' between 1025 and 1129, and some numbers are skipped, such as 1031-1032 and 1117-1124.
 ''' </summary>
-Public Enum HK
+Public Enum ToolbarMessage
 
     A = 1025
     B = 1026

@@ -4,7 +4,7 @@ Imports System.Runtime.InteropServices
 ''' This struct is 24 bytes in a 32-bit process. In a 64-bit process, 4 padding bytes come before
 ''' cz, so the size is 32.
 ''' </summary>
-<StructLayout(LayoutKind.Sequential)> Public Structure HN
+<StructLayout(LayoutKind.Sequential)> Public Structure MSLLHOOKSTRUCT
 
     Dim A As Integer
     Dim B As Integer

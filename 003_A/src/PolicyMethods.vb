@@ -5,7 +5,7 @@ Imports System.Runtime.InteropServices
 ''' the lookup. Boolean marshals as a 4-byte BOOL, and SetLastError lets Marshal.GetLastWin32Error
 ''' read the error code after a False return.
 ''' </summary>
-Public NotInheritable Class OP
+Public NotInheritable Class PolicyMethods
 
     ''' <summary>
     ''' Reapplies policy settings.

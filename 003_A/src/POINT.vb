@@ -1,7 +1,7 @@
 ''' <summary>
 ''' A point of two Integers (POINT), 8 bytes, X before Y.
 ''' </summary>
-Public Structure DP
+Public Structure POINT
 
     Public A As Integer
     Public B As Integer

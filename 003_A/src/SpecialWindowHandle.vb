@@ -1,7 +1,7 @@
 ''' <summary>
 ''' C and E are both 0, and B and D are negative.
 ''' </summary>
-Public Enum LH
+Public Enum SpecialWindowHandle
 
     A = 1
     B = -2

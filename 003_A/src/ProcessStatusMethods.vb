@@ -1,5 +1,5 @@
 Imports System.Runtime.InteropServices
-Public NotInheritable Class HM
+Public NotInheritable Class ProcessStatusMethods
     'Retrieve the Process or Module Name by this handle
     Public Declare Auto Function GetModuleBaseName Lib "Psapi.dll" (hProcess As IntPtr, hModule As IntPtr, <MarshalAs(UnmanagedType.LPTStr)> lpName As [String], nSize As Integer) As Integer
     'Retrieve the file address by this handle

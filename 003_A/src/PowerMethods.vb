@@ -1,5 +1,5 @@
 Imports System.Runtime.InteropServices
-Public NotInheritable Class GM
+Public NotInheritable Class PowerMethods
     Public Declare Function IsPwrSuspendAllowed Lib "PowrProf.dll" () As Boolean
     Public Declare Function IsPwrHibernateAllowed Lib "PowrProf.dll" () As Boolean
 

@@ -1,7 +1,7 @@
 ''' <summary>
 ''' The window-position flags of a WINDOWPOS (SWP_*); each is a single bit.
 ''' </summary>
-<Flags()> Public Enum DK
+<Flags()> Public Enum SetWindowPosFlags
 
     A = &H1
 

@@ -1,6 +1,6 @@
 Imports System.Runtime.InteropServices
 
-Public NotInheritable Class PP
+Public NotInheritable Class ThemeMethods
 
     ''' <summary>
     ''' VBByRefStr hands native code the string's own buffer and copies changes back. Each string

@@ -2,9 +2,9 @@
 ''' Each FILETIME holds two Integers, so it is 8 bytes with 4-byte alignment. Keep the field order,
 ''' because the layout is sequential.
 ''' </summary>
-Public Structure MM
+Public Structure BY_HANDLE_FILE_INFORMATION
 
-    Dim A As MK
+    Dim A As FileAttributeFlags
     Public v As System.Runtime.InteropServices.ComTypes.FILETIME
     Public B As System.Runtime.InteropServices.ComTypes.FILETIME
     Public C As System.Runtime.InteropServices.ComTypes.FILETIME

@@ -1,7 +1,7 @@
 ''' <summary>
 ''' The PlaySound flags (SND_*). A (0) plays synchronously.
 ''' </summary>
-<Flags()> Public Enum QI
+<Flags()> Public Enum SoundFlags
 
     A = &H0
 

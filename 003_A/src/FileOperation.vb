@@ -1,0 +1,8 @@
+''' <summary>
+''' The file operation of a SHFILEOPSTRUCT (FO_MOVE, FO_COPY, FO_DELETE, FO_RENAME).
+''' </summary>
+Public Enum FileOperation As UInteger
+
+    A = 1
+
+End Enum

@@ -1,0 +1,8 @@
+''' <summary>
+''' The FOF_* flags of a SHFILEOPSTRUCT. Based on UShort, the 16-bit field the structure holds.
+''' </summary>
+<Flags()> Public Enum FileOperationFlags As UShort
+
+    A = &H1
+
+End Enum
