@@ -81,13 +81,13 @@ namespace MineLor.Win32
 			{
 				throw new Win32Exception();
 			}
-			if (!NativeMethods.OpenProcessToken(intPtr2, TokenAccessRights.B, ref intPtr))
+			if (!NativeMethods.OpenProcessToken(intPtr2, TokenAccessRights.Query, ref intPtr))
 			{
 				throw new Win32Exception();
 			}
 			try
 			{
-				ElevationType result = ElevationType.A;
+				ElevationType result = ElevationType.Default;
 				int num = Marshal.SizeOf(typeof(int));
 				IntPtr intPtr3 = Marshal.AllocHGlobal(num);
 				try

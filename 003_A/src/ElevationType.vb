@@ -3,8 +3,8 @@
 ''' </summary>
 Public Enum ElevationType
 
-    A = &H1
-    B = 2
-    C = 3
+    [Default] = &H1
+    Full = 2
+    Limited = 3
 
 End Enum

@@ -3,6 +3,6 @@
 ''' </summary>
 Public Enum FileOperation As UInteger
 
-    A = 1
+    Move = 1
 
 End Enum

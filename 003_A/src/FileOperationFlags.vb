@@ -3,6 +3,6 @@
 ''' </summary>
 <Flags()> Public Enum FileOperationFlags As UShort
 
-    A = &H1
+    MultiDestFiles = &H1
 
 End Enum

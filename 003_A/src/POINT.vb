@@ -3,7 +3,7 @@
 ''' </summary>
 Public Structure POINT
 
-    Public A As Integer
-    Public B As Integer
+    Public x As Integer
+    Public y As Integer
 
 End Structure

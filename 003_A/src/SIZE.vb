@@ -3,7 +3,7 @@
 ''' </summary>
 Public Structure SIZE
 
-    Public A As Integer
-    Public B As Integer
+    Public cx As Integer
+    Public cy As Integer
 
 End Structure

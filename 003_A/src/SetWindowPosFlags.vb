@@ -3,6 +3,6 @@
 ''' </summary>
 <Flags()> Public Enum SetWindowPosFlags
 
-    A = &H1
+    NoSize = &H1
 
 End Enum

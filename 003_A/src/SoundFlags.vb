@@ -1,8 +1,8 @@
 ''' <summary>
-''' The PlaySound flags (SND_*). A (0) plays synchronously.
+''' The PlaySound flags (SND_*). Sync (0) plays synchronously.
 ''' </summary>
 <Flags()> Public Enum SoundFlags
 
-    A = &H0
+    Sync = &H0
 
 End Enum

@@ -4,6 +4,6 @@
 ''' </summary>
 Public Enum WindowMessage As UInteger
 
-    A = &H2B
+    DrawItem = &H2B
 
 End Enum

@@ -31,8 +31,8 @@ namespace GoTiengViet.Win32 {
                 }
                 if (handler != null) {
                     MSLLHOOKSTRUCT data = (MSLLHOOKSTRUCT)Marshal.PtrToStructure(lParam, typeof(MSLLHOOKSTRUCT));
-                    int wheelDelta = message == WM.WM_MOUSEWHEEL ? (short)(data.C >> 16) : 0;
-                    handler(this, new MouseHookEventArgs(data.A, data.B, wheelDelta));
+                    int wheelDelta = message == WM.WM_MOUSEWHEEL ? (short)(data.mouseData >> 16) : 0;
+                    handler(this, new MouseHookEventArgs(data.x, data.y, wheelDelta));
                 }
             }
             return NativeMethods.CallNextHookEx(hMouseHook, nCode, wParam, lParam);

@@ -532,7 +532,7 @@ namespace InputMethod.Presentation
                         // Thoát (không lưu cấu hình trong bộ nhớ)
                         System.Windows.Application.Current.Shutdown();
                     },
-                    () => Environment.OSVersion.Version.Major >= 6 && ProcessElevation.GetElevationType() == ElevationType.C);
+                    () => Environment.OSVersion.Version.Major >= 6 && ProcessElevation.GetElevationType() == ElevationType.Limited);
             }
         }
 
