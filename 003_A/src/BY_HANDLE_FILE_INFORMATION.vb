@@ -4,15 +4,15 @@
 ''' </summary>
 Public Structure BY_HANDLE_FILE_INFORMATION
 
-    Dim A As FileAttributeFlags
-    Public v As System.Runtime.InteropServices.ComTypes.FILETIME
-    Public B As System.Runtime.InteropServices.ComTypes.FILETIME
-    Public C As System.Runtime.InteropServices.ComTypes.FILETIME
-    Dim w As Integer
-    Dim x As Integer
-    Dim y As Integer
-    Dim D As Integer
-    Dim E As Integer
-    Dim F As Integer
+    Dim dwFileAttributes As FileAttributeFlags
+    Public ftCreationTime As System.Runtime.InteropServices.ComTypes.FILETIME
+    Public ftLastAccessTime As System.Runtime.InteropServices.ComTypes.FILETIME
+    Public ftLastWriteTime As System.Runtime.InteropServices.ComTypes.FILETIME
+    Dim dwVolumeSerialNumber As Integer
+    Dim nFileSizeHigh As Integer
+    Dim nFileSizeLow As Integer
+    Dim nNumberOfLinks As Integer
+    Dim nFileIndexHigh As Integer
+    Dim nFileIndexLow As Integer
 
 End Structure

@@ -4,9 +4,9 @@
 ''' </summary>
 Public Structure LUID_AND_ATTRIBUTES
 
-    Dim A As Integer
-    Dim B As Integer
+    Dim LowPart As Integer
+    Dim HighPart As Integer
 
-    Public ga As PrivilegeAttributes
+    Public Attributes As PrivilegeAttributes
 
 End Structure

@@ -3,10 +3,10 @@
 ''' </summary>
 Public Structure MINMAXINFO
 
-    Dim A As POINT
-    Dim dp As SIZE
-    Dim B As POINT
-    Dim dq As SIZE
-    Dim C As SIZE
+    Dim ptReserved As POINT
+    Dim ptMaxSize As SIZE
+    Dim ptMaxPosition As POINT
+    Dim ptMinTrackSize As SIZE
+    Dim ptMaxTrackSize As SIZE
 
 End Structure
