@@ -22,24 +22,24 @@ Imports System.Runtime.InteropServices
     ''' </summary>
     <Flags()> Enum InFlags
 
-        A = &H1
-        B = &H2
-        C = &H20
-        D = &H40
-        E = &H80
-        F = &H200
+        OpenIcon = &H1
+        ForShell = &H2
+        Async = &H20
+        DefaultIcon = &H40
+        ForShortcut = &H80
+        CheckShield = &H200
 
     End Enum
 
     <Flags()> Enum OutFlags
 
-        A = &H1
-        B = &H2
-        C = &H4
-        D = &H8
-        E = &H10
-        F = &H200
-        G = &H400
+        SimulateDoc = &H1
+        PerInstance = &H2
+        PerClass = &H4
+        NotFilename = &H8
+        DontCache = &H10
+        Shield = &H200
+        ForceNoShield = &H400
 
     End Enum
 

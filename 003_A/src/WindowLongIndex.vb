@@ -1,19 +1,19 @@
 ''' <summary>
-''' Negative and non-negative members share this type, so a check for value &gt;= 0 would reject A
-''' through G.
+''' Negative and non-negative members share this type, so a check for value &gt;= 0 would reject
+''' ExStyle through WndProc.
 ''' </summary>
 Public Enum WindowLongIndex
 
-    A = -20
-    B = -6
-    C = -8
-    D = -12
-    E = -16
-    F = -21
-    G = -4
+    ExStyle = -20
+    HInstance = -6
+    HwndParent = -8
+    Id = -12
+    Style = -16
+    UserData = -21
+    WndProc = -4
 
-    H = 4
-    I = 0
-    J = 8
+    DlgProc = 4
+    MsgResult = 0
+    User = 8
 
 End Enum
