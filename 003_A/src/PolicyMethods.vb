@@ -10,17 +10,17 @@ Public NotInheritable Class PolicyMethods
     ''' <summary>
     ''' Reapplies policy settings.
     ''' </summary>
-    ''' <param name="A">Indicates whether to refresh the machine policy or the user policy.</param>
+    ''' <param name="bMachine">Indicates whether to refresh the machine policy or the user policy.</param>
     <DllImport("Userenv.dll", CharSet:=CharSet.Ansi, ExactSpelling:=True, SetLastError:=True)>
-    Public Shared Function RefreshPolicy(A As Boolean) As Boolean
+    Public Shared Function RefreshPolicy(bMachine As Boolean) As Boolean
     End Function
 
     ''' <summary>
     ''' Reapplies policy settings.
     ''' </summary>
-    ''' <param name="A">Indicates whether to refresh the machine policy or the user policy.</param>
+    ''' <param name="bMachine">Indicates whether to refresh the machine policy or the user policy.</param>
     <DllImport("Userenv.dll", CharSet:=CharSet.Ansi, ExactSpelling:=True, SetLastError:=True)>
-    Public Shared Function RefreshPolicyEx(A As Boolean, B As Integer) As Boolean
+    Public Shared Function RefreshPolicyEx(bMachine As Boolean, dwOptions As Integer) As Boolean
     End Function
 
 End Class

@@ -2,7 +2,7 @@ Imports System.Runtime.InteropServices
 
 Public NotInheritable Class SoundMethods
 
-    <DllImport("Winmm.dll", CharSet:=CharSet.Auto, SetLastError:=True)> Public Shared Function PlaySound(A As IntPtr, B As IntPtr, C As SoundFlags) As Boolean
+    <DllImport("Winmm.dll", CharSet:=CharSet.Auto, SetLastError:=True)> Public Shared Function PlaySound(pszSound As IntPtr, hmod As IntPtr, fdwSound As SoundFlags) As Boolean
     End Function
 
     ''' <summary>

@@ -22,7 +22,7 @@ Public NotInheritable Class ThemeMethods
     ''' instead of an exception.
     ''' </summary>
     <DllImport("Uxtheme.dll", CharSet:=CharSet.Auto, SetLastError:=True)>
-    Public Shared Function SetWindowTheme(ByVal A As IntPtr, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef B As String, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef C As String) As Integer
+    Public Shared Function SetWindowTheme(ByVal hwnd As IntPtr, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef pszSubAppName As String, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef pszSubIdList As String) As Integer
     End Function
 
 End Class
