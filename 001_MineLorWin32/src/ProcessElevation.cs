@@ -7,7 +7,7 @@ namespace MineLor.Win32
 {
 	public sealed class ProcessElevation
 	{
-		public static KK GetElevationType()
+		public static ElevationType GetElevationType()
 		{
 			if (Environment.OSVersion.Version.Major < 6)
 			{
@@ -20,13 +20,13 @@ namespace MineLor.Win32
 			{
 				throw new Win32Exception();
 			}
-			if (!NativeMethods.OpenProcessToken(processHandle, IJ.B, ref tokenHandle))
+			if (!NativeMethods.OpenProcessToken(processHandle, TokenAccessRights.Query, ref tokenHandle))
 			{
 				throw new Win32Exception();
 			}
 			try
 			{
-				KK result = KK.A;
+				ElevationType result = ElevationType.Default;
 				int infoSize = Marshal.SizeOf(typeof(int));
 				IntPtr tokenInformation = Marshal.AllocHGlobal(infoSize);
 				try
@@ -39,7 +39,7 @@ namespace MineLor.Win32
 					{
 						throw new Win32Exception();
 					}
-					result = (KK)Marshal.ReadInt32(tokenInformation);
+					result = (ElevationType)Marshal.ReadInt32(tokenInformation);
 				}
 				finally
 				{

@@ -30,9 +30,9 @@ namespace GoTiengViet.Win32 {
                     handler = MouseButtonDown;
                 }
                 if (handler != null) {
-                    HN data = (HN)Marshal.PtrToStructure(lParam, typeof(HN));
-                    int wheelDelta = message == WM.WM_MOUSEWHEEL ? (short)(data.C >> 16) : 0;
-                    handler(this, new MouseHookEventArgs(data.A, data.B, wheelDelta));
+                    MSLLHOOKSTRUCT data = (MSLLHOOKSTRUCT)Marshal.PtrToStructure(lParam, typeof(MSLLHOOKSTRUCT));
+                    int wheelDelta = message == WM.WM_MOUSEWHEEL ? (short)(data.mouseData >> 16) : 0;
+                    handler(this, new MouseHookEventArgs(data.x, data.y, wheelDelta));
                 }
             }
             return NativeMethods.CallNextHookEx(hMouseHook, nCode, wParam, lParam);

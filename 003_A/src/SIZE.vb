@@ -1,9 +1,9 @@
 ''' <summary>
 ''' A width and height of two Integers (SIZE), 8 bytes, width first.
 ''' </summary>
-Public Structure EP
+Public Structure SIZE
 
-    Public A As Integer
-    Public B As Integer
+    Public cx As Integer
+    Public cy As Integer
 
 End Structure

@@ -1,9 +1,9 @@
 ''' <summary>
 ''' A point of two Integers (POINT), 8 bytes, X before Y.
 ''' </summary>
-Public Structure DP
+Public Structure POINT
 
-    Public A As Integer
-    Public B As Integer
+    Public x As Integer
+    Public y As Integer
 
 End Structure

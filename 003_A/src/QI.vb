@@ -1,8 +1,0 @@
-''' <summary>
-''' The PlaySound flags (SND_*). A (0) plays synchronously.
-''' </summary>
-<Flags()> Public Enum QI
-
-    A = &H0
-
-End Enum
