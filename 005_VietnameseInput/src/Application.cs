@@ -140,8 +140,7 @@ namespace VietnameseInput
             get { return this._isMacroEnabledWhenDisabled; }
             set
             {
-                Boolean flag = !Object.Equals(this._isMacroEnabledWhenDisabled, value);
-                if (flag)
+                if (!Object.Equals(this._isMacroEnabledWhenDisabled, value))
                 {
                     this._isMacroEnabledWhenDisabled = value;
                     OnPropertyChanged("IsMacroEnabledWhenDisabled");
@@ -166,8 +165,7 @@ namespace VietnameseInput
             get { return _codeMap; }
             set
             {
-                Boolean flag = !Object.Equals(_codeMap, value);
-                if (flag)
+                if (!Object.Equals(_codeMap, value))
                 {
                     _codeMap = value;
                     OnPropertyChanged("CodeMap");
@@ -290,7 +288,7 @@ namespace VietnameseInput
             if (key.IsModifierKey)
                 return;
 
-            // Suggestion keys (arrows, paging, digits) are offered first and only while Vietnamese
+            // Suggestion keys (arrows, paging, F1-F12) are offered first and only while Vietnamese
             // input is on; a consumed key never reaches the engine below.
             if (IsEnabled && SuggestionService != null)
             {
@@ -299,7 +297,7 @@ namespace VietnameseInput
             }
 
             // With Vietnamese input off, keys still go to the engine when macros are enabled, but
-            // then through B, and ApplyOutput and NotifyStateChanged still run after every branch.
+            // then through TryReadChar; ApplyOutput and NotifyStateChanged run after each branch.
             if (IsEnabled || IsMacroEnabledWhenDisabled)
             {
                 if (keyCode == _keyCodes.Escape)
@@ -386,7 +384,7 @@ namespace VietnameseInput
         }
         void ConvertResult(SmartString result, out Int32 deleteCount, out String insertText)
         {
-            // Without a code map the delete count is the raw length of result.A; with one, both
+            // Without a code map the delete count is the raw length of FirstValue; with one, both
             // the count and the inserted text are recomputed in mapped form, so a null part keeps
             // its unmapped default of 0 or null.
             deleteCount = result.FirstValue == null ? 0 : result.FirstValue.Length;
@@ -812,12 +810,12 @@ namespace VietnameseInput
                         return;
                     }
                 }
-                else if (vk.IsBetween(_keyCodes.Digit0, _keyCodes.Digit9))
+                else if (vk.IsBetween(_keyCodes.FirstSuggestionKey, _keyCodes.LastSuggestionKey))
                 {
-                    // Digit keys 0-9 give index 0-9; with Shift held 12 is added, giving 12-21.
+                    // F1 to F12 give index 0-11; with Shift held 12 is added, giving 12-23.
                     // The view maps this position to a result index, and a pick beyond the current
                     // results is ignored and the key passes through.
-                    var index = vk - _keyCodes.Digit0;
+                    var index = vk - _keyCodes.FirstSuggestionKey;
                     if (_systemInputService.IsShiftKeyDown)
                         index += 12;
 
@@ -885,33 +883,33 @@ namespace VietnameseInput
             {
                 return false;
             }
-            int SelectedCandidateIndex = SuggestionViewModel.GetSelectedIndex();
+            int selectedIndex = SuggestionViewModel.GetSelectedIndex();
             // A negative index means nothing is selected, so the hot key is not cancelled and
             // reaches the application.
-            if (SelectedCandidateIndex >= 0)
+            if (selectedIndex >= 0)
             {
-                AcceptSuggestion(SelectedCandidateIndex);
+                AcceptSuggestion(selectedIndex);
                 return true;
             }
             return false;
         }
 
-        void AcceptSuggestion(Int32 SelectedCandidateIndex)
+        void AcceptSuggestion(Int32 selectedIndex)
         {
             // The filter text that produced the chosen result is looked up through B, since
             // several filters can be active at once.
-            String text = SuggestionProcessor.Filters[SuggestionProcessor.B(SelectedCandidateIndex)];
-            String text2 = SuggestionProcessor.A(SuggestionProcessor.Results[SelectedCandidateIndex]);
+            String pickedFilter = SuggestionProcessor.Filters[SuggestionProcessor.B(selectedIndex)];
+            String pickedText = SuggestionProcessor.A(SuggestionProcessor.Results[selectedIndex]);
 
             // Picking a result other than the first records the filter, lower-cased, against that
             // result in the used-keyword counts, so often used words can rank higher later.
-            if (SelectedCandidateIndex > 0)
+            if (selectedIndex > 0)
             {
-                SuggestionProcessor.A(text.ToLower(), SuggestionProcessor.Results[SelectedCandidateIndex]);
+                SuggestionProcessor.A(pickedFilter.ToLower(), SuggestionProcessor.Results[selectedIndex]);
             }
             if (_insertTextEvent != null)
             {
-                _insertTextEvent(this, new SuggestionAcceptedEventArgs(text, text2));
+                _insertTextEvent(this, new SuggestionAcceptedEventArgs(pickedFilter, pickedText));
             }
         }
 
@@ -1121,8 +1119,8 @@ namespace VietnameseInput
                 {
                     using (var binaryReader = new System.IO.BinaryReader(fileStream))
                     {
-                        var num = binaryReader.ReadInt32();
-                        for (int i = 1; i <= num; i++)
+                        var entryCount = binaryReader.ReadInt32();
+                        for (int i = 1; i <= entryCount; i++)
                         {
                             var list = new List<Int32>();
                             // BinaryReader.ReadString reads the length-prefixed string that
@@ -1132,8 +1130,8 @@ namespace VietnameseInput
                             // short or damaged file throws EndOfStreamException; neither is caught
                             // here.
                             usedKeywords.Add(binaryReader.ReadString(), list);
-                            int num2 = binaryReader.ReadInt32();
-                            for (int j = 1; j <= num2; j++)
+                            int valueCount = binaryReader.ReadInt32();
+                            for (int j = 1; j <= valueCount; j++)
                             {
                                 list.Add(binaryReader.ReadInt32());
                             }
@@ -1153,7 +1151,7 @@ namespace VietnameseInput
         public int Escape; public int Backspace; public int Space; public int Tab;
         public int Enter; public int NumpadEnter; public int PageUp; public int PageDown;
         public int Home; public int Down; public int End; public int Up;
-        public int Digit0; public int Digit9;
+        public int FirstSuggestionKey; public int LastSuggestionKey;
     }
 
     public sealed class UserFolderProvider : IFolderProvider
@@ -1179,29 +1177,29 @@ namespace VietnameseInput
 
         String FindFolder()
         {
-            String currentDirectory = AppPath.GetDirectory();
+            String programDirectory = AppPath.GetDirectory();
 
             // The portable "User" folder beside the program wins when it already has a settings
             // file; otherwise the per-user folder is used if it has one, and only then is the
             // portable folder created or tested.
-            var appDataDirectory = System.IO.Path.Combine(currentDirectory, "User");
+            var portableDirectory = System.IO.Path.Combine(programDirectory, "User");
             if (System.IO.File.Exists(
-                System.IO.Path.Combine(appDataDirectory, "LuaChon.Ini")))
-                return appDataDirectory;
+                System.IO.Path.Combine(portableDirectory, "LuaChon.Ini")))
+                return portableDirectory;
 
-            var standbyDirectory = System.IO.Path.Combine(
+            var perUserDirectory = System.IO.Path.Combine(
                             System.IO.Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.ApplicationData), "MineLor"),
                             "GoTiengVietFx");
 
             if (System.IO.File.Exists(
-                System.IO.Path.Combine(standbyDirectory, "LuaChon.Ini")))
-                return standbyDirectory;
+                System.IO.Path.Combine(perUserDirectory, "LuaChon.Ini")))
+                return perUserDirectory;
 
             try
             {
-                if (!System.IO.Directory.Exists(appDataDirectory))
+                if (!System.IO.Directory.Exists(portableDirectory))
                 {
-                    System.IO.Directory.CreateDirectory(appDataDirectory);
+                    System.IO.Directory.CreateDirectory(portableDirectory);
                 }
                 else
                 {
@@ -1210,14 +1208,14 @@ namespace VietnameseInput
                     // anything behind. If access is refused the catch falls back to the per-user
                     // application data folder.
                     System.IO.File.Create(
-                        System.IO.Path.Combine(appDataDirectory, "LuaChon.Ini"), 1024, System.IO.FileOptions.DeleteOnClose).Close();
+                        System.IO.Path.Combine(portableDirectory, "LuaChon.Ini"), 1024, System.IO.FileOptions.DeleteOnClose).Close();
                 }
 
-                return appDataDirectory;
+                return portableDirectory;
             }
             catch (UnauthorizedAccessException)
             {
-                return standbyDirectory;
+                return perUserDirectory;
             }
         }
     }
@@ -1273,7 +1271,7 @@ namespace VietnameseInput
         VirtualKeyCodes GetKeyCodes();
         void RegisterHotKeys(params IHotKeyItem[] hotKeys);
         event EventHandler<HotKeyEventArgs> HotKeyPressed;
-        void SendText(int deleteCount, String text, int flags);
+        void SendText(int deleteCount, String text, int caretBack);
     }
 
     public interface IUsedKeywordsStore

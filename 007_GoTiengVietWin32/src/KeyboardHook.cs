@@ -164,8 +164,8 @@ namespace GoTiengViet.Win32 {
             result.End = (int)VK.END;
             result.Up = (int)VK.UP;
             result.PageDown = (int)VK.NEXT;
-            result.Digit0 = (int)VK.F1;
-            result.Digit9 = (int)VK.F12;
+            result.FirstSuggestionKey = (int)VK.F1;
+            result.LastSuggestionKey = (int)VK.F12;
             return result;
         }
         [SettingMember]

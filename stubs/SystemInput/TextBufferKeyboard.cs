@@ -45,7 +45,7 @@ namespace VietnameseInput.Stubs
         static readonly VirtualKeyCodes Codes = new VirtualKeyCodes
         {
             Escape = 0x1B, Backspace = 0x08, Space = 0x20, Tab = 0x09, Enter = 0x0D, NumpadEnter = 0x10D,
-            PageUp = 0x21, PageDown = 0x22, Home = 0x24, Down = 0x28, End = 0x23, Up = 0x26, Digit0 = 0x30, Digit9 = 0x39
+            PageUp = 0x21, PageDown = 0x22, Home = 0x24, Down = 0x28, End = 0x23, Up = 0x26, FirstSuggestionKey = 0x30, LastSuggestionKey = 0x39
         };
 
         readonly List<IHotKeyItem> hotKeys = new List<IHotKeyItem>();
@@ -84,7 +84,7 @@ namespace VietnameseInput.Stubs
             hotKeys.AddRange(keys);
         }
 
-        public void SendText(int deleteCount, string text, int flags)
+        public void SendText(int deleteCount, string text, int caretBack)
         {
             Text.Length -= Math.Min(deleteCount, Text.Length);
             Text.Append(text);
