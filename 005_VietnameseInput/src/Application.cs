@@ -552,8 +552,8 @@ namespace VietnameseInput
                 do
                 {
                     comparand = instance;
-                    var value2 = (EventHandler<SuggestionAcceptedEventArgs>)Delegate.Combine(comparand, value);
-                    instance = Interlocked.CompareExchange(ref this._insertTextEvent, value2, comparand);
+                    var handlers = (EventHandler<SuggestionAcceptedEventArgs>)Delegate.Combine(comparand, value);
+                    instance = Interlocked.CompareExchange(ref this._insertTextEvent, handlers, comparand);
                 }
                 while (instance != comparand);
             }
@@ -564,8 +564,8 @@ namespace VietnameseInput
                 do
                 {
                     comparand = instance;
-                    var value2 = (EventHandler<SuggestionAcceptedEventArgs>)Delegate.Remove(comparand, value);
-                    instance = Interlocked.CompareExchange(ref this._insertTextEvent, value2, comparand);
+                    var handlers = (EventHandler<SuggestionAcceptedEventArgs>)Delegate.Remove(comparand, value);
+                    instance = Interlocked.CompareExchange(ref this._insertTextEvent, handlers, comparand);
                 }
                 while (instance != comparand);
             }
