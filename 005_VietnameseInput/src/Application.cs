@@ -101,7 +101,7 @@ namespace VietnameseInput
             if (!suggestionService.IsNull)
             {
                 _suggestionService = suggestionService;
-                _suggestionService.InsertTextEvent += new EventHandler<SuggestionAcceptedEventArgs>(OnSuggestionAccepted);
+                _suggestionService.InsertTextEvent += OnSuggestionAccepted;
             }
         }
 
@@ -374,7 +374,7 @@ namespace VietnameseInput
                     // With a code map a single typed character may take several output characters,
                     // so the count is taken from the mapped form; the Backspace key itself removes
                     // one, so only the remaining deleteCount - 1 are sent.
-                    int deleteCount = UP.eo(CodeMap, (IEnumerable<Char>)_inputProcessor.MacroContext.FirstValue);
+                    int deleteCount = UP.eo(CodeMap, _inputProcessor.MacroContext.FirstValue);
                     if (deleteCount > 1)
                         _systemInputService.SendText(deleteCount - 1, null, 0);
                     _inputProcessor.MacroContext.Reset();
@@ -393,11 +393,11 @@ namespace VietnameseInput
             {
                 if (result.FirstValue != null)
                 {
-                    deleteCount = UP.eo(CodeMap, (IEnumerable<Char>)result.FirstValue);
+                    deleteCount = UP.eo(CodeMap, result.FirstValue);
                 }
                 if (result.SecondValue != null)
                 {
-                    insertText = UP.A(CodeMap, (IEnumerable<Char>)result.SecondValue);
+                    insertText = UP.A(CodeMap, result.SecondValue);
                 }
             }
         }
@@ -525,11 +525,11 @@ namespace VietnameseInput
             _keyCodes = systemInputService.GetKeyCodes();
             _usedKeywordsStorage = usedKeywordsStorage;
 
-            _systemInputService.MouseWheel += new System.EventHandler<MouseHookEventArgs>(OnMouseWheel);
+            _systemInputService.MouseWheel += OnMouseWheel;
             AcceptSuggestionHotKey = hotKeyFactory.GetAcceptSuggestionHotKey();
 
             _systemInputService.RegisterHotKeys(this.AcceptSuggestionHotKey);
-            _systemInputService.HotKeyPressed += new System.EventHandler<HotKeyEventArgs>(OnHotKeyPressed);
+            _systemInputService.HotKeyPressed += OnHotKeyPressed;
 
             CompoundWordDictionaryProvider = compoundWordDictionaryProvider;
             SuggestionViewModel = suggestionView;
