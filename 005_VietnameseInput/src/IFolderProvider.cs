@@ -1,0 +1,9 @@
+using System;
+
+namespace VietnameseInput
+{
+    public interface IFolderProvider
+    {
+        String Folder { get; }
+    }
+}

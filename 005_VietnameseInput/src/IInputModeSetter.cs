@@ -1,0 +1,7 @@
+namespace VietnameseInput
+{
+    public interface IInputModeSetter
+    {
+        void SetInputMode(InputMode mode);
+    }
+}

@@ -1,0 +1,8 @@
+namespace VietnameseInput
+{
+    public enum InputMode
+    {
+        English = 0,
+        Vietnamese = 1
+    }
+}
