@@ -442,11 +442,11 @@ namespace VietnameseInput
 
         public event PropertyChangedEventHandler PropertyChanged;
 
-        void OnPropertyChanged(String parameterName)
+        void OnPropertyChanged(String propertyName)
         {
             if (this.PropertyChanged != null)
             {
-                this.PropertyChanged(this, new PropertyChangedEventArgs(parameterName));
+                this.PropertyChanged(this, new PropertyChangedEventArgs(propertyName));
             }
         }
     }

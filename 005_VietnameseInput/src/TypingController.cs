@@ -29,11 +29,11 @@ namespace VietnameseInput
 
         #region INotifyPropertyChanged
 
-        void OnPropertyChanged(String parameterName)
+        void OnPropertyChanged(String propertyName)
         {
             if (this.PropertyChanged != null)
             {
-                this.PropertyChanged(this, new PropertyChangedEventArgs(parameterName));
+                this.PropertyChanged(this, new PropertyChangedEventArgs(propertyName));
             }
         }
 
