@@ -511,14 +511,14 @@ namespace VietnameseInput
         bool _suspendSuggestion;
         readonly VirtualKeyCodes _keyCodes;
         DictionaryLoader _compoundWordDictionaryProvider;
-        TP _suggestionProcessor;
+        SuggestionSearch _suggestionProcessor;
         ISuggestionView _suggestionViewModel;
         bool _handleUpDownKey;
         IHotKeyItem _acceptSuggestionHotKey;
 
         public SuggestionService(DictionaryLoader compoundWordDictionaryProvider, ISystemInputService systemInputService, ISuggestionView suggestionView, IUsedKeywordsStore usedKeywordsStorage, IHotKeyFactory hotKeyFactory)
         {
-            SuggestionProcessor = new TP();
+            SuggestionProcessor = new SuggestionSearch();
             // 24 results; the paging keys below are skipped when the limit is 12, where one page
             // presumably holds them all.
             SuggestionProcessor.MaxNumberOfResults = 24;
@@ -588,7 +588,7 @@ namespace VietnameseInput
         }
 
         [SettingProperty]
-        public TP SuggestionProcessor
+        public SuggestionSearch SuggestionProcessor
         {
             get { return _suggestionProcessor; }
             private set
@@ -640,7 +640,7 @@ namespace VietnameseInput
                         if (result)
                         {
                             CompoundWordDictionaryProvider.AddUser(this);
-                            SuggestionProcessor.A(CompoundWordDictionaryProvider.Dictionary);
+                            SuggestionProcessor.SetDictionary(CompoundWordDictionaryProvider.Dictionary);
                             _usedKeywordsStorage.Load(SuggestionProcessor.UsedKeywords);
                             SuggestionViewModel.Open();
                             SuggestionViewModel.IndexSelected += SuggestionViewModel_IndexSelected;
@@ -848,14 +848,14 @@ namespace VietnameseInput
             SuggestionProcessor.Filters = filters;
             if (filters != null)
             {
-                SuggestionProcessor.A();
+                SuggestionProcessor.Search();
                 int[] results = SuggestionProcessor.Results;
                 if (results != null && results.Length > 0)
                 {
                     String[] items = new String[results.Length];
                     for (int i = 0; i < items.Length; i++)
                     {
-                        items[i] = SuggestionProcessor.A(results[i]);
+                        items[i] = SuggestionProcessor.GetItem(results[i]);
                     }
                     SuggestionViewModel.SetItems(items);
                     SuggestionViewModel.Show();
@@ -900,14 +900,14 @@ namespace VietnameseInput
         {
             // The filter text that produced the chosen result is looked up through B, since
             // several filters can be active at once.
-            String text = SuggestionProcessor.Filters[SuggestionProcessor.B(SelectedCandidateIndex)];
-            String text2 = SuggestionProcessor.A(SuggestionProcessor.Results[SelectedCandidateIndex]);
+            String text = SuggestionProcessor.Filters[SuggestionProcessor.GetFilterIndex(SelectedCandidateIndex)];
+            String text2 = SuggestionProcessor.GetItem(SuggestionProcessor.Results[SelectedCandidateIndex]);
 
             // Picking a result other than the first records the filter, lower-cased, against that
             // result in the used-keyword counts, so often used words can rank higher later.
             if (SelectedCandidateIndex > 0)
             {
-                SuggestionProcessor.A(text.ToLower(), SuggestionProcessor.Results[SelectedCandidateIndex]);
+                SuggestionProcessor.RememberKeyword(text.ToLower(), SuggestionProcessor.Results[SelectedCandidateIndex]);
             }
             if (_insertTextEvent != null)
             {

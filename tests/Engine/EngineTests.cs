@@ -37,10 +37,10 @@ namespace Tests.Engine
 		{
 			WordDictionary dictionary = new WordDictionary();
 			dictionary.Load(new[] { "xính" });
-			TP search = new TP();
-			search.A(dictionary);
+			SuggestionSearch search = new SuggestionSearch();
+			search.SetDictionary(dictionary);
 			search.Filters = new[] { "xinh" };
-			search.A();
+			search.Search();
 			Assert.Equal(new[] { 0 }, search.Results);
 		}
 	}

@@ -9,32 +9,32 @@ namespace A
     /// <summary>
     /// Provides Autocomplete-Lookup-Suggestion-Search-Vietnam feature
     /// </summary>
-    public sealed class TP
+    public sealed class SuggestionSearch
     {
         #region Trick
         /// <summary>
         /// Only filters longer than two characters are remembered; when the list reaches six
         /// entries the oldest three are dropped, so at most six are kept.
         /// </summary>
-        const int kLongestInMySentenceMax = 3;
+        const int kFailedFilterBatch = 3;
         //Filters that found nothing, so longer filters starting with them are skipped
-        readonly List<string> kLongestInMySentence = new List<string>(kLongestInMySentenceMax * 2);
+        readonly List<string> failedFilters = new List<string>(kFailedFilterBatch * 2);
         #endregion
         
         #region Constant & static
-        const string kLowerCharacters = " ABCDEGHIJKLMNOPQRSTUVWXZabcdefghijklmnopqrstuvwxyzÁÂÊÓÚÝàáâãèéêìíòóôõùúýĂăĐđĩũơưạảẤấầẩẫậắằẳẵặẹẻẽếềểễệỉịọỏỐốồổỗộớờởỡợụủứừửữựỳỵỷỹ";
-        static readonly char[] kNotMarkedUpperCharacters;
+        const string kMappedCharacters = " ABCDEGHIJKLMNOPQRSTUVWXZabcdefghijklmnopqrstuvwxyzÁÂÊÓÚÝàáâãèéêìíòóôõùúýĂăĐđĩũơưạảẤấầẩẫậắằẳẵặẹẻẽếềểễệỉịọỏỐốồổỗộớờởỡợụủứừửữựỳỵỷỹ";
+        static readonly char[] kUnmarkedLowerCharacters;
         readonly static StringBuilder initialSoundBuilder;
-        static TP()
+        static SuggestionSearch()
         {
             initialSoundBuilder = new StringBuilder(4);
             //Get not marked lower characters
-            kNotMarkedUpperCharacters = new char[kLowerCharacters[kLowerCharacters.Length - 1] + 1];
-            foreach (var c in kLowerCharacters)
+            kUnmarkedLowerCharacters = new char[kMappedCharacters[kMappedCharacters.Length - 1] + 1];
+            foreach (var c in kMappedCharacters)
             {
-                // Entries are filled only for characters listed in kLowerCharacters; every other
+                // Entries are filled only for characters listed in kMappedCharacters; every other
                 // slot stays '\0' and so never equals a typed character.
-                kNotMarkedUpperCharacters[c] = VietnameseChars.StripMarks(char.ToLower(c));
+                kUnmarkedLowerCharacters[c] = VietnameseChars.StripMarks(char.ToLower(c));
             }
         }
         #endregion
@@ -99,14 +99,14 @@ namespace A
         /// <summary>
         /// Initializes a new instance.
         /// </summary>
-        public TP()
+        public SuggestionSearch()
         {
             UsedKeywords = new Dictionary<string, List<int>>();
         }
         /// <summary>
         /// Readies the dictionary. The dictionary should not be changed or dictionaryInitialSound and dictionaryPlainTextMarkedDict also have to change consistence
         /// </summary>
-        public void A(WordDictionary scriptSource)
+        public void SetDictionary(WordDictionary scriptSource)
         {
             this.dictionarySource = scriptSource;
             this.dictionaryPlainText = scriptSource.Words;
@@ -131,14 +131,14 @@ namespace A
             initialSoundBuilder.Length = 0;
             // Requires a non-empty source, since source[0] is read first. Example: "ba con" gives
             // "bc" when both letters map to themselves in the table.
-            initialSoundBuilder.Append(kNotMarkedUpperCharacters[source[0]]);
+            initialSoundBuilder.Append(kUnmarkedLowerCharacters[source[0]]);
             // The loop stops one short of the end so source[i + 1] stays in range; a trailing
             // space adds no letter, and skipping i++ jumps over the letter just taken.
             for (int i = 1; i <= source.Length - 2; i++)
             {
                 if (source[i] == ' ')
                 {
-                    initialSoundBuilder.Append(kNotMarkedUpperCharacters[source[i + 1]]);
+                    initialSoundBuilder.Append(kUnmarkedLowerCharacters[source[i + 1]]);
                     i++;
                 }
             }
@@ -149,7 +149,7 @@ namespace A
         /// </summary>
         /// <param name="index">The index.</param>
         /// <returns></returns>
-        public string A(int index)
+        public string GetItem(int index)
         {
             return dictionaryPlainText[index];
         }
@@ -161,7 +161,7 @@ namespace A
         /// </summary>
         /// <param name="keyword">The keyword.</param>
         /// <param name="index">The index.</param>
-        public void A(string keyword, int index)
+        public void RememberKeyword(string keyword, int index)
         {
             List<int> indexes;
             // Keywords are compared as given; Search looks them up with the lowered filter, so a
@@ -191,7 +191,7 @@ namespace A
         /// <summary>
         /// Searches with current filters in my dictionary. Results variable will be null if filters are not set
         /// </summary>
-        public void A()
+        public void Search()
         {
             if (filters == null)
             {
@@ -212,20 +212,20 @@ namespace A
                     resultGroups.Add(resultItems.Count);
                     filter = filter.ToLower();
                     //Start-Trick
-                    bool tricked = false;
+                    bool skipFilter = false;
                     // A filter that begins with an earlier filter that found nothing is skipped,
                     // because a longer prefix cannot match more. The stored filters live across
                     // calls and are never cleared when the dictionary changes.
                     if (filter.Length > 2)
-                        foreach (string longerness in kLongestInMySentence)
+                        foreach (string failedFilter in failedFilters)
                         {
-                            if (filter.StartsWith(longerness))
+                            if (filter.StartsWith(failedFilter))
                             {
-                                tricked = true;
+                                skipFilter = true;
                                 break;
                             }
                         }
-                    if (tricked)
+                    if (skipFilter)
                         continue;
                     // Marks are cleared per filter, so the same item may show up again under
                     // another filter's group but only once inside one group.
@@ -235,9 +235,9 @@ namespace A
                     // its recorded start.
                     if (filter.Length > 2 && resultItems.Count - resultGroups[resultGroups.Count - 1] == 0)
                     {
-                        if (kLongestInMySentence.Count == kLongestInMySentenceMax * 2)
-                            kLongestInMySentence.RemoveRange(0, kLongestInMySentenceMax);
-                        kLongestInMySentence.Add(filter);
+                        if (failedFilters.Count == kFailedFilterBatch * 2)
+                            failedFilters.RemoveRange(0, kFailedFilterBatch);
+                        failedFilters.Add(filter);
                     }
                     if (this.dictionaryHasResultLimit)
                     {
@@ -259,7 +259,7 @@ namespace A
         /// </summary>
         /// <param name="resultIndex">Index of the result.</param>
         /// <returns></returns>
-        public int B(int resultIndex)
+        public int GetFilterIndex(int resultIndex)
         {
             // Stops at Length - 2 because each group is read together with the next boundary; an
             // index outside every group returns 0.
@@ -275,9 +275,9 @@ namespace A
         /// </summary>
         /// <param name="resultIndex">Index of the result.</param>
         /// <returns></returns>
-        public string em(int resultIndex)
+        public string GetFilter(int resultIndex)
         {
-            return Filters[this.B(resultIndex)];
+            return Filters[this.GetFilterIndex(resultIndex)];
         }
         #endregion
         #region Helper
@@ -481,7 +481,7 @@ namespace A
         {
             // Only the dictionary character is mapped, so the filter must already be lowercase and
             // unmarked for a match.
-            return kNotMarkedUpperCharacters[item] == filter;
+            return kUnmarkedLowerCharacters[item] == filter;
         }
         static bool EqualsIgnoreMarks(string source, string filter)
         {
