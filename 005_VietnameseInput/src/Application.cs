@@ -376,7 +376,7 @@ namespace VietnameseInput
                     // With a code map a single typed character may take several output characters,
                     // so the count is taken from the mapped form; the Backspace key itself removes
                     // one, so only the remaining deleteCount - 1 are sent.
-                    int deleteCount = UP.eo(CodeMap, (IEnumerable<Char>)_inputProcessor.MacroContext.FirstValue);
+                    int deleteCount = CodeMapText.GetConvertedLength(CodeMap, (IEnumerable<Char>)_inputProcessor.MacroContext.FirstValue);
                     if (deleteCount > 1)
                         _systemInputService.SendText(deleteCount - 1, null, 0);
                     _inputProcessor.MacroContext.Reset();
@@ -395,11 +395,11 @@ namespace VietnameseInput
             {
                 if (result.FirstValue != null)
                 {
-                    deleteCount = UP.eo(CodeMap, (IEnumerable<Char>)result.FirstValue);
+                    deleteCount = CodeMapText.GetConvertedLength(CodeMap, (IEnumerable<Char>)result.FirstValue);
                 }
                 if (result.SecondValue != null)
                 {
-                    insertText = UP.A(CodeMap, (IEnumerable<Char>)result.SecondValue);
+                    insertText = CodeMapText.Convert(CodeMap, (IEnumerable<Char>)result.SecondValue);
                 }
             }
         }

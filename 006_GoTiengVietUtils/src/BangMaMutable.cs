@@ -81,9 +81,9 @@ namespace GoTiengViet.Utils
 
         public bool IsUnicode(string codeMap)
         {
-            // For a name that no tree holds, GetBangMa returns null and UP.A then receives
+            // For a name that no tree holds, GetBangMa returns null and CodeMapText.ContainsUnicode then receives
             // null.
-            return codeMap == BangMa.Unicode || UP.A(GetBangMa(codeMap));
+            return codeMap == BangMa.Unicode || CodeMapText.ContainsUnicode(GetBangMa(codeMap));
         }
     }
 }

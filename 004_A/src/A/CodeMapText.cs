@@ -2,13 +2,13 @@ using System.Text;
 using System.Collections.Generic;
 namespace A
 {
-    public static class UP
+    public static class CodeMapText
     {
         /// <summary>
         /// Determines whether dictionary contains unicode characters.
         /// </summary>
         /// <param name="dictionary">The dictionary.</param>
-        public static bool A(Dictionary<char, string> dictionary)
+        public static bool ContainsUnicode(Dictionary<char, string> dictionary)
         {
             // A null dictionary is reported as containing unicode, so callers take the wider path.
             if (dictionary == null) return true;
@@ -31,7 +31,7 @@ namespace A
         /// <param name="dictionary">The dictionary.</param>
         /// <param name="uncompressedString">The uncompressed string.</param>
         /// <returns></returns>
-        public static string A(Dictionary<char, string> dictionary, IEnumerable<char> uncompressedString)
+        public static string Convert(Dictionary<char, string> dictionary, IEnumerable<char> uncompressedString)
         {
             var result = new StringBuilder();
             string value;
@@ -51,13 +51,13 @@ namespace A
         /// <param name="dictionary">The dictionary.</param>
         /// <param name="value">The value.</param>
         /// <returns></returns>
-        public static int eo(Dictionary<char, string> dictionary, IEnumerable<char> value)
+        public static int GetConvertedLength(Dictionary<char, string> dictionary, IEnumerable<char> value)
         {
             var sum = 0;
             string value2;
             foreach (char c in value)
             {
-                // Gives the length A would return without building the string: e.g. with 'x'
+                // Gives the length Convert would return without building the string: e.g. with 'x'
                 // mapped to "abc", "xy" measures 3 + 1 = 4.
                 if (dictionary.TryGetValue(c, out value2))
                     sum += value2.Length;
@@ -72,7 +72,7 @@ namespace A
         /// <param name="dictionary">The dictionary.</param>
         /// <param name="key">The key.</param>
         /// <returns></returns>
-        public static int A(Dictionary<char, string> dictionary, char key)
+        public static int GetConvertedLength(Dictionary<char, string> dictionary, char key)
         {
             string value;
             if (dictionary.TryGetValue(key, out value))
