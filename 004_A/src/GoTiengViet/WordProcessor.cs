@@ -46,7 +46,7 @@ namespace GoTiengViet
         /// Set when a ResetToDictKeyInput key is pressed once; the next key is then appended as a
         /// plain letter instead of being taken as a command.
         /// </summary>
-        private bool isConsecutiveViolation;
+        private bool isEscapePending;
 
         // Autocorrect
 
@@ -146,7 +146,7 @@ namespace GoTiengViet
         private bool isAdvancedMacroEnabled;
         private bool correctMisspelledCompoundWord;
         private bool correctMisspelledSingleWord;
-        private bool autoAddDot;
+        private bool autoAddAcute;
         private bool isMacroEnabled;
         private Dictionary<char, KeyFunctionValue> keyMapping;
         private readonly DictionaryLoader dictionaryLoader;
@@ -350,8 +350,8 @@ namespace GoTiengViet
         [Description("Tự động thêm dấu Sắc vào những từ có phụ âm cuối là: c ch p t")]
         public bool TuThemDauSac
         {
-            get { return autoAddDot; }
-            set { autoAddDot = value; }
+            get { return autoAddAcute; }
+            set { autoAddAcute = value; }
         }
 
         public bool IsMacroEnabled
@@ -394,16 +394,16 @@ namespace GoTiengViet
         /// </summary>
         public string ToString(bool withWorkingWord)
         {
-            var lastReplaceCount = letters.ToString();
+            var fullText = letters.ToString();
             if (workingWord == null)
             {
                 if (withWorkingWord)
-                    lastReplaceCount = lastReplaceCount.Remove(lastReplaceCount.Length - workingDigitsLength);
+                    fullText = fullText.Remove(fullText.Length - workingDigitsLength);
             }
             else
-                lastReplaceCount += workingWord.ToString();
+                fullText += workingWord.ToString();
 
-            return lastReplaceCount;
+            return fullText;
         }
 
         public string ToContentString()
@@ -603,8 +603,8 @@ namespace GoTiengViet
         {
             while (undoMacroStack.Count > 0)
             {
-                var lastUndoMacroInfo = undoMacroStack.Pop();
-                var by = lastUndoMacroInfo.By;
+                var lastUndoRule = undoMacroStack.Pop();
+                var by = lastUndoRule.By;
                 // When the expansion ends in a letter or digit, the characters typed after it are
                 // carried over so they are not lost.
                 var isLetterOrDigit = char.IsLetterOrDigit(by[by.Length - 1]);
@@ -614,14 +614,14 @@ namespace GoTiengViet
                     string value;
                     if (isLetterOrDigit)
                     {
-                        var tmp = letters.ToString(letters.Length - workingDigitsLength, workingDigitsLength);
-                        key = by + tmp;
-                        value = lastUndoMacroInfo.Replace + tmp;
+                        var trailingDigits = letters.ToString(letters.Length - workingDigitsLength, workingDigitsLength);
+                        key = by + trailingDigits;
+                        value = lastUndoRule.Replace + trailingDigits;
                     }
                     else
                     {
                         key = by;
-                        value = lastUndoMacroInfo.Replace;
+                        value = lastUndoRule.Replace;
                     }
                     CreateUndo(key, value);
                     RemoveCurrentLetters(key.Length);
@@ -639,15 +639,15 @@ namespace GoTiengViet
                     var cur = flushedWords[flushedWords.Count - 1];
                     var workingDigits = letters.ToString(letters.Length - workingDigitsLength, workingDigitsLength);
                     var replace = cur + workingDigits;
-                    var tmp = lastRestoringWord.InvalidLength > 0 || lastRestoringWord.IsChuCaiDauHopLe();
-                    var by = tmp ? lastRestoringWord.GetText() : lastRestoringWord + workingDigits;
+                    var keepAsWorkingWord = lastRestoringWord.InvalidLength > 0 || lastRestoringWord.IsChuCaiDauHopLe();
+                    var by = keepAsWorkingWord ? lastRestoringWord.GetText() : lastRestoringWord + workingDigits;
                     CreateUndo(replace, by);
                     var removeLength = replace.Length;
                     letters.Remove(letters.Length - removeLength, removeLength);
                     if (flushedWords.Count > 0)
                         flushedWords.RemoveAt(flushedWords.Count - 1);
 
-                    if (tmp)
+                    if (keepAsWorkingWord)
                     {
                         workingDigitsLength = 0;
                         workingWord = lastRestoringWord;
@@ -857,19 +857,19 @@ namespace GoTiengViet
             var result = false;
             if (workingWord == null)
             {
-                bool treatLikeVietnameseSybmol;
+                bool treatLikeVietnameseSymbol;
                 if (!isControlKeyPressed && KeyMap.ContainsKey(lower))
                 {
                     var keySetting = KeyMap[lower];
                     // A mapped key that produces a string or one of the UOA_ƯƠĂ__Ư.._ƯƠ vowel
                     // functions starts a word even though it may not be a letter.
-                    treatLikeVietnameseSybmol = keySetting.UseStringValue ||
+                    treatLikeVietnameseSymbol = keySetting.UseStringValue ||
                                                 ((int)keySetting.BasicKeyFunction >= (int)BasicKeyFunction.UOA_ƯƠĂ__Ư &&
                                                  (int)keySetting.BasicKeyFunction <= (int)BasicKeyFunction._ƯƠ);
                 }
                 else
-                    treatLikeVietnameseSybmol = false;
-                if (treatLikeVietnameseSybmol)
+                    treatLikeVietnameseSymbol = false;
+                if (treatLikeVietnameseSymbol)
                 {
                     StartNewWord();
                     workingWord.SetPending(key, lower);
@@ -902,25 +902,25 @@ namespace GoTiengViet
             }
             else if (!KeyMap.ContainsKey(lower))
             {
-                isConsecutiveViolation = false;
+                isEscapePending = false;
                 result = Append(key, lower);
             }
             else if (!isControlKeyPressed && !KeyMap[lower].UseStringValue && KeyMap[lower].BasicKeyFunction == BasicKeyFunction.Thoat)
             {
-                if (isConsecutiveViolation)
+                if (isEscapePending)
                 {
-                    isConsecutiveViolation = false;
+                    isEscapePending = false;
                     result = Append(key, lower);
                 }
                 else
                 {
-                    isConsecutiveViolation = true;
+                    isEscapePending = true;
                     return true;
                 }
             }
-            else if (isConsecutiveViolation)
+            else if (isEscapePending)
             {
-                isConsecutiveViolation = false;
+                isEscapePending = false;
                 result = Append(key, lower);
             }
             else
@@ -1127,20 +1127,20 @@ namespace GoTiengViet
                 // matches it is taken back, so the correction steps below still see it as
                 // workingWord.
                 FlushCurrentWord();
-                var macroInfo = GetMacro();
-                if (macroInfo == null)
+                var matchedMacro = GetMacro();
+                if (matchedMacro == null)
                 {
                     if (workingDigitsLength == 0)
                         GetLastFlushedWord();
                 }
                 else
                 {
-                    macroInfo.By = NormalizeString(macroInfo.By);
-                    undoMacroStack.Push(macroInfo);
-                    CreateUndo(macroInfo.Replace, macroInfo.By);
-                    RemoveCurrentLetters(macroInfo.Replace.Length);
+                    matchedMacro.By = NormalizeString(matchedMacro.By);
+                    undoMacroStack.Push(matchedMacro);
+                    CreateUndo(matchedMacro.Replace, matchedMacro.By);
+                    RemoveCurrentLetters(matchedMacro.Replace.Length);
 
-                    ProcessString(macroInfo.By);
+                    ProcessString(matchedMacro.By);
                     // A blocked Space (or 0) ends here; the shortcut text already carries its own
                     // characters.
                     if ((c == 0 || c == ' ') && ChanPhimKhiGoTat) result = true;
@@ -1577,15 +1577,15 @@ namespace GoTiengViet
             if (findString != null)
             {
                 var line = -1;
-                var byAfterFixNew = new ReplaceRule(findString, UseDynamicMacros(by, ref line));
-                undoMacroStack.Push(byAfterFixNew);
+                var expandedRule = new ReplaceRule(findString, UseDynamicMacros(by, ref line));
+                undoMacroStack.Push(expandedRule);
 
-                CreateUndo(byAfterFixNew.Replace, byAfterFixNew.By);
-                RemoveCurrentLetters(byAfterFixNew.Replace.Length);
-                ProcessString(byAfterFixNew.By);
+                CreateUndo(expandedRule.Replace, expandedRule.By);
+                RemoveCurrentLetters(expandedRule.Replace.Length);
+                ProcessString(expandedRule.By);
                 // Example: By "ab\r\ncd" with the %| mark at 2 gives 6 - 2 - 1 = 3 characters
                 // after the mark, not counting '\r'.
-                if (line >= 0) macroContext.Count = byAfterFixNew.By.Length - line - byAfterFixNew.By.Substring(line).CountOf('\r');
+                if (line >= 0) macroContext.Count = expandedRule.By.Length - line - expandedRule.By.Substring(line).CountOf('\r');
                 return true;
             }
             if (workingDigitsLength == 0)
