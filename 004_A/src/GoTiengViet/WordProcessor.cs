@@ -864,8 +864,8 @@ namespace GoTiengViet
                     // A mapped key that produces a string or one of the UOA_ƯƠĂ__Ư.._ƯƠ vowel
                     // functions starts a word even though it may not be a letter.
                     treatLikeVietnameseSymbol = keySetting.UseStringValue ||
-                                                ((int)keySetting.BasicKeyFunction >= (int)BasicKeyFunction.UOA_ƯƠĂ__Ư &&
-                                                 (int)keySetting.BasicKeyFunction <= (int)BasicKeyFunction._ƯƠ);
+                                                (keySetting.BasicKeyFunction >= BasicKeyFunction.UOA_ƯƠĂ__Ư &&
+                                                 keySetting.BasicKeyFunction <= BasicKeyFunction._ƯƠ);
                 }
                 else
                     treatLikeVietnameseSymbol = false;
@@ -1037,9 +1037,9 @@ namespace GoTiengViet
             if (dataItem.UseStringValue)
                 return workingWord.TryAppend(dataItem.StringValue);
             var basicFunc = dataItem.BasicKeyFunction;
-            if ((int)basicFunc >= (int)BasicKeyFunction.DauSac &&
-                (int)basicFunc <= (int)BasicKeyFunction.DauNang)
-                return workingWord.ApplyTone((Tone)((int)basicFunc - (int)BasicKeyFunction.DauSac));
+            if (basicFunc >= BasicKeyFunction.DauSac &&
+                basicFunc <= BasicKeyFunction.DauNang)
+                return workingWord.ApplyTone((Tone)(basicFunc - BasicKeyFunction.DauSac));
             switch (basicFunc)
             {
                 case BasicKeyFunction.XoaDauThanh:
@@ -1319,8 +1319,7 @@ namespace GoTiengViet
 
         private Syllable CreateSyllable(string s)
         {
-            var syllableProcessor = new Syllable(SyllableComposer, s) { UseAlternativeTonePlacing = UseAlternativeTonePlacing };
-            return syllableProcessor;
+            return new Syllable(SyllableComposer, s) { UseAlternativeTonePlacing = UseAlternativeTonePlacing };
         }
 
         /// <summary>
