@@ -12,9 +12,9 @@ namespace GoTiengViet
 {
     /// <summary>
     /// Turns keystrokes into syllables and keeps the typed text as three parts: letters (flushed
-    /// words plus non-letter runs), flushedWords (finished syllables whose Buffer text sits at the
+    /// words plus non-letter runs), flushedWords (finished syllables whose Letters text sits at the
     /// end of letters, in order) and workingWord (the syllable being typed, not yet in letters).
-    /// Each change that the display must apply is written to MacroContext.UndoKey / UndoValue as
+    /// Each change that the display must apply is written to MacroContext.FirstValue / SecondValue as
     /// "replace this tail with that".
     /// </summary>
     public sealed class WordProcessor
@@ -43,7 +43,7 @@ namespace GoTiengViet
         private int workingDigitsLength;                                            // Chiều dài của các ký số đang gõ dở
         private bool canAcceptInput = false;
         /// <summary>
-        /// Set when a ResetToDictKeyInput key is pressed once; the next key is then appended as a
+        /// Set when a Thoat key is pressed once; the next key is then appended as a
         /// plain letter instead of being taken as a command.
         /// </summary>
         private bool isEscapePending;
@@ -340,7 +340,7 @@ namespace GoTiengViet
             set
             {
                 // Unlike the compound option, this does not load the dictionary; the single-word
-                // check uses SpellingDictionary.
+                // check uses WordList.
                 correctMisspelledSingleWord = value;
                
             }
@@ -464,8 +464,8 @@ namespace GoTiengViet
         {
             if (workingWord == null) return;
 
-            // The word's Buffer is what is added to letters; GetLastFlushedWord removes the same
-            // Buffer length, so the two must use the same text.
+            // The word's Letters is what is added to letters; GetLastFlushedWord removes the same
+            // Letters length, so the two must use the same text.
             letters.Append(workingWord.Letters.ToString());
             flushedWords.Add(workingWord);
             workingWord = null;
@@ -474,7 +474,7 @@ namespace GoTiengViet
 
         /// <summary>
         /// Inverse of FlushCurrentWord: moves the last flushed word back to workingWord and cuts
-        /// its Buffer off letters. Does nothing when no word is flushed.
+        /// its Letters off letters. Does nothing when no word is flushed.
         /// </summary>
         private void GetLastFlushedWord()
         {
@@ -502,7 +502,7 @@ namespace GoTiengViet
 
         /// <summary>
         /// Strips the common prefix so only the changed tail is replaced. Example: "than" and
-        /// "thân" share "th" (index 2), giving UndoKey "an" and UndoValue "ân". An index of 0 keeps
+        /// "thân" share "th" (index 2), giving FirstValue "an" and SecondValue "ân". An index of 0 keeps
         /// both strings whole.
         /// </summary>
         private void CreateUndo(string replace, string by)
@@ -1215,8 +1215,8 @@ namespace GoTiengViet
         }
 
         /// <summary>
-        /// Turns a shortcut initial (f, j, w) into ph, gi or qu only when the composer reports the
-        /// spelling with the first front vowel as a mistake.
+        /// Turns a shortcut initial (f, j, w) into ph, gi or qu only when the composer accepts the
+        /// spelling with the middle vowel.
         /// </summary>
         private void AutoCorrectInitialSyllable(Syllable currentWord)
         {
@@ -1232,7 +1232,7 @@ namespace GoTiengViet
 
         /// <summary>
         /// Same for a shortcut final (g, h, k) into ng, nh or ch, checked with the initial and
-        /// first front vowel.
+        /// middle vowel.
         /// </summary>
         private void AutoCorrectFinalSyllable(Syllable currentWord)
         {
@@ -1327,7 +1327,7 @@ namespace GoTiengViet
         /// previous word has no letters past a valid syllable. The word before them is checked first; if "prevPrev
         /// prev" is a known compound, prev is left alone. Otherwise, if "prev current" is not
         /// known, one swap of initial, then final, then tone is tried, and the first that works is
-        /// kept. If no compound fix is made, a single word that is not in SpellingDictionary gets a
+        /// kept. If no compound fix is made, a single word that is not in WordList gets a
         /// substitution of initial, then final, then tone.
         /// </summary>
         private void AutoCorrectCompoundWord(Syllable currentWord, Syllable prevWord)
@@ -1445,7 +1445,7 @@ namespace GoTiengViet
         }
 
         /// <summary>
-        /// Same three tries for the Hoi&lt;-&gt;Nga tone on each word's first front vowel. b1 and
+        /// Same three tries for the Hoi&lt;-&gt;Nga tone on each word's toned vowel. b1 and
         /// b2 are only filled when their tone is in the list, and the last test needs both filled.
         /// </summary>
         private bool SwapTone(Syllable prevWord)
@@ -1485,7 +1485,7 @@ namespace GoTiengViet
         }
 
         /// <summary>
-        /// Swaps a confused initial only if the fixed word is in SpellingDictionary. Example:
+        /// Swaps a confused initial only if the fixed word is in WordList. Example:
         /// "sinh" with s at index 0 is tried as "xinh".
         /// </summary>
         private bool SubstituteInitialSyllable(Syllable currentWord)
