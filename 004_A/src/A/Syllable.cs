@@ -105,7 +105,7 @@ namespace A
                 }
                 else
                 {
-                    initial = Syllable.TakeWhile(rest, new Func<char, bool>(VietnameseChars.IsConsonant));
+                    initial = Syllable.TakeWhile(rest, VietnameseChars.IsConsonant);
                 }
                 if (initial.Length > 0)
                 {
@@ -148,7 +148,7 @@ namespace A
                     rest = this.GetMiddle() + rest;
                 }
                 this.middleLength = 0;
-                middle = Syllable.TakeWhile(rest, new Func<char, bool>(VietnameseChars.IsVowel));
+                middle = Syllable.TakeWhile(rest, VietnameseChars.IsVowel);
                 if (middle.Length > 0)
                 {
                     if (middle.Length > 1 && middle[0] == 'i' && initial == "g" && this.rules.IsInitial("gi"))
@@ -171,11 +171,11 @@ namespace A
                         Func<string, string, bool> isValidMiddle;
                         if (hasMarks)
                         {
-                            isValidMiddle = new Func<string, string, bool>(this.rules.CanCombineInitialVowel);
+                            isValidMiddle = this.rules.CanCombineInitialVowel;
                         }
                         else
                         {
-                            isValidMiddle = new Func<string, string, bool>(this.rules.CanCombineInitialStrippedVowel);
+                            isValidMiddle = this.rules.CanCombineInitialStrippedVowel;
                         }
                         if (isValidMiddle(initial, middle))
                         {
@@ -199,11 +199,11 @@ namespace A
                         Func<string, bool> isValidAlone;
                         if (hasMarks)
                         {
-                            isValidAlone = new Func<string, bool>(this.rules.IsVowel);
+                            isValidAlone = this.rules.IsVowel;
                         }
                         else
                         {
-                            isValidAlone = new Func<string, bool>(this.rules.IsStrippedVowel);
+                            isValidAlone = this.rules.IsStrippedVowel;
                         }
                         if (isValidAlone(middle))
                         {
@@ -264,7 +264,7 @@ namespace A
                     rest = this.GetFinal() + rest;
                 }
                 this.finalLength = 0;
-                string finalPart = Syllable.TakeWhile(rest, new Func<char, bool>(VietnameseChars.IsConsonant));
+                string finalPart = Syllable.TakeWhile(rest, VietnameseChars.IsConsonant);
                 if (finalPart.Length > 0)
                 {
                     if (hasMarks)
