@@ -398,8 +398,7 @@ namespace A
             string currentMiddle;
             if (VietnameseChars.IsPlainVowel(this.pendingLower))
             {
-                Choice currentRegion = this.region;
-                switch (currentRegion)
+                switch (this.region)
                 {
                     case Choice.First:
                         if (this.InitialLength == 1 && this.LowerLetters[0] == 'q' && this.pendingLower == 'u')
@@ -547,8 +546,7 @@ namespace A
             }
             else
             {
-                Choice currentRegion = this.region;
-                switch (currentRegion)
+                switch (this.region)
                 {
                     case Choice.First:
                         if (this.InitialLength == 0 && this.pendingLower == 'q')
@@ -725,10 +723,8 @@ namespace A
         {
             int start = this.InitialLength + this.MiddleLength;
             string oldFinal = this.Letters.ToString(start, this.Letters.Length - start);
-            int lettersLength = this.FinalLength;
-            this.Letters.Remove(this.Letters.Length - lettersLength, lettersLength);
-            int lowerLength = this.FinalLength;
-            this.LowerLetters.Remove(this.LowerLetters.Length - lowerLength, lowerLength);
+            this.Letters.Remove(this.Letters.Length - this.FinalLength, this.FinalLength);
+            this.LowerLetters.Remove(this.LowerLetters.Length - this.FinalLength, this.FinalLength);
             this.LowerLetters.Append(finalPart);
             if (this.Letters.ToString().IsAllUpper())
             {
@@ -1440,10 +1436,8 @@ namespace A
 
         public void RemoveInvalid()
         {
-            int lettersCount = this.InvalidLength;
-            this.Letters.Remove(this.Letters.Length - lettersCount, lettersCount);
-            int lowerCount = this.InvalidLength;
-            this.LowerLetters.Remove(this.LowerLetters.Length - lowerCount, lowerCount);
+            this.Letters.Remove(this.Letters.Length - this.InvalidLength, this.InvalidLength);
+            this.LowerLetters.Remove(this.LowerLetters.Length - this.InvalidLength, this.InvalidLength);
             this.invalidLength = 0;
         }
 
@@ -1462,14 +1456,8 @@ namespace A
 
         private static Dictionary<string, string> CreateMap(string keys, string values)
         {
-            string[] keyParts = keys.Split(new char[]
-            {
-                ' '
-            });
-            string[] valueParts = values.Split(new char[]
-            {
-                ' '
-            });
+            string[] keyParts = keys.Split(' ');
+            string[] valueParts = values.Split(' ');
             Dictionary<string, string> map = new Dictionary<string, string>(keyParts.Length);
             for (int index = 0; index < keyParts.Length; index++)
             {
