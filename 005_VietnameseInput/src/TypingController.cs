@@ -373,7 +373,7 @@ namespace VietnameseInput
                     // With a code map a single typed character may take several output characters,
                     // so the count is taken from the mapped form; the Backspace key itself removes
                     // one, so only the remaining deleteCount - 1 are sent.
-                    int deleteCount = UP.eo(CodeMap, _inputProcessor.MacroContext.FirstValue);
+                    int deleteCount = CodeMapText.GetConvertedLength(CodeMap, _inputProcessor.MacroContext.FirstValue);
                     if (deleteCount > 1)
                         _systemInputService.SendText(deleteCount - 1, null, 0);
                     _inputProcessor.MacroContext.Reset();
@@ -392,11 +392,11 @@ namespace VietnameseInput
             {
                 if (result.FirstValue != null)
                 {
-                    deleteCount = UP.eo(CodeMap, result.FirstValue);
+                    deleteCount = CodeMapText.GetConvertedLength(CodeMap, result.FirstValue);
                 }
                 if (result.SecondValue != null)
                 {
-                    insertText = UP.A(CodeMap, result.SecondValue);
+                    insertText = CodeMapText.Convert(CodeMap, result.SecondValue);
                 }
             }
         }

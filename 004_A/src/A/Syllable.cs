@@ -105,7 +105,7 @@ namespace A
                 }
                 else
                 {
-                    initial = Syllable.TakeWhile(rest, new Func<char, bool>(VietnameseChars.IsConsonant));
+                    initial = Syllable.TakeWhile(rest, VietnameseChars.IsConsonant);
                 }
                 if (initial.Length > 0)
                 {
@@ -148,7 +148,7 @@ namespace A
                     rest = this.GetMiddle() + rest;
                 }
                 this.middleLength = 0;
-                middle = Syllable.TakeWhile(rest, new Func<char, bool>(VietnameseChars.IsVowel));
+                middle = Syllable.TakeWhile(rest, VietnameseChars.IsVowel);
                 if (middle.Length > 0)
                 {
                     if (middle.Length > 1 && middle[0] == 'i' && initial == "g" && this.rules.IsInitial("gi"))
@@ -171,11 +171,11 @@ namespace A
                         Func<string, string, bool> isValidMiddle;
                         if (hasMarks)
                         {
-                            isValidMiddle = new Func<string, string, bool>(this.rules.CanCombineInitialVowel);
+                            isValidMiddle = this.rules.CanCombineInitialVowel;
                         }
                         else
                         {
-                            isValidMiddle = new Func<string, string, bool>(this.rules.CanCombineInitialStrippedVowel);
+                            isValidMiddle = this.rules.CanCombineInitialStrippedVowel;
                         }
                         if (isValidMiddle(initial, middle))
                         {
@@ -199,11 +199,11 @@ namespace A
                         Func<string, bool> isValidAlone;
                         if (hasMarks)
                         {
-                            isValidAlone = new Func<string, bool>(this.rules.IsVowel);
+                            isValidAlone = this.rules.IsVowel;
                         }
                         else
                         {
-                            isValidAlone = new Func<string, bool>(this.rules.IsStrippedVowel);
+                            isValidAlone = this.rules.IsStrippedVowel;
                         }
                         if (isValidAlone(middle))
                         {
@@ -264,7 +264,7 @@ namespace A
                     rest = this.GetFinal() + rest;
                 }
                 this.finalLength = 0;
-                string finalPart = Syllable.TakeWhile(rest, new Func<char, bool>(VietnameseChars.IsConsonant));
+                string finalPart = Syllable.TakeWhile(rest, VietnameseChars.IsConsonant);
                 if (finalPart.Length > 0)
                 {
                     if (hasMarks)
@@ -398,8 +398,7 @@ namespace A
             string currentMiddle;
             if (VietnameseChars.IsPlainVowel(this.pendingLower))
             {
-                Choice currentRegion = this.region;
-                switch (currentRegion)
+                switch (this.region)
                 {
                     case Choice.First:
                         if (this.InitialLength == 1 && this.LowerLetters[0] == 'q' && this.pendingLower == 'u')
@@ -547,8 +546,7 @@ namespace A
             }
             else
             {
-                Choice currentRegion = this.region;
-                switch (currentRegion)
+                switch (this.region)
                 {
                     case Choice.First:
                         if (this.InitialLength == 0 && this.pendingLower == 'q')
@@ -725,10 +723,8 @@ namespace A
         {
             int start = this.InitialLength + this.MiddleLength;
             string oldFinal = this.Letters.ToString(start, this.Letters.Length - start);
-            int lettersLength = this.FinalLength;
-            this.Letters.Remove(this.Letters.Length - lettersLength, lettersLength);
-            int lowerLength = this.FinalLength;
-            this.LowerLetters.Remove(this.LowerLetters.Length - lowerLength, lowerLength);
+            this.Letters.Remove(this.Letters.Length - this.FinalLength, this.FinalLength);
+            this.LowerLetters.Remove(this.LowerLetters.Length - this.FinalLength, this.FinalLength);
             this.LowerLetters.Append(finalPart);
             if (this.Letters.ToString().IsAllUpper())
             {
@@ -1440,10 +1436,8 @@ namespace A
 
         public void RemoveInvalid()
         {
-            int lettersCount = this.InvalidLength;
-            this.Letters.Remove(this.Letters.Length - lettersCount, lettersCount);
-            int lowerCount = this.InvalidLength;
-            this.LowerLetters.Remove(this.LowerLetters.Length - lowerCount, lowerCount);
+            this.Letters.Remove(this.Letters.Length - this.InvalidLength, this.InvalidLength);
+            this.LowerLetters.Remove(this.LowerLetters.Length - this.InvalidLength, this.InvalidLength);
             this.invalidLength = 0;
         }
 
@@ -1462,14 +1456,8 @@ namespace A
 
         private static Dictionary<string, string> CreateMap(string keys, string values)
         {
-            string[] keyParts = keys.Split(new char[]
-            {
-                ' '
-            });
-            string[] valueParts = values.Split(new char[]
-            {
-                ' '
-            });
+            string[] keyParts = keys.Split(' ');
+            string[] valueParts = values.Split(' ');
             Dictionary<string, string> map = new Dictionary<string, string>(keyParts.Length);
             for (int index = 0; index < keyParts.Length; index++)
             {

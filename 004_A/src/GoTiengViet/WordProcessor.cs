@@ -12,9 +12,9 @@ namespace GoTiengViet
 {
     /// <summary>
     /// Turns keystrokes into syllables and keeps the typed text as three parts: letters (flushed
-    /// words plus non-letter runs), flushedWords (finished syllables whose Buffer text sits at the
+    /// words plus non-letter runs), flushedWords (finished syllables whose Letters text sits at the
     /// end of letters, in order) and workingWord (the syllable being typed, not yet in letters).
-    /// Each change that the display must apply is written to MacroContext.UndoKey / UndoValue as
+    /// Each change that the display must apply is written to MacroContext.FirstValue / SecondValue as
     /// "replace this tail with that".
     /// </summary>
     public sealed class WordProcessor
@@ -43,10 +43,10 @@ namespace GoTiengViet
         private int workingDigitsLength;                                            // Chiều dài của các ký số đang gõ dở
         private bool canAcceptInput = false;
         /// <summary>
-        /// Set when a ResetToDictKeyInput key is pressed once; the next key is then appended as a
+        /// Set when a Thoat key is pressed once; the next key is then appended as a
         /// plain letter instead of being taken as a command.
         /// </summary>
-        private bool isConsecutiveViolation;
+        private bool isEscapePending;
 
         // Autocorrect
 
@@ -146,7 +146,7 @@ namespace GoTiengViet
         private bool isAdvancedMacroEnabled;
         private bool correctMisspelledCompoundWord;
         private bool correctMisspelledSingleWord;
-        private bool autoAddDot;
+        private bool autoAddAcute;
         private bool isMacroEnabled;
         private Dictionary<char, KeyFunctionValue> keyMapping;
         private readonly DictionaryLoader dictionaryLoader;
@@ -340,7 +340,7 @@ namespace GoTiengViet
             set
             {
                 // Unlike the compound option, this does not load the dictionary; the single-word
-                // check uses SpellingDictionary.
+                // check uses WordList.
                 correctMisspelledSingleWord = value;
                
             }
@@ -350,8 +350,8 @@ namespace GoTiengViet
         [Description("Tự động thêm dấu Sắc vào những từ có phụ âm cuối là: c ch p t")]
         public bool TuThemDauSac
         {
-            get { return autoAddDot; }
-            set { autoAddDot = value; }
+            get { return autoAddAcute; }
+            set { autoAddAcute = value; }
         }
 
         public bool IsMacroEnabled
@@ -394,16 +394,16 @@ namespace GoTiengViet
         /// </summary>
         public string ToString(bool withWorkingWord)
         {
-            var lastReplaceCount = letters.ToString();
+            var fullText = letters.ToString();
             if (workingWord == null)
             {
                 if (withWorkingWord)
-                    lastReplaceCount = lastReplaceCount.Remove(lastReplaceCount.Length - workingDigitsLength);
+                    fullText = fullText.Remove(fullText.Length - workingDigitsLength);
             }
             else
-                lastReplaceCount += workingWord.ToString();
+                fullText += workingWord.ToString();
 
-            return lastReplaceCount;
+            return fullText;
         }
 
         public string ToContentString()
@@ -464,8 +464,8 @@ namespace GoTiengViet
         {
             if (workingWord == null) return;
 
-            // The word's Buffer is what is added to letters; GetLastFlushedWord removes the same
-            // Buffer length, so the two must use the same text.
+            // The word's Letters is what is added to letters; GetLastFlushedWord removes the same
+            // Letters length, so the two must use the same text.
             letters.Append(workingWord.Letters.ToString());
             flushedWords.Add(workingWord);
             workingWord = null;
@@ -474,7 +474,7 @@ namespace GoTiengViet
 
         /// <summary>
         /// Inverse of FlushCurrentWord: moves the last flushed word back to workingWord and cuts
-        /// its Buffer off letters. Does nothing when no word is flushed.
+        /// its Letters off letters. Does nothing when no word is flushed.
         /// </summary>
         private void GetLastFlushedWord()
         {
@@ -502,7 +502,7 @@ namespace GoTiengViet
 
         /// <summary>
         /// Strips the common prefix so only the changed tail is replaced. Example: "than" and
-        /// "thân" share "th" (index 2), giving UndoKey "an" and UndoValue "ân". An index of 0 keeps
+        /// "thân" share "th" (index 2), giving FirstValue "an" and SecondValue "ân". An index of 0 keeps
         /// both strings whole.
         /// </summary>
         private void CreateUndo(string replace, string by)
@@ -603,8 +603,8 @@ namespace GoTiengViet
         {
             while (undoMacroStack.Count > 0)
             {
-                var lastUndoMacroInfo = undoMacroStack.Pop();
-                var by = lastUndoMacroInfo.By;
+                var lastUndoRule = undoMacroStack.Pop();
+                var by = lastUndoRule.By;
                 // When the expansion ends in a letter or digit, the characters typed after it are
                 // carried over so they are not lost.
                 var isLetterOrDigit = char.IsLetterOrDigit(by[by.Length - 1]);
@@ -614,14 +614,14 @@ namespace GoTiengViet
                     string value;
                     if (isLetterOrDigit)
                     {
-                        var tmp = letters.ToString(letters.Length - workingDigitsLength, workingDigitsLength);
-                        key = by + tmp;
-                        value = lastUndoMacroInfo.Replace + tmp;
+                        var trailingDigits = letters.ToString(letters.Length - workingDigitsLength, workingDigitsLength);
+                        key = by + trailingDigits;
+                        value = lastUndoRule.Replace + trailingDigits;
                     }
                     else
                     {
                         key = by;
-                        value = lastUndoMacroInfo.Replace;
+                        value = lastUndoRule.Replace;
                     }
                     CreateUndo(key, value);
                     RemoveCurrentLetters(key.Length);
@@ -639,15 +639,15 @@ namespace GoTiengViet
                     var cur = flushedWords[flushedWords.Count - 1];
                     var workingDigits = letters.ToString(letters.Length - workingDigitsLength, workingDigitsLength);
                     var replace = cur + workingDigits;
-                    var tmp = lastRestoringWord.InvalidLength > 0 || lastRestoringWord.IsChuCaiDauHopLe();
-                    var by = tmp ? lastRestoringWord.GetText() : lastRestoringWord + workingDigits;
+                    var keepAsWorkingWord = lastRestoringWord.InvalidLength > 0 || lastRestoringWord.IsChuCaiDauHopLe();
+                    var by = keepAsWorkingWord ? lastRestoringWord.GetText() : lastRestoringWord + workingDigits;
                     CreateUndo(replace, by);
                     var removeLength = replace.Length;
                     letters.Remove(letters.Length - removeLength, removeLength);
                     if (flushedWords.Count > 0)
                         flushedWords.RemoveAt(flushedWords.Count - 1);
 
-                    if (tmp)
+                    if (keepAsWorkingWord)
                     {
                         workingDigitsLength = 0;
                         workingWord = lastRestoringWord;
@@ -857,19 +857,19 @@ namespace GoTiengViet
             var result = false;
             if (workingWord == null)
             {
-                bool treatLikeVietnameseSybmol;
+                bool treatLikeVietnameseSymbol;
                 if (!isControlKeyPressed && KeyMap.ContainsKey(lower))
                 {
                     var keySetting = KeyMap[lower];
                     // A mapped key that produces a string or one of the UOA_ƯƠĂ__Ư.._ƯƠ vowel
                     // functions starts a word even though it may not be a letter.
-                    treatLikeVietnameseSybmol = keySetting.UseStringValue ||
-                                                ((int)keySetting.BasicKeyFunction >= (int)BasicKeyFunction.UOA_ƯƠĂ__Ư &&
-                                                 (int)keySetting.BasicKeyFunction <= (int)BasicKeyFunction._ƯƠ);
+                    treatLikeVietnameseSymbol = keySetting.UseStringValue ||
+                                                (keySetting.BasicKeyFunction >= BasicKeyFunction.UOA_ƯƠĂ__Ư &&
+                                                 keySetting.BasicKeyFunction <= BasicKeyFunction._ƯƠ);
                 }
                 else
-                    treatLikeVietnameseSybmol = false;
-                if (treatLikeVietnameseSybmol)
+                    treatLikeVietnameseSymbol = false;
+                if (treatLikeVietnameseSymbol)
                 {
                     StartNewWord();
                     workingWord.SetPending(key, lower);
@@ -902,25 +902,25 @@ namespace GoTiengViet
             }
             else if (!KeyMap.ContainsKey(lower))
             {
-                isConsecutiveViolation = false;
+                isEscapePending = false;
                 result = Append(key, lower);
             }
             else if (!isControlKeyPressed && !KeyMap[lower].UseStringValue && KeyMap[lower].BasicKeyFunction == BasicKeyFunction.Thoat)
             {
-                if (isConsecutiveViolation)
+                if (isEscapePending)
                 {
-                    isConsecutiveViolation = false;
+                    isEscapePending = false;
                     result = Append(key, lower);
                 }
                 else
                 {
-                    isConsecutiveViolation = true;
+                    isEscapePending = true;
                     return true;
                 }
             }
-            else if (isConsecutiveViolation)
+            else if (isEscapePending)
             {
-                isConsecutiveViolation = false;
+                isEscapePending = false;
                 result = Append(key, lower);
             }
             else
@@ -1037,9 +1037,9 @@ namespace GoTiengViet
             if (dataItem.UseStringValue)
                 return workingWord.TryAppend(dataItem.StringValue);
             var basicFunc = dataItem.BasicKeyFunction;
-            if ((int)basicFunc >= (int)BasicKeyFunction.DauSac &&
-                (int)basicFunc <= (int)BasicKeyFunction.DauNang)
-                return workingWord.ApplyTone((Tone)((int)basicFunc - (int)BasicKeyFunction.DauSac));
+            if (basicFunc >= BasicKeyFunction.DauSac &&
+                basicFunc <= BasicKeyFunction.DauNang)
+                return workingWord.ApplyTone((Tone)(basicFunc - BasicKeyFunction.DauSac));
             switch (basicFunc)
             {
                 case BasicKeyFunction.XoaDauThanh:
@@ -1127,20 +1127,20 @@ namespace GoTiengViet
                 // matches it is taken back, so the correction steps below still see it as
                 // workingWord.
                 FlushCurrentWord();
-                var macroInfo = GetMacro();
-                if (macroInfo == null)
+                var matchedMacro = GetMacro();
+                if (matchedMacro == null)
                 {
                     if (workingDigitsLength == 0)
                         GetLastFlushedWord();
                 }
                 else
                 {
-                    macroInfo.By = NormalizeString(macroInfo.By);
-                    undoMacroStack.Push(macroInfo);
-                    CreateUndo(macroInfo.Replace, macroInfo.By);
-                    RemoveCurrentLetters(macroInfo.Replace.Length);
+                    matchedMacro.By = NormalizeString(matchedMacro.By);
+                    undoMacroStack.Push(matchedMacro);
+                    CreateUndo(matchedMacro.Replace, matchedMacro.By);
+                    RemoveCurrentLetters(matchedMacro.Replace.Length);
 
-                    ProcessString(macroInfo.By);
+                    ProcessString(matchedMacro.By);
                     // A blocked Space (or 0) ends here; the shortcut text already carries its own
                     // characters.
                     if ((c == 0 || c == ' ') && ChanPhimKhiGoTat) result = true;
@@ -1215,8 +1215,8 @@ namespace GoTiengViet
         }
 
         /// <summary>
-        /// Turns a shortcut initial (f, j, w) into ph, gi or qu only when the composer reports the
-        /// spelling with the first front vowel as a mistake.
+        /// Turns a shortcut initial (f, j, w) into ph, gi or qu only when the composer accepts the
+        /// spelling with the middle vowel.
         /// </summary>
         private void AutoCorrectInitialSyllable(Syllable currentWord)
         {
@@ -1232,7 +1232,7 @@ namespace GoTiengViet
 
         /// <summary>
         /// Same for a shortcut final (g, h, k) into ng, nh or ch, checked with the initial and
-        /// first front vowel.
+        /// middle vowel.
         /// </summary>
         private void AutoCorrectFinalSyllable(Syllable currentWord)
         {
@@ -1319,8 +1319,7 @@ namespace GoTiengViet
 
         private Syllable CreateSyllable(string s)
         {
-            var syllableProcessor = new Syllable(SyllableComposer, s) { UseAlternativeTonePlacing = UseAlternativeTonePlacing };
-            return syllableProcessor;
+            return new Syllable(SyllableComposer, s) { UseAlternativeTonePlacing = UseAlternativeTonePlacing };
         }
 
         /// <summary>
@@ -1328,7 +1327,7 @@ namespace GoTiengViet
         /// previous word has no letters past a valid syllable. The word before them is checked first; if "prevPrev
         /// prev" is a known compound, prev is left alone. Otherwise, if "prev current" is not
         /// known, one swap of initial, then final, then tone is tried, and the first that works is
-        /// kept. If no compound fix is made, a single word that is not in SpellingDictionary gets a
+        /// kept. If no compound fix is made, a single word that is not in WordList gets a
         /// substitution of initial, then final, then tone.
         /// </summary>
         private void AutoCorrectCompoundWord(Syllable currentWord, Syllable prevWord)
@@ -1446,7 +1445,7 @@ namespace GoTiengViet
         }
 
         /// <summary>
-        /// Same three tries for the Hoi&lt;-&gt;Nga tone on each word's first front vowel. b1 and
+        /// Same three tries for the Hoi&lt;-&gt;Nga tone on each word's toned vowel. b1 and
         /// b2 are only filled when their tone is in the list, and the last test needs both filled.
         /// </summary>
         private bool SwapTone(Syllable prevWord)
@@ -1486,7 +1485,7 @@ namespace GoTiengViet
         }
 
         /// <summary>
-        /// Swaps a confused initial only if the fixed word is in SpellingDictionary. Example:
+        /// Swaps a confused initial only if the fixed word is in WordList. Example:
         /// "sinh" with s at index 0 is tried as "xinh".
         /// </summary>
         private bool SubstituteInitialSyllable(Syllable currentWord)
@@ -1577,15 +1576,15 @@ namespace GoTiengViet
             if (findString != null)
             {
                 var line = -1;
-                var byAfterFixNew = new ReplaceRule(findString, UseDynamicMacros(by, ref line));
-                undoMacroStack.Push(byAfterFixNew);
+                var expandedRule = new ReplaceRule(findString, UseDynamicMacros(by, ref line));
+                undoMacroStack.Push(expandedRule);
 
-                CreateUndo(byAfterFixNew.Replace, byAfterFixNew.By);
-                RemoveCurrentLetters(byAfterFixNew.Replace.Length);
-                ProcessString(byAfterFixNew.By);
+                CreateUndo(expandedRule.Replace, expandedRule.By);
+                RemoveCurrentLetters(expandedRule.Replace.Length);
+                ProcessString(expandedRule.By);
                 // Example: By "ab\r\ncd" with the %| mark at 2 gives 6 - 2 - 1 = 3 characters
                 // after the mark, not counting '\r'.
-                if (line >= 0) macroContext.Count = byAfterFixNew.By.Length - line - byAfterFixNew.By.Substring(line).CountOf('\r');
+                if (line >= 0) macroContext.Count = expandedRule.By.Length - line - expandedRule.By.Substring(line).CountOf('\r');
                 return true;
             }
             if (workingDigitsLength == 0)
