@@ -6,16 +6,6 @@ using System.Reflection;
 namespace GoTiengViet.WPF.ViewModels
 {
     /// <summary>
-    /// Sounds played by IMessageBeepService; adding a value needs a matching case there or Play
-    /// throws.
-    /// </summary>
-    public enum BeepSound
-    {
-        Exclamation,
-        Beep
-    }
-
-    /// <summary>
     /// A base ViewModel that fires Property Changed events as needed
     /// </summary>
     public abstract class ViewModelBase : INotifyPropertyChanged 

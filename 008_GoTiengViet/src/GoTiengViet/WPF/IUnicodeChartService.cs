@@ -1,0 +1,7 @@
+namespace GoTiengViet.WPF
+{
+    public interface IUnicodeChartService
+    {
+        void Open(object o);
+    }
+}
