@@ -82,12 +82,12 @@ namespace Tests.App
 		[Fact]
 		public void MacrosAreKeptInGoTat()
 		{
-			Config macros = new Config(folder);
+			MacroFileStore macros = new MacroFileStore(folder);
 			Assert.Empty(macros.GetMacros());
 			macros.SetMacros(new[] { new ReplaceRule("vn", "Việt Nam"), new ReplaceRule("hn", "Hà Nội") });
 			File.AppendAllText(Path.Combine(folder.Folder, "GoTat.txt"), "no tab here\n");
 
-			ReplaceRule[] read = new Config(folder).GetMacros();
+			ReplaceRule[] read = new MacroFileStore(folder).GetMacros();
 			Assert.Equal(2, read.Length);
 			Assert.Equal("vn", read[0].Replace);
 			Assert.Equal("Hà Nội", read[1].By);
@@ -108,7 +108,7 @@ namespace Tests.App
 			});
 			KeyMapRepository reread = new KeyMapRepository(folder);
 			Assert.Contains("Telex v1.2", reread.GetKeyMapNames());
-			Assert.Equal(new[] { "Telex v1.2", "VNI" }, reread.GetKeyMapNamesEnumerable());
+			Assert.Equal(new[] { "Telex v1.2", "VNI" }, reread.GetCustomKeyMapNames());
 			Assert.False(reread.GetKeyMap("VNI").ContainsKey('x'));
 			Assert.Equal(GoTiengViet.Core.BasicKeyFunction.DauSac, BasicKeyFunction(reread.GetKeyMap("Telex v1.2"), 'q'));
 		}

@@ -22,7 +22,7 @@ namespace GoTiengViet.ViewModels
     {
         private bool isExpanded;
         private int selectedItemIndex;
-        private bool isOpenOnCaret;
+        private bool isAtSavedLocation;
         private Rect suggestionRectInLayout;
         private Point? suggestionPopupHideLocation;
         private System.Windows.Controls.Primitives.Popup suggestionPopup;
@@ -31,7 +31,7 @@ namespace GoTiengViet.ViewModels
         private double opacity;
         private string[] items;
         private bool isAllowMoving;
-        private SpeedDescription[] suggestionResultModes;
+        private SuggestionResultMode[] suggestionResultModes;
         private ICommand expandCollapseCommand;
 
         public PopupWindowViewModel()
@@ -41,9 +41,9 @@ namespace GoTiengViet.ViewModels
             // A value of 0 stands for showing all results.
             SuggestionResultModes = new[]
                                     {
-                                        new SpeedDescription(12),
-                                        new SpeedDescription(24, "24 (khuyên)"),
-                                        new SpeedDescription(0, "Tất cả"),
+                                        new SuggestionResultMode(12),
+                                        new SuggestionResultMode(24, "24 (khuyên)"),
+                                        new SuggestionResultMode(0, "Tất cả"),
                                     };
             ExpandCollapseCommand = new Microsoft.Expression.Interactivity.Core.ActionCommand(ExpandCollapse);
         }
@@ -166,7 +166,7 @@ namespace GoTiengViet.ViewModels
             }
         }
 
-        public SpeedDescription[] SuggestionResultModes
+        public SuggestionResultMode[] SuggestionResultModes
         {
             get { return suggestionResultModes; }
             private set
@@ -239,9 +239,9 @@ namespace GoTiengViet.ViewModels
                 var rect = GetCaretLocation();
                 // On the first caret placement after a fallback, the fallback position is saved
                 // for later use.
-                if (isOpenOnCaret)
+                if (isAtSavedLocation)
                 {
-                    isOpenOnCaret = false;
+                    isAtSavedLocation = false;
 
                     suggestionPopupHideLocation = PopupLocation;
                 }
@@ -322,9 +322,9 @@ namespace GoTiengViet.ViewModels
             {
                 // The fallback happens only once per run of failures; later failures keep the
                 // popup where it already is.
-                if (!isOpenOnCaret)
+                if (!isAtSavedLocation)
                 {
-                    isOpenOnCaret = true;
+                    isAtSavedLocation = true;
 
                     ShowAtLastPosition();
                 }
@@ -420,7 +420,7 @@ namespace GoTiengViet.ViewModels
 
         public int GetSuggestionIndex(int hotKeyIndex)
         {
-            return suggestionControl.IncreaseSelection(hotKeyIndex);
+            return suggestionControl.OffsetFromSelection(hotKeyIndex);
         }
 
         public void MoveUp()
@@ -481,7 +481,7 @@ namespace GoTiengViet.ViewModels
             {
                 // Hot key labels are turned into item indexes by the control; an index past the
                 // item count, for a key with no item, is dropped.
-                var index = suggestionControl.IncreaseSelection(Array.IndexOf(HotKeys, e.Suggestion));
+                var index = suggestionControl.OffsetFromSelection(Array.IndexOf(HotKeys, e.Suggestion));
                 if (index < Items.Length)
                 {
                     IndexSelected(this, new SuggestionIndexEventArgs(index));

@@ -67,8 +67,8 @@ namespace InputMethod.Presentation
             this._container.RegisterType<NotifyIconWindow>(new ContainerControlledLifetimeManager());
             this._container.RegisterFactory<IMessageNotifier>(c => c.Resolve<NotifyIconWindow>());
             this._container.RegisterFactory<IInputModeSetter>(c => c.Resolve<NotifyIconWindow>());
-            this._container.RegisterType<PopupWindow>(new ContainerControlledLifetimeManager());
-            this._container.RegisterFactory<IMainWindowController>(c => c.Resolve<PopupWindow>());
+            this._container.RegisterType<MainWindowController>(new ContainerControlledLifetimeManager());
+            this._container.RegisterFactory<IMainWindowController>(c => c.Resolve<MainWindowController>());
             this._container.RegisterType<IMacroEditorLauncher, GoTatWindowService>(new ContainerControlledLifetimeManager());
             this._container.RegisterType<IKeyMapManagerLauncher, KeyMapManagerLauncher>(new ContainerControlledLifetimeManager());
             this._container.RegisterType<ICodeMapConverterLauncher, CodeMapConverterLauncher>(new ContainerControlledLifetimeManager());
@@ -87,7 +87,7 @@ namespace InputMethod.Presentation
             this._container.RegisterType<ISuggestionService, SuggestionService>(new ContainerControlledLifetimeManager());
             this._container.RegisterType<TypingController>(new ContainerControlledLifetimeManager());
             this._container.RegisterType<IKeyMapStore, KeyMapRepository>(new ContainerControlledLifetimeManager());
-            this._container.RegisterType<IMacroStore, Config>(new ContainerControlledLifetimeManager());
+            this._container.RegisterType<IMacroStore, MacroFileStore>(new ContainerControlledLifetimeManager());
             this._container.RegisterType<MainViewModel>(new ContainerControlledLifetimeManager());
             this._container.RegisterInstance(typeof(IIconSource), ApplicationIcon.Load(), new ContainerControlledLifetimeManager());
             this._container.RegisterType<IShutdownService, ShutdownService>(new ContainerControlledLifetimeManager());
@@ -95,7 +95,7 @@ namespace InputMethod.Presentation
             this._container.RegisterType<IProcessWatcher, ProcessWatcher>(new ContainerControlledLifetimeManager());
             this._container.RegisterType<OptionsStorage>(new ContainerControlledLifetimeManager());
 
-            var mainWindows = this._container.Resolve<PopupWindow>();
+            var mainWindows = this._container.Resolve<MainWindowController>();
             var mainWindowViewModel = this._container.Resolve<MainViewModel>();
             mainWindows.DataContext = mainWindowViewModel;
             var notificationIcon = this._container.Resolve<NotifyIconWindow>();

@@ -13,6 +13,6 @@ namespace InputMethod.Presentation
 
         void SaveKeyMaps(Dictionary<string, Dictionary<char, A.KeyFunctionValue>> keyMaps);
 
-        IEnumerable<string> GetKeyMapNamesEnumerable();
+        IEnumerable<string> GetCustomKeyMapNames();
     }
 }

@@ -14,18 +14,18 @@ namespace InputMethod.Presentation
     /// </summary>
     public sealed class KeyMapRepository : IKeyMapStore
     {
-        private readonly IFolderProvider _objectStorageService;
+        private readonly IFolderProvider _folderProvider;
         private EditableKeyMappingStorage _keyMapStorage;
 
-        public KeyMapRepository(IFolderProvider objectStorageService)
+        public KeyMapRepository(IFolderProvider folderProvider)
         {
-            this._objectStorageService = objectStorageService;
+            this._folderProvider = folderProvider;
             this._keyMapStorage = GoTiengVietUtils.GetKeyMappingStorage(this.GetStorageFilePath());
         }
 
         private string GetStorageFilePath()
         {
-            var localPath = Path.Combine(this._objectStorageService.Folder, "KieuGo.ini");
+            var localPath = Path.Combine(this._folderProvider.Folder, "KieuGo.ini");
             return localPath;
         }
 
@@ -68,7 +68,7 @@ namespace InputMethod.Presentation
         /// <summary>
         /// Unlike GetKeyMapNames, this returns custom key maps only.
         /// </summary>
-        public IEnumerable<string> GetKeyMapNamesEnumerable()
+        public IEnumerable<string> GetCustomKeyMapNames()
         {
             return this._keyMapStorage.GetCustomInputMethodList();
         }

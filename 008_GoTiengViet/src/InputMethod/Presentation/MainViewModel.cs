@@ -318,7 +318,7 @@ namespace InputMethod.Presentation
         {
             // Only custom key map names (from the repository's custom list) are editable. The full
             // list is passed separately as the built-in choices.
-            var keymaps = this.ConvertKeyMapDictionaryToViewModel(this._keyMapService.GetKeyMapNamesEnumerable());
+            var keymaps = this.ConvertKeyMapDictionaryToViewModel(this._keyMapService.GetCustomKeyMapNames());
             var defaultKeyMaps = this.ConvertKeyMapDictionaryToViewModel(this._keyMapService.GetKeyMapNames());
 
             // On apply, the custom maps are saved and the active key map is looked up again. This

@@ -58,13 +58,13 @@ namespace GoTiengViet.WPF.Views
             base.OnMouseLeftButtonDown(e);
             // Drags only for presses outside border, so clicks on elements inside it keep their
             // normal behaviour.
-            if(IsMoveable && IsThisMyRoom(e.Source as FrameworkElement))
+            if(IsMoveable && IsOutsideCloseButton(e.Source as FrameworkElement))
             {
                 DragMove();
             }
         }
 
-        protected bool IsThisMyRoom(FrameworkElement source)
+        protected bool IsOutsideCloseButton(FrameworkElement source)
         {
             // True when the pressed element is not inside border; a content element, such as
             // inline text, gives null here and is never inside it.

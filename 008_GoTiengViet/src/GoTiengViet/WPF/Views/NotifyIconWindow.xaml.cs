@@ -23,7 +23,7 @@ namespace GoTiengViet.WPF.Views
         }
 
         /// <summary>
-        /// Forwards to the tray icon so view models can show notices through INotificationService
+        /// Forwards to the tray icon so view models can show notices through IMessageNotifier
         /// without a reference to this window.
         /// </summary>
         public void ShowBalloon(string title, string tip, BalloonIcon icon) {

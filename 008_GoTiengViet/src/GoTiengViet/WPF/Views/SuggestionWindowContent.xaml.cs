@@ -70,7 +70,7 @@ namespace GoTiengViet.WPF.Views
             listBox.SelectedIndex = 0;
         }
 
-        public int IncreaseSelection(int step)
+        public int OffsetFromSelection(int step)
         {
             // Only computes the target index. It neither applies nor bounds it, so callers pass it
             // to SetSelectedIndex.

@@ -10,11 +10,11 @@ namespace GoTiengViet.WPF
     /// <summary>
     /// Shorthand list stored as one tab-separated pair per line in GoTat.txt.
     /// </summary>
-    public sealed class Config : IMacroStore {
+    public sealed class MacroFileStore : IMacroStore {
 
         private readonly IFolderProvider env;
 
-        public Config(IFolderProvider env) {
+        public MacroFileStore(IFolderProvider env) {
             this.env = env;
         }
 

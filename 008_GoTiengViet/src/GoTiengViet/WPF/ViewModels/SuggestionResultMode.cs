@@ -3,9 +3,9 @@ namespace GoTiengViet.WPF.ViewModels
     /// <summary>
     /// Pairs a numeric value with the text shown for it.
     /// </summary>
-    public sealed class SpeedDescription
+    public sealed class SuggestionResultMode
     {
-        public SpeedDescription(int value, string description)
+        public SuggestionResultMode(int value, string description)
         {
             this.Value = value;
             this.Description = description;
@@ -14,7 +14,7 @@ namespace GoTiengViet.WPF.ViewModels
         /// <summary>
         /// The number itself becomes the label, e.g. 5 shows as "5".
         /// </summary>
-        public SpeedDescription(int value)
+        public SuggestionResultMode(int value)
         {
             this.Description = value.ToString();
             this.Value = value;

@@ -10,15 +10,15 @@ using GoTiengViet.Views;
 namespace GoTiengViet.WPF
 {
     /// <summary>
-    /// Shows the advanced options in a window that is created once, hidden rather than closed, and
-    /// brought back on the next Show.
+    /// Shows the main window, which is created once, hidden rather than closed, and brought back
+    /// on the next Show.
     /// </summary>
-    public sealed class PopupWindow : InputMethod.Presentation.IMainWindowController
+    public sealed class MainWindowController : InputMethod.Presentation.IMainWindowController
     {
-        private Window suggestionWindow;
+        private Window mainWindow;
         private object dataContext;
 
-        public PopupWindow()
+        public MainWindowController()
         {
         }
 
@@ -30,48 +30,48 @@ namespace GoTiengViet.WPF
 
         public void ShowMainWindow()
         {
-            if (suggestionWindow == null)
+            if (mainWindow == null)
             {
-                var advanceOptionsView = new GoTiengViet.WPF.Views.MainWindowContent();
+                var mainWindowContent = new GoTiengViet.WPF.Views.MainWindowContent();
                 // The binding has no source of its own and resolves against the window's
                 // DataContext set below.
-                advanceOptionsView.SetBinding(GoTiengViet.WPF.Views.MainWindowContent.IsAdvancedOptionsVisibleProperty, new Binding("IsAdvancedOptionsVisible") { Mode = BindingMode.OneWay });
+                mainWindowContent.SetBinding(GoTiengViet.WPF.Views.MainWindowContent.IsAdvancedOptionsVisibleProperty, new Binding("IsAdvancedOptionsVisible") { Mode = BindingMode.OneWay });
 
-                suggestionWindow = new Window();
+                mainWindow = new Window();
 
-                suggestionWindow.Width = 600;
-                suggestionWindow.SizeToContent = SizeToContent.Height;
-                suggestionWindow.Title = "GoTiengVietFx";
-                suggestionWindow.Content = advanceOptionsView;
+                mainWindow.Width = 600;
+                mainWindow.SizeToContent = SizeToContent.Height;
+                mainWindow.Title = "GoTiengVietFx";
+                mainWindow.Content = mainWindowContent;
                 // DataContext is only read when the window is first created; setting it later does
                 // not reach the window.
-                suggestionWindow.DataContext = DataContext;
-                suggestionWindow.Closing += OnClosing;
+                mainWindow.DataContext = DataContext;
+                mainWindow.Closing += OnClosing;
             }
 
-            suggestionWindow.WindowState = WindowState.Normal;
-            suggestionWindow.Show();
-            suggestionWindow.Activate();
+            mainWindow.WindowState = WindowState.Normal;
+            mainWindow.Show();
+            mainWindow.Activate();
         }
 
         private void OnClosing(object sender, System.ComponentModel.CancelEventArgs e)
         {
             // Closing is cancelled so the window and its bindings live on for the next Show.
             e.Cancel = true;
-            suggestionWindow.Hide();
+            mainWindow.Hide();
         }
 
         public void HideMainWindow()
         {
-            if (suggestionWindow != null)
+            if (mainWindow != null)
             {
-                suggestionWindow.Hide();
+                mainWindow.Hide();
             }
         }
 
         public void ToggleMainWindow()
         {
-            if (IsBusy())
+            if (IsShown())
             {
                 HideMainWindow();
             }
@@ -83,21 +83,21 @@ namespace GoTiengViet.WPF
 
         public object Window
         {
-            get { return suggestionWindow; }
+            get { return mainWindow; }
         }
 
         private void OnDeinitialized(object sender, System.EventArgs e)
         {
-            suggestionWindow = null;
+            mainWindow = null;
         }
 
         /// <summary>
         /// A minimized or hidden window counts as not shown, so Toggle brings it back instead of
         /// hiding it.
         /// </summary>
-        private bool IsBusy()
+        private bool IsShown()
         {
-            return suggestionWindow != null && suggestionWindow.WindowState != WindowState.Minimized && suggestionWindow.IsVisible;
+            return mainWindow != null && mainWindow.WindowState != WindowState.Minimized && mainWindow.IsVisible;
         }
     }
 }
