@@ -28,13 +28,13 @@ namespace GoTiengViet.WPF
             if (System.IO.File.Exists(path)) {
                 string[] lines = System.IO.File.ReadAllLines(path);
                 // Lines without a tab, or starting with one, give null and are dropped.
-                var listviews = lines.Select(ParseLine).ToArray();
+                var parsedMacros = lines.Select(ParseLine).ToArray();
                 System.Collections.Generic.List<ReplaceRule> l = new System.Collections.Generic.List<ReplaceRule>();
-                foreach (var listview in listviews)
+                foreach (var parsedMacro in parsedMacros)
                 {
-                    if (listview != null)
+                    if (parsedMacro != null)
                     {
-                        l.Add(listview);
+                        l.Add(parsedMacro);
                     }
                 }
                 return l.ToArray();

@@ -95,15 +95,15 @@ namespace InputMethod.Presentation
             this._container.RegisterType<IProcessWatcher, ProcessWatcher>(new ContainerControlledLifetimeManager());
             this._container.RegisterType<OptionsStorage>(new ContainerControlledLifetimeManager());
 
-            var mainWindows = this._container.Resolve<MainWindowController>();
+            var mainWindowController = this._container.Resolve<MainWindowController>();
             var mainWindowViewModel = this._container.Resolve<MainViewModel>();
-            mainWindows.DataContext = mainWindowViewModel;
+            mainWindowController.DataContext = mainWindowViewModel;
             var notificationIcon = this._container.Resolve<NotifyIconWindow>();
             notificationIcon.DataContext = mainWindowViewModel;
 
             if (ArgumentsHelper.Contains(e.Args, "/ShowMainWindow"))
             {
-                mainWindows.ShowMainWindow();
+                mainWindowController.ShowMainWindow();
             }
 
             // This constructor starts the timer. Every 10 minutes at idle priority it saves
@@ -121,8 +121,8 @@ namespace InputMethod.Presentation
             // Exit code 1 comes from the reset command. It still reloads suggestions but skips
             // writing settings.
             this.SaveState(e.ApplicationExitCode != 1);
-            var inputProcessorService = this._container.Resolve<IShutdownService>();
-            inputProcessorService.Shutdown();
+            var shutdownService = this._container.Resolve<IShutdownService>();
+            shutdownService.Shutdown();
             base.OnExit(e);
         }
 

@@ -188,9 +188,9 @@ namespace InputMethod.Presentation
             }
         }
 
-        private BasicOptionsViewModel _codeMapConverterViewModel;
+        private ConverterViewModel _codeMapConverterViewModel;
         [SettingProperty]
-        public BasicOptionsViewModel CodeMapConverterViewModel
+        public ConverterViewModel CodeMapConverterViewModel
         {
             get { return this._codeMapConverterViewModel; }
             private set
@@ -284,7 +284,7 @@ namespace InputMethod.Presentation
 
             this.VisibleTabsViewModel = new VisibleTabsViewModel();
 
-            this.CodeMapConverterViewModel = new BasicOptionsViewModel(this._openFileDialog, this._windowService);
+            this.CodeMapConverterViewModel = new ConverterViewModel(this._openFileDialog, this._windowService);
             // The converter receives the same name array and storage, so its lists match the main
             // window's.
             this.CodeMapConverterViewModel.CodeMapNames = this.CodeMapNames;

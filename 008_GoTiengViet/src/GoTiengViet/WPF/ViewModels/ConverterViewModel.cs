@@ -12,15 +12,15 @@ using GoTiengViet.WPF.Views;
 namespace GoTiengViet.WPF.ViewModels
 {
     /// <summary>
-    /// Options for tone-mark style and code map conversion; properties marked SavedOption or
-    /// SavedOptionGroup are written to and read from the INI file by OptionsStorage.
+    /// Options for code map conversion; properties marked SettingMember or SettingProperty are
+    /// written to and read from the INI file by OptionsStorage.
     /// </summary>
-    public sealed class BasicOptionsViewModel : ViewModelBase
+    public sealed class ConverterViewModel : ViewModelBase
     {
         private readonly IFileDialog fileDialogService;
         private readonly IMessageNotifier mainBalloonService;
 
-        public BasicOptionsViewModel( IFileDialog fileDialogService, IMessageNotifier mainBalloonService )
+        public ConverterViewModel( IFileDialog fileDialogService, IMessageNotifier mainBalloonService )
         {
             this.fileDialogService = fileDialogService;
             this.mainBalloonService = mainBalloonService;
