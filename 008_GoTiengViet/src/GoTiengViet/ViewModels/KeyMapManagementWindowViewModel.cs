@@ -193,8 +193,7 @@ namespace GoTiengViet.ViewModels
         {
             foreach (var key in SelectedImportKeyMap.Keys)
             {
-                var key1 = key;
-                if (!SelectedKeyMap.Keys.Any(x => x.Char == key1.Char))
+                if (!SelectedKeyMap.Keys.Any(x => x.Char == key.Char))
                 {
                     SelectedKeyMap.Keys.Add(new MapKeyViewModel(key.Char, key.Function));
                 }

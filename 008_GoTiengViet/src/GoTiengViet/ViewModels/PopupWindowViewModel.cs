@@ -220,7 +220,7 @@ namespace GoTiengViet.ViewModels
         {
             if (IsAllowMoving)
             {
-                ShowAtHotLocation();
+                ShowAtFixedLocation();
             }
             else
             {
@@ -393,7 +393,7 @@ namespace GoTiengViet.ViewModels
             PopupLocation = suggestionPopupHideLocation.Value;
         }
 
-        private void ShowAtHotLocation()
+        private void ShowAtFixedLocation()
         {
             ShowAtLastPosition();
             suggestionPopup.IsOpen = true;

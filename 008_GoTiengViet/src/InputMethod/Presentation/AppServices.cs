@@ -349,17 +349,17 @@ namespace InputMethod.Presentation
 
     public sealed class KeyMapManagerLauncher : IKeyMapManagerLauncher
     {
-        public void Launch(object owner)
+        public void Launch(object window)
         {
-            ((Window)owner).ShowDialog();
+            ((Window)window).ShowDialog();
         }
     }
 
     public sealed class CodeMapConverterLauncher : ICodeMapConverterLauncher
     {
-        public void Launch(object owner)
+        public void Launch(object viewModel)
         {
-            new GoTiengViet.WPF.Views.CodeMapConverterWindow { DataContext = owner }.Show();
+            new GoTiengViet.WPF.Views.CodeMapConverterWindow { DataContext = viewModel }.Show();
         }
     }
 }

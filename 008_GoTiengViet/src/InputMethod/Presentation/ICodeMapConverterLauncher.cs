@@ -5,6 +5,6 @@ namespace InputMethod.Presentation
     /// </summary>
     public interface ICodeMapConverterLauncher
     {
-        void Launch(object owner);
+        void Launch(object viewModel);
     }
 }

@@ -5,6 +5,6 @@ namespace InputMethod.Presentation
     /// </summary>
     public interface IKeyMapManagerLauncher
     {
-        void Launch(object owner);
+        void Launch(object window);
     }
 }

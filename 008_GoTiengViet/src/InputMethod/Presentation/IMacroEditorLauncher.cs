@@ -1,10 +1,10 @@
 namespace InputMethod.Presentation
 {
     /// <summary>
-    /// Callers pass the dialog window itself as the argument.
+    /// Callers pass the editor's view model, which the launcher shows in a modal window.
     /// </summary>
     public interface IMacroEditorLauncher
     {
-        void Launch(object owner);
+        void Launch(object viewModel);
     }
 }

@@ -25,8 +25,7 @@ namespace InputMethod.Presentation
 
         private string GetStorageFilePath()
         {
-            var localPath = Path.Combine(this._folderProvider.Folder, "KieuGo.ini");
-            return localPath;
+            return Path.Combine(this._folderProvider.Folder, "KieuGo.ini");
         }
 
         public string[] GetKeyMapNames()

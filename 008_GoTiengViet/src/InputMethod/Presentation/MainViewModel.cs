@@ -25,7 +25,7 @@ namespace InputMethod.Presentation
         private readonly IAboutWindowLauncher _aboutDialogModalDialog;
         private readonly ICodeMapConverterLauncher _codeMapConverterModalDialog;
         private readonly IFileDialog _openFileDialog;
-        private readonly IMessageNotifier _windowService;
+        private readonly IMessageNotifier _messageNotifier;
         private readonly IKeyMapStore _keyMapService;
         private readonly IKeyMapManagerLauncher _keyMapManagementModalDialog;
         private readonly IMacroStore _macroService;
@@ -253,7 +253,7 @@ namespace InputMethod.Presentation
             IAboutWindowLauncher aboutDialogModalDialog,
             ICodeMapConverterLauncher codeMapConverterModalDialog,
             IFileDialog openFileDialog,
-            IMessageNotifier windowService,
+            IMessageNotifier messageNotifier,
             IKeyMapStore keyMapService,
             IKeyMapManagerLauncher keyMapManagementModalDialog,
             IMacroStore macroService,
@@ -273,7 +273,7 @@ namespace InputMethod.Presentation
             this._aboutDialogModalDialog = aboutDialogModalDialog;
             this._codeMapConverterModalDialog = codeMapConverterModalDialog;
             this._openFileDialog = openFileDialog;
-            this._windowService = windowService;
+            this._messageNotifier = messageNotifier;
             this.InputMethodService = inputMethodService;
 
             this.KeyMapNames = this._keyMapService.GetKeyMapNames();
@@ -284,7 +284,7 @@ namespace InputMethod.Presentation
 
             this.VisibleTabsViewModel = new VisibleTabsViewModel();
 
-            this.CodeMapConverterViewModel = new ConverterViewModel(this._openFileDialog, this._windowService);
+            this.CodeMapConverterViewModel = new ConverterViewModel(this._openFileDialog, this._messageNotifier);
             // The converter receives the same name array and storage, so its lists match the main
             // window's.
             this.CodeMapConverterViewModel.CodeMapNames = this.CodeMapNames;
@@ -378,15 +378,15 @@ namespace InputMethod.Presentation
                     name = string.Format("{0} ({1})", keymap.Name, index);
                 }
 
-                var ckeys = new Dictionary<char, KeyFunctionValue>();
+                var keyFunctions = new Dictionary<char, KeyFunctionValue>();
                 foreach (var key in keymap.Keys)
                 {
                     // Dictionary.Add throws ArgumentException on a repeated Char within one map,
                     // before anything is saved.
-                    ckeys.Add(key.Char, key.Function);
+                    keyFunctions.Add(key.Char, key.Function);
                 }
 
-                names.Add(name, ckeys);
+                names.Add(name, keyFunctions);
             }
             // Saving replaces the whole custom set, so a map missing from the list is dropped.
             this._keyMapService.SaveKeyMaps(names);

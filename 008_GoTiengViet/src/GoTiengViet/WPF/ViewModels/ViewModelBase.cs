@@ -58,14 +58,14 @@ namespace GoTiengViet.WPF.ViewModels
         /// <summary>
         /// Raised when a property on this object has a new value.
         /// </summary>
-        PropertyChangedEventHandler PropertyChanged_;
+        PropertyChangedEventHandler propertyChanged;
         /// <summary>
         /// Implemented explicitly, so subscribers must go through the INotifyPropertyChanged
         /// interface.
         /// </summary>
         event PropertyChangedEventHandler INotifyPropertyChanged.PropertyChanged {
-            add { PropertyChanged_ += value; }
-            remove { PropertyChanged_ -= value; }
+            add { propertyChanged += value; }
+            remove { propertyChanged -= value; }
         }
 
         /// <summary>
@@ -77,7 +77,7 @@ namespace GoTiengViet.WPF.ViewModels
             this.VerifyPropertyName(propertyName);
 
             // Local copy keeps the null check and the call on the same delegate.
-            PropertyChangedEventHandler handler = PropertyChanged_;
+            PropertyChangedEventHandler handler = propertyChanged;
             if (handler != null) {
                 var e = new PropertyChangedEventArgs(propertyName);
                 handler(this, e);

@@ -13,7 +13,7 @@ namespace GoTiengViet.WPF.Views
 
             // Requires the converter in application resources; a missing key gives null and
             // bindings show tabs regardless.
-            var bvc = (System.Windows.Data.IValueConverter)Application.Current.Resources["BooleanToVisibilityConverter"];
+            var visibilityConverter = (System.Windows.Data.IValueConverter)Application.Current.Resources["BooleanToVisibilityConverter"];
 
             for (int i = 0; i < tabControlView.Items.Count; i++)
             {
@@ -25,7 +25,7 @@ namespace GoTiengViet.WPF.Views
                 var binding = new System.Windows.Data.Binding() {
                     Path = new PropertyPath(string.Format("VisibleTabsViewModel[{0}]", i)),
                     Mode = System.Windows.Data.BindingMode.TwoWay,
-                    Converter = bvc,
+                    Converter = visibilityConverter,
                 };
                 tabItem.SetBinding(TabItem.VisibilityProperty, binding);
             }
