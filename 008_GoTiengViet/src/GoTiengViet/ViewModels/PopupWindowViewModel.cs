@@ -132,7 +132,7 @@ namespace GoTiengViet.ViewModels
         }
 
         /// <summary>
-        /// Throws if read before Initialize or after Deinitialize.
+        /// Throws if read before Open or after Close.
         /// </summary>
         public bool IsVisible
         {
@@ -180,7 +180,7 @@ namespace GoTiengViet.ViewModels
         }
 
         /// <summary>
-        /// Must run before Show, Hide, Contains or any of the index methods, since all of them use
+        /// Must run before Show, Hide, HitTest or any of the index methods, since all of them use
         /// the popup and control made here.
         /// </summary>
         public void Open()

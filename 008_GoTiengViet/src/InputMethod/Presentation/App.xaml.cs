@@ -133,7 +133,7 @@ namespace InputMethod.Presentation
             if (saveSettings)
             {
                 var objectStorageService = this._container.Resolve<OptionsStorage>();
-                // The key must match the one MainViewModel passes to TryRestore.
+                // The key must match the one MainViewModel passes to RestoreOptions.
                 objectStorageService.SaveOptions(this._container.Resolve<MainViewModel>(), "MainWindowViewModel");
             }
         }

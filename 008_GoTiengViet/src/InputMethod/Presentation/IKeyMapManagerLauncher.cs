@@ -1,7 +1,7 @@
 namespace InputMethod.Presentation
 {
     /// <summary>
-    /// Callers pass the KeyMapManagerWindow to show.
+    /// Callers pass the KeyMapManagementWindow to show.
     /// </summary>
     public interface IKeyMapManagerLauncher
     {

@@ -405,7 +405,7 @@ namespace InputMethod.Presentation
             var macros = new ObservableCollection<ReplaceRule>(this.InputMethodService.InputProcessor.Macros.Select(n => n.Clone()));
             var command = new Microsoft.Expression.Interactivity.Core.ActionCommand(() =>
             {
-                // Macros that fail Validate are discarded, both for the live processor and for
+                // Macros that fail IsValid are discarded, both for the live processor and for
                 // what is stored.
                 this.InputMethodService.InputProcessor.Macros =
                     macros.Where(n => n.IsValid()).ToArray();
@@ -504,8 +504,8 @@ namespace InputMethod.Presentation
         {
             get
             {
-                // Offered only on Windows major version 6 or later when OsInfo reports a Limited
-                // elevation type.
+                // Offered only on Windows major version 6 or later when ProcessElevation reports a
+                // Limited elevation type.
                 return new ActionCommand(
                     () =>
                     {

@@ -13,7 +13,7 @@ namespace GoTiengViet.WPF.ViewModels
     {
         readonly IFolderProvider env;
         /// <summary>
-        /// Serializers are tried in order before the IOptionValue and plain-value fallbacks.
+        /// Serializers are tried in order before the ITextConvertible and plain-value fallbacks.
         /// </summary>
         IValueSerializer[] serializers = new IValueSerializer[] { new IntCollectionSerializer() };
 
