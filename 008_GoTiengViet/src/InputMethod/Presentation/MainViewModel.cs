@@ -19,15 +19,15 @@ namespace InputMethod.Presentation
     /// </summary>
     public sealed class MainViewModel : ViewModelBase
     {
-        private readonly IMainWindowController _windowManager;
+        private readonly IMainWindowController _mainWindowController;
 
-        private readonly IMacroEditorLauncher _macroEditorModalDialog;
-        private readonly IAboutWindowLauncher _aboutDialogModalDialog;
-        private readonly ICodeMapConverterLauncher _codeMapConverterModalDialog;
+        private readonly IMacroEditorLauncher _macroEditorLauncher;
+        private readonly IAboutWindowLauncher _aboutWindowLauncher;
+        private readonly ICodeMapConverterLauncher _codeMapConverterLauncher;
         private readonly IFileDialog _openFileDialog;
         private readonly IMessageNotifier _messageNotifier;
         private readonly IKeyMapStore _keyMapService;
-        private readonly IKeyMapManagerLauncher _keyMapManagementModalDialog;
+        private readonly IKeyMapManagerLauncher _keyMapManagerLauncher;
         private readonly IMacroStore _macroService;
         private readonly OptionsStorage _objectStorageService;
 
@@ -248,14 +248,14 @@ namespace InputMethod.Presentation
         /// </summary>
         public MainViewModel(
             TypingController inputMethodService,
-            IMainWindowController windowManager,
-            IMacroEditorLauncher macroEditorModalDialog,
-            IAboutWindowLauncher aboutDialogModalDialog,
-            ICodeMapConverterLauncher codeMapConverterModalDialog,
+            IMainWindowController mainWindowController,
+            IMacroEditorLauncher macroEditorLauncher,
+            IAboutWindowLauncher aboutWindowLauncher,
+            ICodeMapConverterLauncher codeMapConverterLauncher,
             IFileDialog openFileDialog,
             IMessageNotifier messageNotifier,
             IKeyMapStore keyMapService,
-            IKeyMapManagerLauncher keyMapManagementModalDialog,
+            IKeyMapManagerLauncher keyMapManagerLauncher,
             IMacroStore macroService,
             OptionsStorage objectStorageService,
             IHotKeyFactory hotKeyService,
@@ -263,15 +263,15 @@ namespace InputMethod.Presentation
         {
             this.ProcessWatcher = processWatcher;
             this._codeMapStorage = BangMa.GetBangMaStorage(null);
-            this._keyMapManagementModalDialog = keyMapManagementModalDialog;
+            this._keyMapManagerLauncher = keyMapManagerLauncher;
             this._macroService = macroService;
             this._objectStorageService = objectStorageService;
 
-            this._windowManager = windowManager;
+            this._mainWindowController = mainWindowController;
             this._keyMapService = keyMapService;
-            this._macroEditorModalDialog = macroEditorModalDialog;
-            this._aboutDialogModalDialog = aboutDialogModalDialog;
-            this._codeMapConverterModalDialog = codeMapConverterModalDialog;
+            this._macroEditorLauncher = macroEditorLauncher;
+            this._aboutWindowLauncher = aboutWindowLauncher;
+            this._codeMapConverterLauncher = codeMapConverterLauncher;
             this._openFileDialog = openFileDialog;
             this._messageNotifier = messageNotifier;
             this.InputMethodService = inputMethodService;
@@ -332,7 +332,7 @@ namespace InputMethod.Presentation
             {
                 DataContext = new GoTiengViet.ViewModels.KeyMapManagementWindowViewModel(defaultKeyMaps, keymaps, command)
             };
-            this._keyMapManagementModalDialog.Launch(window);
+            this._keyMapManagerLauncher.Launch(window);
         }
 
         /// <summary>
@@ -395,7 +395,7 @@ namespace InputMethod.Presentation
 
         private void ShowCodeMapConverter()
         {
-            this._codeMapConverterModalDialog.Launch(this.CodeMapConverterViewModel);
+            this._codeMapConverterLauncher.Launch(this.CodeMapConverterViewModel);
         }
 
         private void ShowMacroEditor()
@@ -412,7 +412,7 @@ namespace InputMethod.Presentation
 
                 this._macroService.SetMacros(this.InputMethodService.InputProcessor.Macros);
             });
-            this._macroEditorModalDialog.Launch(new MacrosViewModel(command, macros, this._openFileDialog));
+            this._macroEditorLauncher.Launch(new MacrosViewModel(command, macros, this._openFileDialog));
         }
 
         /// <summary>
@@ -438,7 +438,7 @@ namespace InputMethod.Presentation
         {
             get
             {
-                return new Microsoft.Expression.Interactivity.Core.ActionCommand(() => this._windowManager.ShowMainWindow());
+                return new Microsoft.Expression.Interactivity.Core.ActionCommand(() => this._mainWindowController.ShowMainWindow());
             }
         }
 
@@ -446,7 +446,7 @@ namespace InputMethod.Presentation
         {
             get
             {
-                return new Microsoft.Expression.Interactivity.Core.ActionCommand(() => this._windowManager.ToggleMainWindow());
+                return new Microsoft.Expression.Interactivity.Core.ActionCommand(() => this._mainWindowController.ToggleMainWindow());
             }
         }
 
@@ -462,7 +462,7 @@ namespace InputMethod.Presentation
         {
             get
             {
-                return new Microsoft.Expression.Interactivity.Core.ActionCommand(() => this._aboutDialogModalDialog.Launch(this._windowManager.Window));
+                return new Microsoft.Expression.Interactivity.Core.ActionCommand(() => this._aboutWindowLauncher.Launch(this._mainWindowController.Window));
             }
         }
 

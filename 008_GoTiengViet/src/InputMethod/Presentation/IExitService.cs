@@ -1,0 +1,7 @@
+namespace InputMethod.Presentation
+{
+    public interface IExitService
+    {
+        void Exit();
+    }
+}

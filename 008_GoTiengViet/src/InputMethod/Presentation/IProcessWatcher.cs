@@ -1,0 +1,7 @@
+namespace InputMethod.Presentation
+{
+    public interface IProcessWatcher
+    {
+        bool IsEnabled { get; set; }
+    }
+}

@@ -1,0 +1,7 @@
+namespace InputMethod.Presentation
+{
+    public interface IShutdownService
+    {
+        void Shutdown();
+    }
+}

@@ -1,0 +1,12 @@
+namespace InputMethod.Presentation
+{
+    using System.Windows;
+
+    public sealed class KeyMapManagerLauncher : IKeyMapManagerLauncher
+    {
+        public void Launch(object window)
+        {
+            ((Window)window).ShowDialog();
+        }
+    }
+}
