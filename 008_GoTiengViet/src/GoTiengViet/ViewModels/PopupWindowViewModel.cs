@@ -23,8 +23,8 @@ namespace GoTiengViet.ViewModels
         private bool isExpanded;
         private int selectedItemIndex;
         private bool isAtSavedLocation;
-        private Rect suggestionRectInLayout;
-        private Point? suggestionPopupHideLocation;
+        private Rect lastCaretRect;
+        private Point? savedPopupLocation;
         private System.Windows.Controls.Primitives.Popup suggestionPopup;
         private SuggestionWindowContent suggestionControl;
         private string[] hotKeys;
@@ -243,7 +243,7 @@ namespace GoTiengViet.ViewModels
                 {
                     isAtSavedLocation = false;
 
-                    suggestionPopupHideLocation = PopupLocation;
+                    savedPopupLocation = PopupLocation;
                 }
 
                 var workingArea = System.Windows.SystemParameters.WorkArea;
@@ -260,7 +260,7 @@ namespace GoTiengViet.ViewModels
                     // span, or the caret line has changed, so typing along one line does not make
                     // it jump.
                     if (!IsVisible || rect.X < suggestionPopup.HorizontalOffset ||
-                        !IsVisible || rect.X > popupRight || rect.Y != suggestionRectInLayout.Y)
+                        !IsVisible || rect.X > popupRight || rect.Y != lastCaretRect.Y)
                     {
                         p = rect.BottomLeft;
                         p.X -= 30;
@@ -275,7 +275,7 @@ namespace GoTiengViet.ViewModels
                 else if (rect.Top - 20 - height >= workingArea.Top)
                 {
                     if (!IsVisible || rect.X < suggestionPopup.HorizontalOffset ||
-                        !IsVisible || rect.X > popupRight || rect.Y != suggestionRectInLayout.Y)
+                        !IsVisible || rect.X > popupRight || rect.Y != lastCaretRect.Y)
                     {
                         p = rect.TopLeft;
                         p.X -= 30;
@@ -315,7 +315,7 @@ namespace GoTiengViet.ViewModels
                     }
                 }
 
-                suggestionRectInLayout = rect;
+                lastCaretRect = rect;
                 PopupLocation = p;
             }
             catch (ApplicationException)
@@ -326,7 +326,7 @@ namespace GoTiengViet.ViewModels
                 {
                     isAtSavedLocation = true;
 
-                    ShowAtLastPosition();
+                    MoveToSavedLocation();
                 }
             }
 
@@ -377,25 +377,25 @@ namespace GoTiengViet.ViewModels
             return new Rect(caretRect.Left, caretRect.Top, caretRect.Width, caretRect.Height);
         }
 
-        private void ShowAtLastPosition()
+        private void MoveToSavedLocation()
         {
             EnsureMeasured();
 
             // With no saved location, the popup goes in the bottom-right corner of the work area,
             // for example at 1200,700 for a 1280x800 area and an 80x100 control; otherwise it goes
             // back to the saved location.
-            if (!suggestionPopupHideLocation.HasValue)
+            if (!savedPopupLocation.HasValue)
             {
                 var workingArea = System.Windows.SystemParameters.WorkArea;
-                suggestionPopupHideLocation = new Point(workingArea.Right - suggestionControl.ActualWidth,
-                                                        workingArea.Bottom - suggestionControl.ActualHeight);
+                savedPopupLocation = new Point(workingArea.Right - suggestionControl.ActualWidth,
+                                               workingArea.Bottom - suggestionControl.ActualHeight);
             }
-            PopupLocation = suggestionPopupHideLocation.Value;
+            PopupLocation = savedPopupLocation.Value;
         }
 
         private void ShowAtFixedLocation()
         {
-            ShowAtLastPosition();
+            MoveToSavedLocation();
             suggestionPopup.IsOpen = true;
         }
 
