@@ -7,7 +7,7 @@ namespace GoTiengViet.WPF
         /// <summary>
         /// Takes the owner window, typed as object.
         /// </summary>
-        void Show(Object viewModel);
+        void Show(Object ownerWindow);
     }
 
 }

@@ -9,12 +9,11 @@ namespace GoTiengViet.WPF
     public sealed class OptionsWindowService : IOptionsWindowService {
 
         /// <summary>
-        /// The argument must be the owner Window despite its name; anything else throws an invalid
-        /// cast.
+        /// The argument must be the owner Window; anything else throws an invalid cast.
         /// </summary>
-        public void Show(object viewModel) 
+        public void Show(object ownerWindow) 
         {
-            var owner = (Window)viewModel;
+            var owner = (Window)ownerWindow;
 
             var window = new GoTiengViet.WPF.Views.CustomWindow()
             {

@@ -317,9 +317,9 @@ namespace InputMethod.Presentation
         private void ShowKeyMapManagementHandler()
         {
             // Only custom key map names (from the repository's custom list) are editable. The full
-            // list is passed separately as the built-in choices.
+            // list is passed separately as the maps to import keys from.
             var keymaps = this.ConvertKeyMapDictionaryToViewModel(this._keyMapService.GetCustomKeyMapNames());
-            var defaultKeyMaps = this.ConvertKeyMapDictionaryToViewModel(this._keyMapService.GetKeyMapNames());
+            var allKeyMaps = this.ConvertKeyMapDictionaryToViewModel(this._keyMapService.GetKeyMapNames());
 
             // On apply, the custom maps are saved and the active key map is looked up again. This
             // picks up edits to it, or falls back if it was removed.
@@ -330,7 +330,7 @@ namespace InputMethod.Presentation
             });
             var window = new GoTiengViet.Views.KeyMapManagementWindow
             {
-                DataContext = new GoTiengViet.ViewModels.KeyMapManagementWindowViewModel(defaultKeyMaps, keymaps, command)
+                DataContext = new GoTiengViet.ViewModels.KeyMapManagementWindowViewModel(allKeyMaps, keymaps, command)
             };
             this._keyMapManagerLauncher.Launch(window);
         }
