@@ -22,16 +22,16 @@ namespace GoTiengViet.ViewModels
     {
         private bool isExpanded;
         private int selectedItemIndex;
-        private bool isOpenOnCaret;
-        private Rect suggestionRectInLayout;
-        private Point? suggestionPopupHideLocation;
+        private bool isAtSavedLocation;
+        private Rect lastCaretRect;
+        private Point? savedPopupLocation;
         private System.Windows.Controls.Primitives.Popup suggestionPopup;
         private SuggestionWindowContent suggestionControl;
         private string[] hotKeys;
         private double opacity;
         private string[] items;
         private bool isAllowMoving;
-        private SpeedDescription[] suggestionResultModes;
+        private SuggestionResultMode[] suggestionResultModes;
         private ICommand expandCollapseCommand;
 
         public PopupWindowViewModel()
@@ -41,9 +41,9 @@ namespace GoTiengViet.ViewModels
             // A value of 0 stands for showing all results.
             SuggestionResultModes = new[]
                                     {
-                                        new SpeedDescription(12),
-                                        new SpeedDescription(24, "24 (khuyên)"),
-                                        new SpeedDescription(0, "Tất cả"),
+                                        new SuggestionResultMode(12),
+                                        new SuggestionResultMode(24, "24 (khuyên)"),
+                                        new SuggestionResultMode(0, "Tất cả"),
                                     };
             ExpandCollapseCommand = new Microsoft.Expression.Interactivity.Core.ActionCommand(ExpandCollapse);
         }
@@ -132,7 +132,7 @@ namespace GoTiengViet.ViewModels
         }
 
         /// <summary>
-        /// Throws if read before Initialize or after Deinitialize.
+        /// Throws if read before Open or after Close.
         /// </summary>
         public bool IsVisible
         {
@@ -166,7 +166,7 @@ namespace GoTiengViet.ViewModels
             }
         }
 
-        public SpeedDescription[] SuggestionResultModes
+        public SuggestionResultMode[] SuggestionResultModes
         {
             get { return suggestionResultModes; }
             private set
@@ -180,7 +180,7 @@ namespace GoTiengViet.ViewModels
         }
 
         /// <summary>
-        /// Must run before Show, Hide, Contains or any of the index methods, since all of them use
+        /// Must run before Show, Hide, HitTest or any of the index methods, since all of them use
         /// the popup and control made here.
         /// </summary>
         public void Open()
@@ -220,7 +220,7 @@ namespace GoTiengViet.ViewModels
         {
             if (IsAllowMoving)
             {
-                ShowAtHotLocation();
+                ShowAtFixedLocation();
             }
             else
             {
@@ -239,11 +239,11 @@ namespace GoTiengViet.ViewModels
                 var rect = GetCaretLocation();
                 // On the first caret placement after a fallback, the fallback position is saved
                 // for later use.
-                if (isOpenOnCaret)
+                if (isAtSavedLocation)
                 {
-                    isOpenOnCaret = false;
+                    isAtSavedLocation = false;
 
-                    suggestionPopupHideLocation = PopupLocation;
+                    savedPopupLocation = PopupLocation;
                 }
 
                 var workingArea = System.Windows.SystemParameters.WorkArea;
@@ -260,7 +260,7 @@ namespace GoTiengViet.ViewModels
                     // span, or the caret line has changed, so typing along one line does not make
                     // it jump.
                     if (!IsVisible || rect.X < suggestionPopup.HorizontalOffset ||
-                        !IsVisible || rect.X > popupRight || rect.Y != suggestionRectInLayout.Y)
+                        !IsVisible || rect.X > popupRight || rect.Y != lastCaretRect.Y)
                     {
                         p = rect.BottomLeft;
                         p.X -= 30;
@@ -275,7 +275,7 @@ namespace GoTiengViet.ViewModels
                 else if (rect.Top - 20 - height >= workingArea.Top)
                 {
                     if (!IsVisible || rect.X < suggestionPopup.HorizontalOffset ||
-                        !IsVisible || rect.X > popupRight || rect.Y != suggestionRectInLayout.Y)
+                        !IsVisible || rect.X > popupRight || rect.Y != lastCaretRect.Y)
                     {
                         p = rect.TopLeft;
                         p.X -= 30;
@@ -315,18 +315,18 @@ namespace GoTiengViet.ViewModels
                     }
                 }
 
-                suggestionRectInLayout = rect;
+                lastCaretRect = rect;
                 PopupLocation = p;
             }
             catch (ApplicationException)
             {
                 // The fallback happens only once per run of failures; later failures keep the
                 // popup where it already is.
-                if (!isOpenOnCaret)
+                if (!isAtSavedLocation)
                 {
-                    isOpenOnCaret = true;
+                    isAtSavedLocation = true;
 
-                    ShowAtLastPosition();
+                    MoveToSavedLocation();
                 }
             }
 
@@ -377,25 +377,25 @@ namespace GoTiengViet.ViewModels
             return new Rect(caretRect.Left, caretRect.Top, caretRect.Width, caretRect.Height);
         }
 
-        private void ShowAtLastPosition()
+        private void MoveToSavedLocation()
         {
             EnsureMeasured();
 
             // With no saved location, the popup goes in the bottom-right corner of the work area,
             // for example at 1200,700 for a 1280x800 area and an 80x100 control; otherwise it goes
             // back to the saved location.
-            if (!suggestionPopupHideLocation.HasValue)
+            if (!savedPopupLocation.HasValue)
             {
                 var workingArea = System.Windows.SystemParameters.WorkArea;
-                suggestionPopupHideLocation = new Point(workingArea.Right - suggestionControl.ActualWidth,
-                                                        workingArea.Bottom - suggestionControl.ActualHeight);
+                savedPopupLocation = new Point(workingArea.Right - suggestionControl.ActualWidth,
+                                               workingArea.Bottom - suggestionControl.ActualHeight);
             }
-            PopupLocation = suggestionPopupHideLocation.Value;
+            PopupLocation = savedPopupLocation.Value;
         }
 
-        private void ShowAtHotLocation()
+        private void ShowAtFixedLocation()
         {
-            ShowAtLastPosition();
+            MoveToSavedLocation();
             suggestionPopup.IsOpen = true;
         }
 
@@ -420,7 +420,7 @@ namespace GoTiengViet.ViewModels
 
         public int GetSuggestionIndex(int hotKeyIndex)
         {
-            return suggestionControl.IncreaseSelection(hotKeyIndex);
+            return suggestionControl.OffsetFromSelection(hotKeyIndex);
         }
 
         public void MoveUp()
@@ -481,7 +481,7 @@ namespace GoTiengViet.ViewModels
             {
                 // Hot key labels are turned into item indexes by the control; an index past the
                 // item count, for a key with no item, is dropped.
-                var index = suggestionControl.IncreaseSelection(Array.IndexOf(HotKeys, e.Suggestion));
+                var index = suggestionControl.OffsetFromSelection(Array.IndexOf(HotKeys, e.Suggestion));
                 if (index < Items.Length)
                 {
                     IndexSelected(this, new SuggestionIndexEventArgs(index));

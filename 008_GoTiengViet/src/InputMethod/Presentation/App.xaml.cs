@@ -67,8 +67,8 @@ namespace InputMethod.Presentation
             this._container.RegisterType<NotifyIconWindow>(new ContainerControlledLifetimeManager());
             this._container.RegisterFactory<IMessageNotifier>(c => c.Resolve<NotifyIconWindow>());
             this._container.RegisterFactory<IInputModeSetter>(c => c.Resolve<NotifyIconWindow>());
-            this._container.RegisterType<PopupWindow>(new ContainerControlledLifetimeManager());
-            this._container.RegisterFactory<IMainWindowController>(c => c.Resolve<PopupWindow>());
+            this._container.RegisterType<MainWindowController>(new ContainerControlledLifetimeManager());
+            this._container.RegisterFactory<IMainWindowController>(c => c.Resolve<MainWindowController>());
             this._container.RegisterType<IMacroEditorLauncher, GoTatWindowService>(new ContainerControlledLifetimeManager());
             this._container.RegisterType<IKeyMapManagerLauncher, KeyMapManagerLauncher>(new ContainerControlledLifetimeManager());
             this._container.RegisterType<ICodeMapConverterLauncher, CodeMapConverterLauncher>(new ContainerControlledLifetimeManager());
@@ -87,7 +87,7 @@ namespace InputMethod.Presentation
             this._container.RegisterType<ISuggestionService, SuggestionService>(new ContainerControlledLifetimeManager());
             this._container.RegisterType<TypingController>(new ContainerControlledLifetimeManager());
             this._container.RegisterType<IKeyMapStore, KeyMapRepository>(new ContainerControlledLifetimeManager());
-            this._container.RegisterType<IMacroStore, Config>(new ContainerControlledLifetimeManager());
+            this._container.RegisterType<IMacroStore, MacroFileStore>(new ContainerControlledLifetimeManager());
             this._container.RegisterType<MainViewModel>(new ContainerControlledLifetimeManager());
             this._container.RegisterInstance(typeof(IIconSource), ApplicationIcon.Load(), new ContainerControlledLifetimeManager());
             this._container.RegisterType<IShutdownService, ShutdownService>(new ContainerControlledLifetimeManager());
@@ -95,15 +95,15 @@ namespace InputMethod.Presentation
             this._container.RegisterType<IProcessWatcher, ProcessWatcher>(new ContainerControlledLifetimeManager());
             this._container.RegisterType<OptionsStorage>(new ContainerControlledLifetimeManager());
 
-            var mainWindows = this._container.Resolve<PopupWindow>();
+            var mainWindowController = this._container.Resolve<MainWindowController>();
             var mainWindowViewModel = this._container.Resolve<MainViewModel>();
-            mainWindows.DataContext = mainWindowViewModel;
+            mainWindowController.DataContext = mainWindowViewModel;
             var notificationIcon = this._container.Resolve<NotifyIconWindow>();
             notificationIcon.DataContext = mainWindowViewModel;
 
             if (ArgumentsHelper.Contains(e.Args, "/ShowMainWindow"))
             {
-                mainWindows.ShowMainWindow();
+                mainWindowController.ShowMainWindow();
             }
 
             // This constructor starts the timer. Every 10 minutes at idle priority it saves
@@ -121,8 +121,8 @@ namespace InputMethod.Presentation
             // Exit code 1 comes from the reset command. It still reloads suggestions but skips
             // writing settings.
             this.SaveState(e.ApplicationExitCode != 1);
-            var inputProcessorService = this._container.Resolve<IShutdownService>();
-            inputProcessorService.Shutdown();
+            var shutdownService = this._container.Resolve<IShutdownService>();
+            shutdownService.Shutdown();
             base.OnExit(e);
         }
 
@@ -133,7 +133,7 @@ namespace InputMethod.Presentation
             if (saveSettings)
             {
                 var objectStorageService = this._container.Resolve<OptionsStorage>();
-                // The key must match the one MainViewModel passes to TryRestore.
+                // The key must match the one MainViewModel passes to RestoreOptions.
                 objectStorageService.SaveOptions(this._container.Resolve<MainViewModel>(), "MainWindowViewModel");
             }
         }

@@ -1,10 +1,10 @@
 namespace InputMethod.Presentation
 {
     /// <summary>
-    /// Callers pass the KeyMapManagerWindow to show.
+    /// Callers pass the KeyMapManagementWindow to show.
     /// </summary>
     public interface IKeyMapManagerLauncher
     {
-        void Launch(object owner);
+        void Launch(object window);
     }
 }

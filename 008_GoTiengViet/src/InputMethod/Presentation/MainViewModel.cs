@@ -19,15 +19,15 @@ namespace InputMethod.Presentation
     /// </summary>
     public sealed class MainViewModel : ViewModelBase
     {
-        private readonly IMainWindowController _windowManager;
+        private readonly IMainWindowController _mainWindowController;
 
-        private readonly IMacroEditorLauncher _macroEditorModalDialog;
-        private readonly IAboutWindowLauncher _aboutDialogModalDialog;
-        private readonly ICodeMapConverterLauncher _codeMapConverterModalDialog;
+        private readonly IMacroEditorLauncher _macroEditorLauncher;
+        private readonly IAboutWindowLauncher _aboutWindowLauncher;
+        private readonly ICodeMapConverterLauncher _codeMapConverterLauncher;
         private readonly IFileDialog _openFileDialog;
-        private readonly IMessageNotifier _windowService;
+        private readonly IMessageNotifier _messageNotifier;
         private readonly IKeyMapStore _keyMapService;
-        private readonly IKeyMapManagerLauncher _keyMapManagementModalDialog;
+        private readonly IKeyMapManagerLauncher _keyMapManagerLauncher;
         private readonly IMacroStore _macroService;
         private readonly OptionsStorage _objectStorageService;
 
@@ -188,9 +188,9 @@ namespace InputMethod.Presentation
             }
         }
 
-        private BasicOptionsViewModel _codeMapConverterViewModel;
+        private ConverterViewModel _codeMapConverterViewModel;
         [SettingProperty]
-        public BasicOptionsViewModel CodeMapConverterViewModel
+        public ConverterViewModel CodeMapConverterViewModel
         {
             get { return this._codeMapConverterViewModel; }
             private set
@@ -248,14 +248,14 @@ namespace InputMethod.Presentation
         /// </summary>
         public MainViewModel(
             TypingController inputMethodService,
-            IMainWindowController windowManager,
-            IMacroEditorLauncher macroEditorModalDialog,
-            IAboutWindowLauncher aboutDialogModalDialog,
-            ICodeMapConverterLauncher codeMapConverterModalDialog,
+            IMainWindowController mainWindowController,
+            IMacroEditorLauncher macroEditorLauncher,
+            IAboutWindowLauncher aboutWindowLauncher,
+            ICodeMapConverterLauncher codeMapConverterLauncher,
             IFileDialog openFileDialog,
-            IMessageNotifier windowService,
+            IMessageNotifier messageNotifier,
             IKeyMapStore keyMapService,
-            IKeyMapManagerLauncher keyMapManagementModalDialog,
+            IKeyMapManagerLauncher keyMapManagerLauncher,
             IMacroStore macroService,
             OptionsStorage objectStorageService,
             IHotKeyFactory hotKeyService,
@@ -263,17 +263,17 @@ namespace InputMethod.Presentation
         {
             this.ProcessWatcher = processWatcher;
             this._codeMapStorage = BangMa.GetBangMaStorage(null);
-            this._keyMapManagementModalDialog = keyMapManagementModalDialog;
+            this._keyMapManagerLauncher = keyMapManagerLauncher;
             this._macroService = macroService;
             this._objectStorageService = objectStorageService;
 
-            this._windowManager = windowManager;
+            this._mainWindowController = mainWindowController;
             this._keyMapService = keyMapService;
-            this._macroEditorModalDialog = macroEditorModalDialog;
-            this._aboutDialogModalDialog = aboutDialogModalDialog;
-            this._codeMapConverterModalDialog = codeMapConverterModalDialog;
+            this._macroEditorLauncher = macroEditorLauncher;
+            this._aboutWindowLauncher = aboutWindowLauncher;
+            this._codeMapConverterLauncher = codeMapConverterLauncher;
             this._openFileDialog = openFileDialog;
-            this._windowService = windowService;
+            this._messageNotifier = messageNotifier;
             this.InputMethodService = inputMethodService;
 
             this.KeyMapNames = this._keyMapService.GetKeyMapNames();
@@ -284,7 +284,7 @@ namespace InputMethod.Presentation
 
             this.VisibleTabsViewModel = new VisibleTabsViewModel();
 
-            this.CodeMapConverterViewModel = new BasicOptionsViewModel(this._openFileDialog, this._windowService);
+            this.CodeMapConverterViewModel = new ConverterViewModel(this._openFileDialog, this._messageNotifier);
             // The converter receives the same name array and storage, so its lists match the main
             // window's.
             this.CodeMapConverterViewModel.CodeMapNames = this.CodeMapNames;
@@ -317,9 +317,9 @@ namespace InputMethod.Presentation
         private void ShowKeyMapManagementHandler()
         {
             // Only custom key map names (from the repository's custom list) are editable. The full
-            // list is passed separately as the built-in choices.
-            var keymaps = this.ConvertKeyMapDictionaryToViewModel(this._keyMapService.GetKeyMapNamesEnumerable());
-            var defaultKeyMaps = this.ConvertKeyMapDictionaryToViewModel(this._keyMapService.GetKeyMapNames());
+            // list is passed separately as the maps to import keys from.
+            var keymaps = this.ConvertKeyMapDictionaryToViewModel(this._keyMapService.GetCustomKeyMapNames());
+            var allKeyMaps = this.ConvertKeyMapDictionaryToViewModel(this._keyMapService.GetKeyMapNames());
 
             // On apply, the custom maps are saved and the active key map is looked up again. This
             // picks up edits to it, or falls back if it was removed.
@@ -330,9 +330,9 @@ namespace InputMethod.Presentation
             });
             var window = new GoTiengViet.Views.KeyMapManagementWindow
             {
-                DataContext = new GoTiengViet.ViewModels.KeyMapManagementWindowViewModel(defaultKeyMaps, keymaps, command)
+                DataContext = new GoTiengViet.ViewModels.KeyMapManagementWindowViewModel(allKeyMaps, keymaps, command)
             };
-            this._keyMapManagementModalDialog.Launch(window);
+            this._keyMapManagerLauncher.Launch(window);
         }
 
         /// <summary>
@@ -378,15 +378,15 @@ namespace InputMethod.Presentation
                     name = string.Format("{0} ({1})", keymap.Name, index);
                 }
 
-                var ckeys = new Dictionary<char, KeyFunctionValue>();
+                var keyFunctions = new Dictionary<char, KeyFunctionValue>();
                 foreach (var key in keymap.Keys)
                 {
                     // Dictionary.Add throws ArgumentException on a repeated Char within one map,
                     // before anything is saved.
-                    ckeys.Add(key.Char, key.Function);
+                    keyFunctions.Add(key.Char, key.Function);
                 }
 
-                names.Add(name, ckeys);
+                names.Add(name, keyFunctions);
             }
             // Saving replaces the whole custom set, so a map missing from the list is dropped.
             this._keyMapService.SaveKeyMaps(names);
@@ -395,7 +395,7 @@ namespace InputMethod.Presentation
 
         private void ShowCodeMapConverter()
         {
-            this._codeMapConverterModalDialog.Launch(this.CodeMapConverterViewModel);
+            this._codeMapConverterLauncher.Launch(this.CodeMapConverterViewModel);
         }
 
         private void ShowMacroEditor()
@@ -405,14 +405,14 @@ namespace InputMethod.Presentation
             var macros = new ObservableCollection<ReplaceRule>(this.InputMethodService.InputProcessor.Macros.Select(n => n.Clone()));
             var command = new Microsoft.Expression.Interactivity.Core.ActionCommand(() =>
             {
-                // Macros that fail Validate are discarded, both for the live processor and for
+                // Macros that fail IsValid are discarded, both for the live processor and for
                 // what is stored.
                 this.InputMethodService.InputProcessor.Macros =
                     macros.Where(n => n.IsValid()).ToArray();
 
                 this._macroService.SetMacros(this.InputMethodService.InputProcessor.Macros);
             });
-            this._macroEditorModalDialog.Launch(new MacrosViewModel(command, macros, this._openFileDialog));
+            this._macroEditorLauncher.Launch(new MacrosViewModel(command, macros, this._openFileDialog));
         }
 
         /// <summary>
@@ -438,7 +438,7 @@ namespace InputMethod.Presentation
         {
             get
             {
-                return new Microsoft.Expression.Interactivity.Core.ActionCommand(() => this._windowManager.ShowMainWindow());
+                return new Microsoft.Expression.Interactivity.Core.ActionCommand(() => this._mainWindowController.ShowMainWindow());
             }
         }
 
@@ -446,7 +446,7 @@ namespace InputMethod.Presentation
         {
             get
             {
-                return new Microsoft.Expression.Interactivity.Core.ActionCommand(() => this._windowManager.ToggleMainWindow());
+                return new Microsoft.Expression.Interactivity.Core.ActionCommand(() => this._mainWindowController.ToggleMainWindow());
             }
         }
 
@@ -462,7 +462,7 @@ namespace InputMethod.Presentation
         {
             get
             {
-                return new Microsoft.Expression.Interactivity.Core.ActionCommand(() => this._aboutDialogModalDialog.Launch(this._windowManager.Window));
+                return new Microsoft.Expression.Interactivity.Core.ActionCommand(() => this._aboutWindowLauncher.Launch(this._mainWindowController.Window));
             }
         }
 
@@ -504,8 +504,8 @@ namespace InputMethod.Presentation
         {
             get
             {
-                // Offered only on Windows major version 6 or later when OsInfo reports a Limited
-                // elevation type.
+                // Offered only on Windows major version 6 or later when ProcessElevation reports a
+                // Limited elevation type.
                 return new ActionCommand(
                     () =>
                     {

@@ -10,11 +10,11 @@ namespace GoTiengViet.WPF
     /// <summary>
     /// Shorthand list stored as one tab-separated pair per line in GoTat.txt.
     /// </summary>
-    public sealed class Config : IMacroStore {
+    public sealed class MacroFileStore : IMacroStore {
 
         private readonly IFolderProvider env;
 
-        public Config(IFolderProvider env) {
+        public MacroFileStore(IFolderProvider env) {
             this.env = env;
         }
 
@@ -28,13 +28,13 @@ namespace GoTiengViet.WPF
             if (System.IO.File.Exists(path)) {
                 string[] lines = System.IO.File.ReadAllLines(path);
                 // Lines without a tab, or starting with one, give null and are dropped.
-                var listviews = lines.Select(ParseLine).ToArray();
+                var parsedMacros = lines.Select(ParseLine).ToArray();
                 System.Collections.Generic.List<ReplaceRule> l = new System.Collections.Generic.List<ReplaceRule>();
-                foreach (var listview in listviews)
+                foreach (var parsedMacro in parsedMacros)
                 {
-                    if (listview != null)
+                    if (parsedMacro != null)
                     {
-                        l.Add(listview);
+                        l.Add(parsedMacro);
                     }
                 }
                 return l.ToArray();
