@@ -418,7 +418,7 @@ namespace InputMethod.Presentation
         /// <summary>
         /// Each get returns a new command instance.
         /// </summary>
-        public System.Windows.Input.ICommand ToogleOptionsModeCommand
+        public System.Windows.Input.ICommand ToggleOptionsModeCommand
         {
             get
             {
@@ -442,7 +442,7 @@ namespace InputMethod.Presentation
             }
         }
 
-        public System.Windows.Input.ICommand ToogleMainWindowVisibilityCommand
+        public System.Windows.Input.ICommand ToggleMainWindowVisibilityCommand
         {
             get
             {
@@ -450,7 +450,7 @@ namespace InputMethod.Presentation
             }
         }
 
-        public System.Windows.Input.ICommand ToogleInputMethodServiceCommand
+        public System.Windows.Input.ICommand ToggleInputMethodServiceCommand
         {
             get
             {
