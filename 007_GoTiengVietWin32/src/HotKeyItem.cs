@@ -71,10 +71,10 @@ namespace GoTiengViet.Win32 {
             }
         }
         /// <summary>
-        /// True only when every bit of m is set, so a combined mask asks for all of its modifiers.
+        /// True only when every bit of modifier is set, so a combined mask asks for all of its modifiers.
         /// </summary>
-        private bool HasModifier(MOD m) {
-            return (HotKey.Modifier & m) == m;
+        private bool HasModifier(MOD modifier) {
+            return (HotKey.Modifier & modifier) == modifier;
         }
         /// <summary>
         /// Only the flag's own name is raised, not HotKey or DisplayString, so bindings to those do

@@ -371,15 +371,15 @@ namespace GoTiengViet.Win32 {
             // The toggle bit flips on each press, and the Down bit is set on both the
             // side-specific key and its generic key.
             mKeyState[(int)key] = (mKeyState[(int)key] ^ KeyState.Toggled) | KeyState.Down;
-            MOD mMOD = Keyb.ToMOD(key);
+            MOD keyModifier = Keyb.ToMOD(key);
             // Win keys have no generic entry in mModifierKeys, so only Shift, Ctrl and Alt map
             // back to one.
-            if (mMOD != MOD.MOD_WIN && (int)key >= (int)VK.LSHIFT) {
+            if (keyModifier != MOD.MOD_WIN && (int)key >= (int)VK.LSHIFT) {
                 int generalIndex = ((int)key - (int)VK.LSHIFT) / 2;
                 var generalKey = mModifierKeys[generalIndex];
                 mKeyState[(int)generalKey] = (mKeyState[(int)generalKey] ^ KeyState.Toggled) | KeyState.Down;
             }
-            mActualModifier |= mMOD;
+            mActualModifier |= keyModifier;
             mCtrlShiftAltStillDownCanOnlyCallOneEvent = false;
         }
 
@@ -387,13 +387,13 @@ namespace GoTiengViet.Win32 {
             // Release keeps only the toggle bit.
             mKeyState[(int)key] = mKeyState[(int)key] & KeyState.Toggled;
 
-            MOD mMOD = Keyb.ToMOD(key);
-            if (mMOD != MOD.MOD_WIN && (int)key >= (int)VK.LSHIFT) {
+            MOD keyModifier = Keyb.ToMOD(key);
+            if (keyModifier != MOD.MOD_WIN && (int)key >= (int)VK.LSHIFT) {
                 int generalIndex = ((int)key - (int)VK.LSHIFT) / 2;
                 var generalKey = mModifierKeys[generalIndex];
                 mKeyState[(int)generalKey] = mKeyState[(int)generalKey] & KeyState.Toggled;
             }
-            mActualModifier &= ~mMOD;
+            mActualModifier &= ~keyModifier;
         }
         /// <summary>
         /// Sends a key-down for each left/right modifier that the mirror marks as down, and returns
@@ -559,38 +559,38 @@ namespace GoTiengViet.Win32 {
                 return;
             }
 
-            ClipboardFormat Format = ClipboardFormat.CLIPBRD_ZERO;
-            Format = NativeMethods.EnumClipboardFormats(Format);
-            while (Format != ClipboardFormat.CLIPBRD_ZERO) {
+            ClipboardFormat clipboardFormat = ClipboardFormat.CLIPBRD_ZERO;
+            clipboardFormat = NativeMethods.EnumClipboardFormats(clipboardFormat);
+            while (clipboardFormat != ClipboardFormat.CLIPBRD_ZERO) {
                 string formatName = "0";
                 // Only registered formats above CF_NONTEXT_TYPE have names. Standard formats keep
                 // the name "0".
-                if (Format > ClipboardFormat.CF_NONTEXT_TYPE) {
+                if (clipboardFormat > ClipboardFormat.CF_NONTEXT_TYPE) {
                     StringBuilder formatBuffer = new StringBuilder(100);
-                    if (NativeMethods.GetClipboardFormatName(Format, formatBuffer, 100) > 0) {
+                    if (NativeMethods.GetClipboardFormatName(clipboardFormat, formatBuffer, 100) > 0) {
                         formatName = formatBuffer.ToString();
                     }
                 }
-                IntPtr data = NativeMethods.GetClipboardData(Format);
+                IntPtr data = NativeMethods.GetClipboardData(clipboardFormat);
                 // Formats with no data handle are skipped and not restored.
                 if (data == IntPtr.Zero) {
-                    Format = NativeMethods.EnumClipboardFormats(Format);
+                    clipboardFormat = NativeMethods.EnumClipboardFormats(clipboardFormat);
                     continue;
                 }
 
                 int dataSize = MemoryMethods.GlobalSize(data).ToInt32();
-                IntPtr hBuffer = MemoryMethods.GlobalLock(data);
+                IntPtr pBuffer = MemoryMethods.GlobalLock(data);
                 byte[] buffer;
                 if (dataSize > 0) {
                     buffer = new byte[dataSize];
-                    Marshal.Copy(hBuffer, buffer, 0, dataSize);
+                    Marshal.Copy(pBuffer, buffer, 0, dataSize);
                 } else {
                     buffer = new byte[0];
                 }
                 MemoryMethods.GlobalUnlock(data);
-                ClipboardBackupData clipboardData = new ClipboardBackupData(Format, formatName, buffer);
+                ClipboardBackupData clipboardData = new ClipboardBackupData(clipboardFormat, formatName, buffer);
                 formatsList.Add(clipboardData);
-                Format = NativeMethods.EnumClipboardFormats(Format);
+                clipboardFormat = NativeMethods.EnumClipboardFormats(clipboardFormat);
             }
             NativeMethods.CloseClipboard();
         }

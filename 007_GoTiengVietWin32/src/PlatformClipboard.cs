@@ -11,14 +11,14 @@ namespace GoTiengViet.Win32 {
     /// encoding, using the conversion settings inherited from BangMaUtils.
     /// </summary>
     public sealed class PlatformClipboard : BangMaUtils {
-        private bool _RemoveRichText = false;
+        private bool _removeRichText = false;
         [SettingMember]
         public bool RemoveRichText {
             get {
-                return _RemoveRichText;
+                return _removeRichText;
             }
             set {
-                _RemoveRichText = value;
+                _removeRichText = value;
             }
         }
         public void Convert() {
