@@ -25,8 +25,8 @@ namespace VietnameseInput
         public SuggestionService(DictionaryLoader compoundWordDictionaryProvider, ISystemInputService systemInputService, ISuggestionView suggestionView, IUsedKeywordsStore usedKeywordsStorage, IHotKeyFactory hotKeyFactory)
         {
             SuggestionProcessor = new SuggestionSearch();
-            // 24 results; the paging keys below are skipped when the limit is 12, where one page
-            // presumably holds them all.
+            // 24 results; with a limit of 12 all results fit the F1-F12 keys, so the paging keys
+            // below are skipped.
             SuggestionProcessor.MaxNumberOfResults = 24;
             _systemInputService = systemInputService;
 
@@ -246,7 +246,7 @@ namespace VietnameseInput
         {
             // Wheel events are never cancelled here; the list only scrolls when the pointer is
             // over the visible window, upward for a positive delta.
-            if (IsSuggestionEnabled) // IsSuggestionEnabled != IsSuggestionVisible
+            if (IsSuggestionEnabled) // enabled does not mean the window is visible
             {
                 if (SuggestionViewModel.IsVisible)
                 {
@@ -267,7 +267,7 @@ namespace VietnameseInput
 
         public void HideSuggestions()
         {
-            if (IsSuggestionEnabled // IsSuggestionEnabled != IsSuggestionVisible
+            if (IsSuggestionEnabled // enabled does not mean the window is visible
                 &&
                 SuggestionViewModel.IsVisible)
             {
@@ -277,7 +277,7 @@ namespace VietnameseInput
 
         public void HandleKeyDown(KeyInputEventArgs e)
         {
-            if (IsSuggestionEnabled // IsSuggestionEnabled != IsSuggestionVisible 
+            if (IsSuggestionEnabled // enabled does not mean the window is visible
                 && SuggestionViewModel.IsVisible)
             {
                 var vk = e.Key.KeyCode;
@@ -428,7 +428,7 @@ namespace VietnameseInput
 
         public void HandleMouseMove(MouseHookEventArgs e)
         {
-            if (IsSuggestionEnabled // IsSuggestionEnabled != IsSuggestionVisible 
+            if (IsSuggestionEnabled // enabled does not mean the window is visible
                 && SuggestionViewModel.IsVisible)
             {
                 // Has suggestion and Mouse pointer under the suggestion window
