@@ -2,7 +2,7 @@ using System;
 
 namespace VietnameseInput
 {
-    public sealed class SuggestionAcceptedEventArgs : System.EventArgs
+    public sealed class SuggestionAcceptedEventArgs : EventArgs
     {
         String _filter;
         String _result;

@@ -139,11 +139,10 @@ namespace VietnameseInput
                 {
                     if (value)
                     {
-                        var result = CompoundWordDictionaryProvider.LoadDictionary();
                         // If the dictionary cannot be loaded, _isSuggestionEnabled stays false,
                         // and the check below then skips the change notification because the
                         // requested value was not reached.
-                        if (result)
+                        if (CompoundWordDictionaryProvider.LoadDictionary())
                         {
                             CompoundWordDictionaryProvider.AddUser(this);
                             SuggestionProcessor.SetDictionary(CompoundWordDictionaryProvider.Dictionary);

@@ -410,7 +410,7 @@ namespace VietnameseInput
             return false;
         }
 
-        void OnFocusLost(object sender, System.EventArgs e)
+        void OnFocusLost(object sender, EventArgs e)
         {
             ResetState();
         }
