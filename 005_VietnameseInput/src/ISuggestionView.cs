@@ -11,7 +11,7 @@ namespace VietnameseInput
         bool HitTest(int x, int y);
         void SetItems(string[] items);
         int GetSelectedIndex();
-        int GetSuggestionIndex(int index);
+        int GetSuggestionIndex(int hotKeyIndex);
         void MoveDown();
         void MoveUp();
         void PageUp();
