@@ -25,8 +25,8 @@ namespace VietnameseInput
         public SuggestionService(DictionaryLoader compoundWordDictionaryProvider, ISystemInputService systemInputService, ISuggestionView suggestionView, IUsedKeywordsStore usedKeywordsStorage, IHotKeyFactory hotKeyFactory)
         {
             SuggestionProcessor = new SuggestionSearch();
-            // 24 results; the paging keys below are skipped when the limit is 12, where one page
-            // presumably holds them all.
+            // 24 results; with a limit of 12 all results fit the F1-F12 keys, so the paging keys
+            // below are skipped.
             SuggestionProcessor.MaxNumberOfResults = 24;
             _systemInputService = systemInputService;
 
@@ -139,11 +139,10 @@ namespace VietnameseInput
                 {
                     if (value)
                     {
-                        var result = CompoundWordDictionaryProvider.LoadDictionary();
                         // If the dictionary cannot be loaded, _isSuggestionEnabled stays false,
                         // and the check below then skips the change notification because the
                         // requested value was not reached.
-                        if (result)
+                        if (CompoundWordDictionaryProvider.LoadDictionary())
                         {
                             CompoundWordDictionaryProvider.AddUser(this);
                             SuggestionProcessor.SetDictionary(CompoundWordDictionaryProvider.Dictionary);
@@ -246,7 +245,7 @@ namespace VietnameseInput
         {
             // Wheel events are never cancelled here; the list only scrolls when the pointer is
             // over the visible window, upward for a positive delta.
-            if (IsSuggestionEnabled) // IsSuggestionEnabled != IsSuggestionVisible
+            if (IsSuggestionEnabled) // enabled does not mean the window is visible
             {
                 if (SuggestionViewModel.IsVisible)
                 {
@@ -267,7 +266,7 @@ namespace VietnameseInput
 
         public void HideSuggestions()
         {
-            if (IsSuggestionEnabled // IsSuggestionEnabled != IsSuggestionVisible
+            if (IsSuggestionEnabled // enabled does not mean the window is visible
                 &&
                 SuggestionViewModel.IsVisible)
             {
@@ -277,7 +276,7 @@ namespace VietnameseInput
 
         public void HandleKeyDown(KeyInputEventArgs e)
         {
-            if (IsSuggestionEnabled // IsSuggestionEnabled != IsSuggestionVisible 
+            if (IsSuggestionEnabled // enabled does not mean the window is visible
                 && SuggestionViewModel.IsVisible)
             {
                 var vk = e.Key.KeyCode;
@@ -428,7 +427,7 @@ namespace VietnameseInput
 
         public void HandleMouseMove(MouseHookEventArgs e)
         {
-            if (IsSuggestionEnabled // IsSuggestionEnabled != IsSuggestionVisible 
+            if (IsSuggestionEnabled // enabled does not mean the window is visible
                 && SuggestionViewModel.IsVisible)
             {
                 // Has suggestion and Mouse pointer under the suggestion window
