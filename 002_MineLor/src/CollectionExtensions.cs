@@ -59,15 +59,15 @@ namespace MineLor
 
 		public static int CountOf<T>(this IEnumerable<T> items, T item)
 		{
-			int num = 0;
+			int count = 0;
 			foreach (T current in items)
 			{
 				if (current.Equals(item))
 				{
-					num++;
+					count++;
 				}
 			}
-			return num;
+			return count;
 		}
 
 		public static int IndexOfOccurrence<T>(this IEnumerable<T> items, T item, int occurrence)

@@ -179,10 +179,10 @@ namespace MineLor
 			// The last valid index, so the loops run while i <= count; an empty array gives -1 and
 			// nothing is read.
 			int count = lines.Length - 1;
-			int line_num = 0;
+			int lineIndex = 0;
 			// Settings placed before the first section line belong to the root node itself;
-			// line_num is left on the last line consumed.
-			ParseContent(node, lines, count, ref line_num);  // Load node's content
+			// lineIndex is left on the last line consumed.
+			ParseContent(node, lines, count, ref lineIndex);  // Load node's content
 
 			for (int i = 0; i <= count; i++)
 			{
@@ -482,13 +482,13 @@ namespace MineLor
 		#endregion
 
 		#region FILE_SAVING
-		public string ToIniString(Node node, bool use_this_node_as_stand_alone)
+		public string ToIniString(Node node, bool standAlone)
 		{
 			StringBuilder sb = new StringBuilder();
 			string title = node.Name;
 			// A stand-alone node is written with its own header; otherwise only its children are
 			// written and the node's own settings are dropped.
-			if (use_this_node_as_stand_alone && !string.IsNullOrEmpty(title))
+			if (standAlone && !string.IsNullOrEmpty(title))
 			{
 				// save() serve one node
 				NodeToString(sb, node, null);
@@ -511,12 +511,12 @@ namespace MineLor
 			Save(node, path + "\\" + node.Name + ".ini", false);
 		}
 
-		public void Save(Node node, string path, bool use_this_node_as_stand_alone)
+		public void Save(Node node, string path, bool standAlone)
 		{
 			if (Encoding == null) {
-				File.WriteAllText(path, ToIniString(node, use_this_node_as_stand_alone));
+				File.WriteAllText(path, ToIniString(node, standAlone));
 			}else
-	        	File.WriteAllText(path, ToIniString(node, use_this_node_as_stand_alone), Encoding);
+	        	File.WriteAllText(path, ToIniString(node, standAlone), Encoding);
 		}
 
 		private void NodeToString(StringBuilder sb, Node node, string upper)

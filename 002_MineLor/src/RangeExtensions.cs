@@ -8,23 +8,23 @@ namespace MineLor
 		/// Verify a element inside inclusive range or not.
 		/// </summary>
 		/// <param name="element"></param>
-		/// <param name="value_1"></param>
-		/// <param name="value_2"></param>
+		/// <param name="bound1"></param>
+		/// <param name="bound2"></param>
 		/// <returns></returns>
-		public static bool IsBetween<T>(this T element, T value_1, T value_2) where T : System.IComparable<T>
+		public static bool IsBetween<T>(this T element, T bound1, T bound2) where T : System.IComparable<T>
 		{
 			// Bounds may come in either order; IsBetween(5, 10, 1) checks 1 to 10 inclusive.
 			T lower;
 			T upper;
-			if (value_1.CompareTo(value_2) < 0)
+			if (bound1.CompareTo(bound2) < 0)
 			{
-				lower = value_1;
-				upper = value_2;
+				lower = bound1;
+				upper = bound2;
 			}
 			else
 			{
-				lower = value_2;
-				upper = value_1;
+				lower = bound2;
+				upper = bound1;
 			}
 			return element.CompareTo(lower) >= 0 && element.CompareTo(upper) <= 0;
 		}
@@ -33,22 +33,22 @@ namespace MineLor
 		/// Verify inclusive range of a element using non-generic IComparable.
 		/// </summary>
 		/// <param name="element"></param>
-		/// <param name="value_1"></param>
-		/// <param name="value_2"></param>
+		/// <param name="bound1"></param>
+		/// <param name="bound2"></param>
 		/// <returns></returns>
-		public static bool IsBetweenComparable<T>(this T element, T value_1, T value_2) where T : IComparable
+		public static bool IsBetweenComparable<T>(this T element, T bound1, T bound2) where T : IComparable
 		{
 			T lower;
 			T upper;
-			if (value_1.CompareTo(value_2) < 0)
+			if (bound1.CompareTo(bound2) < 0)
 			{
-				lower = value_1;
-				upper = value_2;
+				lower = bound1;
+				upper = bound2;
 			}
 			else
 			{
-				lower = value_2;
-				upper = value_1;
+				lower = bound2;
+				upper = bound1;
 			}
 			return element.CompareTo(lower) >= 0 && element.CompareTo(upper) <= 0;
 		}
