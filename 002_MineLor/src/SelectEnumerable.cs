@@ -4,7 +4,6 @@ using System.Collections;
 
 namespace MineLor
 {
-	#region WEIRD_ENUMERABLE
 	public sealed class SelectEnumerable<TSource, TResult> : IEnumerable<TResult>, IEnumerable
 	{
 		private readonly IEnumerable<TSource> source;
@@ -71,5 +70,4 @@ namespace MineLor
 			}
 		}
 	}
-	#endregion
 }
