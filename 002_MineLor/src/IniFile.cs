@@ -379,7 +379,7 @@ namespace MineLor
 			if ((Options & LoadOptions.CaseSensitive) != 0) {
 				node.Settings.Comparison = StringComparison.CurrentCulture;
 			}
-			while (start <= end)	// splint not end
+			while (start <= end)
 			{
 				string line = lines[start];
 				if (line.Length == 0)
@@ -519,11 +519,11 @@ namespace MineLor
 	        	File.WriteAllText(path, ToIniString(node, standAlone), Encoding);
 		}
 
-		private void NodeToString(StringBuilder sb, Node node, string upper)
+		private void NodeToString(StringBuilder sb, Node node, string parentTitle)
 		{
 			string title;
 
-			if (string.IsNullOrEmpty(upper))
+			if (string.IsNullOrEmpty(parentTitle))
 			{
 				// no more upper level
 				title = node.Name;
@@ -532,7 +532,7 @@ namespace MineLor
 			{
 				// Child headers carry the full dotted path, e.g. "a.b.c", so SectionDot loading
 				// can rebuild the tree.
-				title = upper + SectionSeparator + node.Name;
+				title = parentTitle + SectionSeparator + node.Name;
 			}
 
 			// Section line
