@@ -19,7 +19,7 @@ namespace MineLor
 
 		public static bool Has<T>(this T[] array, T item)
 		{
-			return Array.IndexOf<T>(array, item) >= 0;
+			return Array.IndexOf(array, item) >= 0;
 		}
 
 		public static T[] ToArrayFrom<T>(this List<T> list, int start)
@@ -112,7 +112,7 @@ namespace MineLor
 
 		public static T[] RemoveItem<T>(this T[] source, T item)
 		{
-			int index = Array.IndexOf<T>(source, item);
+			int index = Array.IndexOf(source, item);
 			if (index < 0)
 			{
 				throw new ArgumentException();

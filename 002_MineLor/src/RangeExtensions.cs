@@ -11,7 +11,7 @@ namespace MineLor
 		/// <param name="bound1"></param>
 		/// <param name="bound2"></param>
 		/// <returns></returns>
-		public static bool IsBetween<T>(this T element, T bound1, T bound2) where T : System.IComparable<T>
+		public static bool IsBetween<T>(this T element, T bound1, T bound2) where T : IComparable<T>
 		{
 			// Bounds may come in either order; IsBetween(5, 10, 1) checks 1 to 10 inclusive.
 			T lower;
