@@ -4,24 +4,24 @@
 Public Enum FileAttributeFlags
 
     A = &H0
-    B = &H20
-    C = &H4
+    Archive = &H20
+    System = &H4
     D = &H0
-    E = &H800
-    F = &H400
+    Compressed = &H800
+    ReparsePoint = &H400
 
     G = &H0
     H = &H0
-    I = &H4000
-    J = 1
-    K = &H80
-    L = &H100
+    Encrypted = &H4000
+    [ReadOnly] = 1
+    Normal = &H80
+    Temporary = &H100
     M = &H8
-    N = 2
+    Hidden = 2
     O = &H0
-    P = &H10
-    Q = &H2000
-    R = &H1000
-    S = &H40
+    Directory = &H10
+    NotContentIndexed = &H2000
+    Offline = &H1000
+    Device = &H40
 
 End Enum

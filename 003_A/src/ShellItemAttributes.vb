@@ -1,54 +1,56 @@
 <Flags()> Public Enum ShellItemAttributes
 
-    A = &H1
-    B = &H2
+    CanCopy = &H1
+    CanMove = &H2
 
-    C = &H4
+    CanLink = &H4
 
-    D = &H8
-    E = &H10
-    F = &H20
-    G = &H40
+    Storage = &H8
+    CanRename = &H10
+    CanDelete = &H20
+    HasPropSheet = &H40
 
-    H = &H100
+    DropTarget = &H100
 
-    I = &H177
+    CapabilityMask = &H177
 
-    J = &H2000
-    K = &H4000
-    L = &H8000
-    M = &H10000
-    N = &H20000
-    O = &H40000
-    P = &H80000
-
-    ''' <summary>
-    ''' Q is &amp;HFC000, which equals K Or L Or M Or N Or O Or P.
-    ''' </summary>
-    Q = &HFC000
-
-    R = &H10000000
-    S = &H20000000
-    T = &H40000000
-
-    U = &H80000000
-    V = &H80000000
-
-    W = &H1000000
-    X = &H2000000
-    Y = &H4000000
-    Z = &H8000000
-
-    AB = &H100000
-    BB = &H200000
-    CB = &H400000
-    DB = &H400000
-    EB = &H400000
-    FB = &H800000
+    Encrypted = &H2000
+    IsSlow = &H4000
+    Ghosted = &H8000
+    Link = &H10000
+    Share = &H20000
+    [ReadOnly] = &H40000
+    Hidden = &H80000
 
     ''' <summary>
-    ''' GB is &amp;H70C50008, which equals R Or S Or T Or FB Or CB Or M Or O Or D.
+    ''' DisplayAttrMask is &amp;HFC000, which equals IsSlow Or Ghosted Or Link Or Share Or ReadOnly
+    ''' Or Hidden.
     ''' </summary>
-    GB = &H70C50008
+    DisplayAttrMask = &HFC000
+
+    FileSysAncestor = &H10000000
+    Folder = &H20000000
+    FileSystem = &H40000000
+
+    HasSubfolder = &H80000000
+    ContentsMask = &H80000000
+
+    Validate = &H1000000
+    Removable = &H2000000
+    Compressed = &H4000000
+    Browsable = &H8000000
+
+    NonEnumerated = &H100000
+    NewContent = &H200000
+    CanMoniker = &H400000
+    HasStorage = &H400000
+    Stream = &H400000
+    StorageAncestor = &H800000
+
+    ''' <summary>
+    ''' StorageCapMask is &amp;H70C50008, which equals FileSysAncestor Or Folder Or FileSystem Or
+    ''' StorageAncestor Or CanMoniker Or Link Or ReadOnly Or Storage.
+    ''' </summary>
+    StorageCapMask = &H70C50008
 
 End Enum

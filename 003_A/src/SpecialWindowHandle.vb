@@ -1,12 +1,12 @@
 ''' <summary>
-''' C and E are both 0, and B and D are negative.
+''' C and E are both 0, and NoTopMost and TopMost are negative.
 ''' </summary>
 Public Enum SpecialWindowHandle
 
-    A = 1
-    B = -2
+    Bottom = 1
+    NoTopMost = -2
     C = 0
-    D = -1
+    TopMost = -1
     E = 0
 
 End Enum
