@@ -1,6 +1,7 @@
 ''' <summary>
-''' Every value is explicit, so the order of members does not matter. All members except LD lie
-''' between 1025 and 1129, and some numbers are skipped, such as 1031-1032 and 1117-1124.
+''' Every value is explicit, so the order of members does not matter. All members except
+''' SetWindowTheme lie between 1025 and 1129, and some numbers are skipped, such as 1031-1032 and
+''' 1117-1124.
 ''' </summary>
 Public Enum ToolbarMessage
 
@@ -88,24 +89,24 @@ Public Enum ToolbarMessage
     QC = 1097
     RC = 1098
     SC = 1102
-    TC = 1103
-    UC = 1104
-    VC = 1105
-    WC = 1106
-    XC = 1107
-    YC = 1108
-    ZC = 1109
-    AD = 1110
-    BD = 1111
-    CD = 1112
-    DD = 1113
-    ED = 1114
-    FD = 1115
-    GD = 1116
-    HD = 1125
-    ID = 1126
-    JD = 1128
-    KD = 1129
-    LD = 8203
+    GetInsertMark = 1103
+    SetInsertMark = 1104
+    InsertMarkHitTest = 1105
+    MoveButton = 1106
+    GetMaxSize = 1107
+    SetExtendedStyle = 1108
+    GetExtendedStyle = 1109
+    GetPadding = 1110
+    SetPadding = 1111
+    SetInsertMarkColor = 1112
+    GetInsertMarkColor = 1113
+    MapAcceleratorW = 1114
+    GetStringW = 1115
+    GetStringA = 1116
+    GetMetrics = 1125
+    SetMetrics = 1126
+    SetPressedImageList = 1128
+    GetPressedImageList = 1129
+    SetWindowTheme = 8203
 
 End Enum
