@@ -11,8 +11,8 @@
     NoDefault = &H20
 
     ''' <summary>
-    ''' Any reference to IncludeStatic produces an Obsolete compiler warning, but the value &amp;H40 can still
-    ''' appear inside combined flags.
+    ''' Any reference to IncludeStatic produces an Obsolete compiler warning, but the value
+    ''' &amp;H40 can still appear inside combined flags.
     ''' </summary>
     <Obsolete()> IncludeStatic = &H40
 
@@ -21,8 +21,8 @@
     DisabledVerbs = &H200
 
     ''' <summary>
-    ''' Reserved is &amp;HFFFF0000 (Integer -65536) and covers the high 16 bits, so And with Reserved isolates
-    ''' them.
+    ''' Reserved is &amp;HFFFF0000 (Integer -65536) and covers the high 16 bits, so And with
+    ''' Reserved isolates them.
     ''' </summary>
     Reserved = &HFFFF0000
 
