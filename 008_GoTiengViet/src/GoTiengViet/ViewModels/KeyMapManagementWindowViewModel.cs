@@ -24,7 +24,7 @@ namespace GoTiengViet.ViewModels
     /// </summary>
     public sealed class KeyMapManagementWindowViewModel : ViewModelBase
     {
-        private MapDefinitionViewModel keyMap;
+        private MapDefinitionViewModel selectedKeyMap;
         private MapKeyViewModel selectedKey;
         private ObservableCollection<MapDefinitionViewModel> keyMaps;
         private ObservableCollection<MapDefinitionViewModel> customKeyMaps;
@@ -82,10 +82,10 @@ namespace GoTiengViet.ViewModels
 
         public MapDefinitionViewModel SelectedKeyMap
         {
-            get { return keyMap; }
+            get { return selectedKeyMap; }
             set
             {
-                keyMap = value;
+                selectedKeyMap = value;
                 OnPropertyChanged("SelectedKeyMap");
                 // The current draft character is searched again in the new map, so switching maps
                 // selects the matching key there, or null, without clearing the draft.

@@ -12,14 +12,14 @@ namespace GoTiengViet.WPF
     /// </summary>
     public sealed class MacroFileStore : IMacroStore {
 
-        private readonly IFolderProvider env;
+        private readonly IFolderProvider folderProvider;
 
-        public MacroFileStore(IFolderProvider env) {
-            this.env = env;
+        public MacroFileStore(IFolderProvider folderProvider) {
+            this.folderProvider = folderProvider;
         }
 
         private string GetFilePath() {
-            return System.IO.Path.Combine(env.Folder, "GoTat.txt");
+            return System.IO.Path.Combine(folderProvider.Folder, "GoTat.txt");
         }
 
         public ReplaceRule[] GetMacros()
@@ -29,15 +29,15 @@ namespace GoTiengViet.WPF
                 string[] lines = System.IO.File.ReadAllLines(path);
                 // Lines without a tab, or starting with one, give null and are dropped.
                 var parsedMacros = lines.Select(ParseLine).ToArray();
-                System.Collections.Generic.List<ReplaceRule> l = new System.Collections.Generic.List<ReplaceRule>();
+                System.Collections.Generic.List<ReplaceRule> macros = new System.Collections.Generic.List<ReplaceRule>();
                 foreach (var parsedMacro in parsedMacros)
                 {
                     if (parsedMacro != null)
                     {
-                        l.Add(parsedMacro);
+                        macros.Add(parsedMacro);
                     }
                 }
-                return l.ToArray();
+                return macros.ToArray();
             }
             else {
                 return new ReplaceRule[0];
@@ -57,9 +57,9 @@ namespace GoTiengViet.WPF
             }
         }
 
-        public void SetMacros(ReplaceRule[] datas) {
+        public void SetMacros(ReplaceRule[] macros) {
             // A tab inside a key would shift the split point when read back.
-            string[] lines = datas.Select(o => string.Format("{0}\t{1}", o.Replace, o.By)).ToArray();
+            string[] lines = macros.Select(o => string.Format("{0}\t{1}", o.Replace, o.By)).ToArray();
 
             string path = GetFilePath();
 			string directoryName = System.IO.Path.GetDirectoryName(path);

@@ -11,15 +11,15 @@ namespace GoTiengViet.WPF.ViewModels
 {
     public sealed class OptionsStorage
     {
-        readonly IFolderProvider env;
+        readonly IFolderProvider folderProvider;
         /// <summary>
         /// Serializers are tried in order before the ITextConvertible and plain-value fallbacks.
         /// </summary>
         IValueSerializer[] serializers = new IValueSerializer[] { new IntCollectionSerializer() };
 
-        public OptionsStorage(IFolderProvider env)
+        public OptionsStorage(IFolderProvider folderProvider)
         {
-            this.env = env;
+            this.folderProvider = folderProvider;
         }
 
         /// <summary>
@@ -52,7 +52,7 @@ namespace GoTiengViet.WPF.ViewModels
 
         string GetOptionsFilePath()
         {
-            return System.IO.Path.Combine(env.Folder, "LuaChon.ini");
+            return System.IO.Path.Combine(folderProvider.Folder, "LuaChon.ini");
         }
 
         /// <summary>
