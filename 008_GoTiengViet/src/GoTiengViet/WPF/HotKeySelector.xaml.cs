@@ -98,7 +98,7 @@ namespace GoTiengViet.WPF
             }
         }
 
-        private void Button_Click(object sender, RoutedEventArgs e)
+        private void ClearButton_Click(object sender, RoutedEventArgs e)
         {
             // Clearing stores VK.NONE, the same result as pressing a modifier alone.
             textBox.Text = null;

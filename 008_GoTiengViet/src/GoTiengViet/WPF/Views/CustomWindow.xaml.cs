@@ -56,7 +56,7 @@ namespace GoTiengViet.WPF.Views
         protected override void OnMouseLeftButtonDown(MouseButtonEventArgs e)
         {
             base.OnMouseLeftButtonDown(e);
-            // Drags only for presses outside border, so clicks on elements inside it keep their
+            // Drags only for presses outside closeButtonBorder, so clicks on elements inside it keep their
             // normal behaviour.
             if(IsMoveable && IsOutsideCloseButton(e.Source as FrameworkElement))
             {
@@ -66,9 +66,9 @@ namespace GoTiengViet.WPF.Views
 
         protected bool IsOutsideCloseButton(FrameworkElement source)
         {
-            // True when the pressed element is not inside border; a content element, such as
+            // True when the pressed element is not inside closeButtonBorder; a content element, such as
             // inline text, gives null here and is never inside it.
-            return source == null || !border.IsAncestorOf(source);
+            return source == null || !closeButtonBorder.IsAncestorOf(source);
         }
 
         private void Ellipse_MouseLeftButtonUp(object sender, MouseButtonEventArgs e)

@@ -34,7 +34,7 @@ namespace GoTiengViet.WPF.Views
         /// Shows the V or E icon at once; the icon's binding keeps following typing on and off.
         /// </summary>
         public void SetInputMode(InputMode mode) {
-            var icon = new IOIconConverter().Convert(mode == InputMode.Vietnamese, typeof(ImageSource), null, CultureInfo.CurrentCulture);
+            var icon = new InputModeIconConverter().Convert(mode == InputMode.Vietnamese, typeof(ImageSource), null, CultureInfo.CurrentCulture);
             this.taskBarIcon.SetCurrentValue(TaskbarIcon.IconSourceProperty, icon);
         }
     }

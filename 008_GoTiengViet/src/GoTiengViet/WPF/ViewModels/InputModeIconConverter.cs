@@ -6,7 +6,7 @@ namespace GoTiengViet.WPF.ViewModels
     /// <summary>
     /// Maps a bool to one of two tray icons; the value must be a bool or the cast throws.
     /// </summary>
-    internal sealed class IOIconConverter : IValueConverter
+    internal sealed class InputModeIconConverter : IValueConverter
     {
 
         #region IValueConverter Members
