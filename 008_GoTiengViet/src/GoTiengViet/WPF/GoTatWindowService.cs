@@ -8,8 +8,8 @@ namespace GoTiengViet.WPF
 		/// <summary>
 		/// Shows a new modal shorthand window bound to the given object.
 		/// </summary>
-		public void Launch(object o) {
-			new GoTiengViet.WPF.Views.MacrosWindow() { DataContext = o }.ShowDialog();
+		public void Launch(object viewModel) {
+			new GoTiengViet.WPF.Views.MacrosWindow() { DataContext = viewModel }.ShowDialog();
 		}
 	}
 }

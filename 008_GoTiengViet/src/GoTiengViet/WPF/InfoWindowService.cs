@@ -9,8 +9,8 @@ namespace GoTiengViet.WPF
 		/// <summary>
 		/// Each call opens a new modal window owned by the given window.
 		/// </summary>
-		public void Launch(object o) {
-			new GoTiengViet.WPF.Views.CustomWindow() { Content = new GoTiengViet.WPF.Views.AboutWindowContent(), DataContext = new GoTiengViet.WPF.ViewModels.VersionViewModel(), Owner = o as Window }.ShowDialog();
+		public void Launch(object owner) {
+			new GoTiengViet.WPF.Views.CustomWindow() { Content = new GoTiengViet.WPF.Views.AboutWindowContent(), DataContext = new GoTiengViet.WPF.ViewModels.VersionViewModel(), Owner = owner as Window }.ShowDialog();
 		}
 	}
 }

@@ -107,7 +107,7 @@ namespace InputMethod.Presentation
             }
 
             // This constructor starts the timer. Every 10 minutes at idle priority it saves
-            // settings and reloads suggestions.
+            // settings and the used suggestion keywords.
             var timer = new DispatcherTimer(new TimeSpan(0, 10, 0), DispatcherPriority.SystemIdle, this.DispatcherTimerTick, this.Dispatcher);
         }
 
@@ -118,7 +118,7 @@ namespace InputMethod.Presentation
 
         protected override void OnExit(ExitEventArgs e)
         {
-            // Exit code 1 comes from the reset command. It still reloads suggestions but skips
+            // Exit code 1 comes from the reset command. It still saves used keywords but skips
             // writing settings.
             this.SaveState(e.ApplicationExitCode != 1);
             var shutdownService = this._container.Resolve<IShutdownService>();
@@ -132,9 +132,9 @@ namespace InputMethod.Presentation
             mainWindowViewModel.SaveState();
             if (saveSettings)
             {
-                var objectStorageService = this._container.Resolve<OptionsStorage>();
+                var optionsStorage = this._container.Resolve<OptionsStorage>();
                 // The key must match the one MainViewModel passes to RestoreOptions.
-                objectStorageService.SaveOptions(this._container.Resolve<MainViewModel>(), "MainWindowViewModel");
+                optionsStorage.SaveOptions(this._container.Resolve<MainViewModel>(), "MainWindowViewModel");
             }
         }
 

@@ -24,12 +24,12 @@ namespace InputMethod.Presentation
         private readonly IMacroEditorLauncher _macroEditorLauncher;
         private readonly IAboutWindowLauncher _aboutWindowLauncher;
         private readonly ICodeMapConverterLauncher _codeMapConverterLauncher;
-        private readonly IFileDialog _openFileDialog;
+        private readonly IFileDialog _fileDialog;
         private readonly IMessageNotifier _messageNotifier;
-        private readonly IKeyMapStore _keyMapService;
+        private readonly IKeyMapStore _keyMapStore;
         private readonly IKeyMapManagerLauncher _keyMapManagerLauncher;
-        private readonly IMacroStore _macroService;
-        private readonly OptionsStorage _objectStorageService;
+        private readonly IMacroStore _macroStore;
+        private readonly OptionsStorage _optionsStorage;
 
         /// <summary>
         /// Built once in the constructor and handed to the converter, so the converter and the
@@ -83,7 +83,7 @@ namespace InputMethod.Presentation
         /// </summary>
         private void SetActiveKeyMap()
         {
-            var keymap = this._keyMapService.GetKeyMap(this._activeKeyMap);
+            var keymap = this._keyMapStore.GetKeyMap(this._activeKeyMap);
             if (keymap == null)
             {
                 this.ActiveKeyMap = "Telex 2";
@@ -252,39 +252,39 @@ namespace InputMethod.Presentation
             IMacroEditorLauncher macroEditorLauncher,
             IAboutWindowLauncher aboutWindowLauncher,
             ICodeMapConverterLauncher codeMapConverterLauncher,
-            IFileDialog openFileDialog,
+            IFileDialog fileDialog,
             IMessageNotifier messageNotifier,
-            IKeyMapStore keyMapService,
+            IKeyMapStore keyMapStore,
             IKeyMapManagerLauncher keyMapManagerLauncher,
-            IMacroStore macroService,
-            OptionsStorage objectStorageService,
-            IHotKeyFactory hotKeyService,
+            IMacroStore macroStore,
+            OptionsStorage optionsStorage,
+            IHotKeyFactory hotKeyFactory,
             IProcessWatcher processWatcher)
         {
             this.ProcessWatcher = processWatcher;
             this._codeMapStorage = BangMa.GetBangMaStorage(null);
             this._keyMapManagerLauncher = keyMapManagerLauncher;
-            this._macroService = macroService;
-            this._objectStorageService = objectStorageService;
+            this._macroStore = macroStore;
+            this._optionsStorage = optionsStorage;
 
             this._mainWindowController = mainWindowController;
-            this._keyMapService = keyMapService;
+            this._keyMapStore = keyMapStore;
             this._macroEditorLauncher = macroEditorLauncher;
             this._aboutWindowLauncher = aboutWindowLauncher;
             this._codeMapConverterLauncher = codeMapConverterLauncher;
-            this._openFileDialog = openFileDialog;
+            this._fileDialog = fileDialog;
             this._messageNotifier = messageNotifier;
             this.InputMethodService = inputMethodService;
 
-            this.KeyMapNames = this._keyMapService.GetKeyMapNames();
+            this.KeyMapNames = this._keyMapStore.GetKeyMapNames();
 
             this.CodeMapNames = this._codeMapStorage.GetCodeMapList();
 
-            this.InputMethodService.InputProcessor.Macros = this._macroService.GetMacros();
+            this.InputMethodService.InputProcessor.Macros = this._macroStore.GetMacros();
 
             this.VisibleTabsViewModel = new VisibleTabsViewModel();
 
-            this.CodeMapConverterViewModel = new ConverterViewModel(this._openFileDialog, this._messageNotifier);
+            this.CodeMapConverterViewModel = new ConverterViewModel(this._fileDialog, this._messageNotifier);
             // The converter receives the same name array and storage, so its lists match the main
             // window's.
             this.CodeMapConverterViewModel.CodeMapNames = this.CodeMapNames;
@@ -292,7 +292,7 @@ namespace InputMethod.Presentation
 
             // The hotkey is created before registering the handler, because the handler object
             // holds this instance.
-            this.ConvertCodeMapHotKey = hotKeyService.Create();
+            this.ConvertCodeMapHotKey = hotKeyFactory.Create();
 
             // Hotkey dùng chung chuyển đổi bảng mã
             this.InputMethodService.AddHotKey(new HotKeyBinding(
@@ -305,7 +305,7 @@ namespace InputMethod.Presentation
 
             // The key "MainWindowViewModel" must match the one App saves under. Defaults apply
             // only when nothing could be restored.
-            if (!this._objectStorageService.RestoreOptions(this, "MainWindowViewModel"))
+            if (!this._optionsStorage.RestoreOptions(this, "MainWindowViewModel"))
             {
                 this.ActiveKeyMap = "Telex 2";
                 this.ActiveCodeMap = "Unicode";
@@ -318,14 +318,14 @@ namespace InputMethod.Presentation
         {
             // Only custom key map names (from the repository's custom list) are editable. The full
             // list is passed separately as the maps to import keys from.
-            var keymaps = this.ConvertKeyMapDictionaryToViewModel(this._keyMapService.GetCustomKeyMapNames());
-            var allKeyMaps = this.ConvertKeyMapDictionaryToViewModel(this._keyMapService.GetKeyMapNames());
+            var keymaps = this.ConvertKeyMapDictionaryToViewModel(this._keyMapStore.GetCustomKeyMapNames());
+            var allKeyMaps = this.ConvertKeyMapDictionaryToViewModel(this._keyMapStore.GetKeyMapNames());
 
             // On apply, the custom maps are saved and the active key map is looked up again. This
             // picks up edits to it, or falls back if it was removed.
             var command = new Microsoft.Expression.Interactivity.Core.ActionCommand(() =>
             {
-                this.UpdateKeyMapNames(keymaps);
+                this.SaveCustomKeyMaps(keymaps);
                 this.SetActiveKeyMap();
             });
             var window = new GoTiengViet.Views.KeyMapManagementWindow
@@ -344,7 +344,7 @@ namespace InputMethod.Presentation
             var keyMapsCollection = new ObservableCollection<MapDefinitionViewModel>();
             foreach (var name in names)
             {
-                var keys = this._keyMapService.GetKeyMap(name);
+                var keys = this._keyMapStore.GetKeyMap(name);
                 var keyMapCollection = new ObservableCollection<MapKeyViewModel>();
                 foreach (var key in keys)
                 {
@@ -357,9 +357,9 @@ namespace InputMethod.Presentation
             return keyMapsCollection;
         }
 
-        private void UpdateKeyMapNames(IEnumerable<MapDefinitionViewModel> keymaps)
+        private void SaveCustomKeyMaps(IEnumerable<MapDefinitionViewModel> keymaps)
         {
-            var names = new Dictionary<string, Dictionary<char, KeyFunctionValue>>();
+            var keyMapsByName = new Dictionary<string, Dictionary<char, KeyFunctionValue>>();
             foreach (var keymap in keymaps)
             {
                 // An empty name is written back onto the item as "Không tên" before deduplication.
@@ -372,7 +372,7 @@ namespace InputMethod.Presentation
                 var index = 0;
                 // Duplicate names get a counter suffix. For example, three maps named "A" are
                 // saved as "A", "A (1)" and "A (2)". The suffix is not written back onto the item.
-                while (names.ContainsKey(name))
+                while (keyMapsByName.ContainsKey(name))
                 {
                     index += 1;
                     name = string.Format("{0} ({1})", keymap.Name, index);
@@ -386,11 +386,11 @@ namespace InputMethod.Presentation
                     keyFunctions.Add(key.Char, key.Function);
                 }
 
-                names.Add(name, keyFunctions);
+                keyMapsByName.Add(name, keyFunctions);
             }
             // Saving replaces the whole custom set, so a map missing from the list is dropped.
-            this._keyMapService.SaveKeyMaps(names);
-            this.KeyMapNames = this._keyMapService.GetKeyMapNames();
+            this._keyMapStore.SaveKeyMaps(keyMapsByName);
+            this.KeyMapNames = this._keyMapStore.GetKeyMapNames();
         }
 
         private void ShowCodeMapConverter()
@@ -410,9 +410,9 @@ namespace InputMethod.Presentation
                 this.InputMethodService.InputProcessor.Macros =
                     macros.Where(n => n.IsValid()).ToArray();
 
-                this._macroService.SetMacros(this.InputMethodService.InputProcessor.Macros);
+                this._macroStore.SetMacros(this.InputMethodService.InputProcessor.Macros);
             });
-            this._macroEditorLauncher.Launch(new MacrosViewModel(command, macros, this._openFileDialog));
+            this._macroEditorLauncher.Launch(new MacrosViewModel(command, macros, this._fileDialog));
         }
 
         /// <summary>
@@ -488,7 +488,7 @@ namespace InputMethod.Presentation
                 return new Microsoft.Expression.Interactivity.Core.ActionCommand(() =>
                 {
                     // Xóa cấu hình (có thể xóa file để được kết quả tương tự nhưng phiền hơn)
-                    this._objectStorageService.RestoreDefaultOptions();
+                    this._optionsStorage.RestoreDefaultOptions();
 
                     // Gửi lệnh khởi động lại, sau khi nhường quyền chạy cho tiến trình mới
                     SingleInstance<App>.Release();
@@ -537,7 +537,7 @@ namespace InputMethod.Presentation
         }
 
         /// <summary>
-        /// App calls this on the timer and on exit. Suggestions are reloaded only when the service
+        /// App calls this on the timer and on exit. Used keywords are saved only when the service
         /// exists and is enabled.
         /// </summary>
         public void SaveState()
