@@ -141,7 +141,7 @@ namespace GoTiengViet.WPF.ViewModels
 
         public ICommand SelectSourceFileCommand
         {
-            get { return new ActionCommand(new Action(ExecuteSelectSourceFilesCommand)); }
+            get { return new ActionCommand(new Action(ExecuteSelectSourceFileCommand)); }
         }
 
         public ICommand SelectDestinationFileCommand
@@ -152,7 +152,7 @@ namespace GoTiengViet.WPF.ViewModels
         /// <summary>
         /// The service is shared, so all its options are reset here before showing the open dialog.
         /// </summary>
-        void ExecuteSelectSourceFilesCommand()
+        void ExecuteSelectSourceFileCommand()
         {
             fileDialogService.IsSave = false;
             fileDialogService.Multiselect = false;

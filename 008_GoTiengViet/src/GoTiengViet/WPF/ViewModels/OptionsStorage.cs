@@ -152,15 +152,15 @@ namespace GoTiengViet.WPF.ViewModels
                 {
                     var obj = property.GetValue(model, null);
                     // A key missing from the file yields null and leaves the property unchanged.
-                    var options = (string)parentNode.GetValue(property.Name);
-                    if (options != null)
+                    var valueText = (string)parentNode.GetValue(property.Name);
+                    if (valueText != null)
                     {
                         bool isSuccess = false;
                         foreach (IValueSerializer serializer in serializers)
                         {
                             if (serializer.Handles(obj))
                             {
-                                serializer.FromStringToModel(obj, options);
+                                serializer.FromStringToModel(obj, valueText);
                                 isSuccess = true;
                                 break;
                             }
@@ -169,13 +169,13 @@ namespace GoTiengViet.WPF.ViewModels
                         {
                             if (obj is ITextConvertible)
                             {
-                                ((ITextConvertible)obj).FromText(options);
+                                ((ITextConvertible)obj).FromText(valueText);
                             }
                             else
                             {
                                 // ChangeType parses with the current culture and throws for enums
                                 // or text that does not parse.
-                                property.SetValue(model, Convert.ChangeType(options, property.PropertyType), null);
+                                property.SetValue(model, Convert.ChangeType(valueText, property.PropertyType), null);
                             }
                         }
                     }
