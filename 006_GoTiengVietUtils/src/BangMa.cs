@@ -26,11 +26,11 @@ namespace GoTiengViet.Utils
         /// </summary>
         public static Dictionary<string, string> GetDecodingMap(Dictionary<char, string> codeMap)
         {
-            Dictionary<string, string> codeMap2 = new Dictionary<string, string>(codeMap.Count);
+            Dictionary<string, string> decodingMap = new Dictionary<string, string>(codeMap.Count);
             foreach (char c in codeMap.Keys)
-                if (!codeMap2.ContainsKey(codeMap[c]))
-                    codeMap2.Add(codeMap[c], c.ToString());
-            return codeMap2;
+                if (!decodingMap.ContainsKey(codeMap[c]))
+                    decodingMap.Add(codeMap[c], c.ToString());
+            return decodingMap;
         }
 
         /// <summary>
@@ -39,11 +39,11 @@ namespace GoTiengViet.Utils
         /// </summary>
         public static Dictionary<string, string> GetDecodingMap(Dictionary<char, string> codeMap, Dictionary<char, string> destCodeMap)
         {
-            Dictionary<string, string> codeMap2 = new Dictionary<string, string>(codeMap.Count);
+            Dictionary<string, string> decodingMap = new Dictionary<string, string>(codeMap.Count);
             foreach (char c in codeMap.Keys)
-                if (!codeMap2.ContainsKey(codeMap[c]) && destCodeMap.ContainsKey(c))
-                    codeMap2.Add(codeMap[c], destCodeMap[c]);
-            return codeMap2;
+                if (!decodingMap.ContainsKey(codeMap[c]) && destCodeMap.ContainsKey(c))
+                    decodingMap.Add(codeMap[c], destCodeMap[c]);
+            return decodingMap;
         }
     }
 }

@@ -226,9 +226,9 @@ namespace GoTiengViet.Utils
             // Header field names of the Windows CF_HTML clipboard format; each defaults to "0"
             // when absent.
             string[] keys = { "Version", "StartHTML", "EndHTML", "StartFragment", "EndFragment", "StartSelection", "EndSelection", "SourceURL" };
-            var infos = new Dictionary<string, string>();
+            var headerFields = new Dictionary<string, string>();
             foreach (string key in keys)
-                infos.Add(key, "0");
+                headerFields.Add(key, "0");
 
             StringReader sr = new StringReader(clipboardData);
             // Reads up to keys.Length + 1 lines and stops at the first line without a colon, which
@@ -240,15 +240,15 @@ namespace GoTiengViet.Utils
                 int idx = line.IndexOf(":");
                 if (idx < 0) break;
                 string key = line.Substring(0, idx);
-                if (infos.ContainsKey(key))
-                    infos[key] = line.Substring(idx + 1);
+                if (headerFields.ContainsKey(key))
+                    headerFields[key] = line.Substring(idx + 1);
             }
             sr.Close();
 
-            int startHTML = int.Parse(infos["StartHTML"]);
-            int endHTML = int.Parse(infos["EndHTML"]);
-            int startFragment = int.Parse(infos["StartFragment"]);
-            int endFragment = int.Parse(infos["EndFragment"]);
+            int startHTML = int.Parse(headerFields["StartHTML"]);
+            int endHTML = int.Parse(headerFields["EndHTML"]);
+            int startFragment = int.Parse(headerFields["StartFragment"]);
+            int endFragment = int.Parse(headerFields["EndFragment"]);
             // The offsets count bytes of the UTF-8 HTML, which the string holds as text.
             byte[] data = Encoding.UTF8.GetBytes(clipboardData);
             string mainText = Convert(Encoding.UTF8.GetString(data, startFragment, endFragment - startFragment));
@@ -310,10 +310,10 @@ namespace GoTiengViet.Utils
                 for (int keyLength = Math.Min(maxKeyLength, text.Length - curCharIdx); keyLength >= minKeyLength; keyLength--)
                 {
                     string key = text.Substring(curCharIdx, keyLength);
-                    string ss;
-                    if (codeMap.TryGetValue(key, out ss))
+                    string mappedText;
+                    if (codeMap.TryGetValue(key, out mappedText))
                     {
-                        outputStr.Append(ss);
+                        outputStr.Append(mappedText);
                         curCharIdx += keyLength;
                         found = true;
                         break;
@@ -341,28 +341,28 @@ namespace GoTiengViet.Utils
             double ratio = GetPrecise(text);
             if (ratio >= PreciseRatio) return BangMa.Unicode;
 
-            string ret = BangMa.Unicode;
+            string bestCodeMap = BangMa.Unicode;
             foreach (string codeMap in CodeMapStorage.GetCodeMapList())
             {
                 if (codeMap == BangMa.Unicode) continue;
-                var bm = CodeMapStorage.GetBangMa(codeMap);
-                var codeMap2 = BangMa.GetDecodingMap(bm);
-                string convertedText = Convert(text, codeMap2);
-                double ratio2 = GetPrecise(convertedText);
-                if (ratio2 >= PreciseRatio)
+                var codeTable = CodeMapStorage.GetBangMa(codeMap);
+                var decodingMap = BangMa.GetDecodingMap(codeTable);
+                string convertedText = Convert(text, decodingMap);
+                double tableRatio = GetPrecise(convertedText);
+                if (tableRatio >= PreciseRatio)
                 {
-                    ret = codeMap;
+                    bestCodeMap = codeMap;
                     break;
                 }
                 // A table is kept only when it beats the best score so far, so a tie keeps the
                 // earlier choice.
-                if (ratio2 > ratio)
+                if (tableRatio > ratio)
                 {
-                    ratio = ratio2;
-                    ret = codeMap;
+                    ratio = tableRatio;
+                    bestCodeMap = codeMap;
                 }
             }
-            return ret;
+            return bestCodeMap;
         }
 
         /// <summary>
@@ -381,8 +381,8 @@ namespace GoTiengViet.Utils
                     int endPos = curPos + 1;
                     while (endPos < text.Length && Char.IsLetter(text[endPos])) endPos++;
                     wordCount++;
-                    string t = text.Substring(curPos, endPos - curPos).ToLower();
-                    if (WordList.Contains(t))
+                    string word = text.Substring(curPos, endPos - curPos).ToLower();
+                    if (WordList.Contains(word))
                         foundCount++;
                     curPos = endPos;
                 }

@@ -50,11 +50,11 @@ namespace GoTiengViet.Utils
                     result[i] = new int[0];
                 else
                 {
-                    string[] arr = s.Split(new char[] { ' ' });
-                    var arr2 = new int[arr.Length];
-                    for (int j = 0; j < arr2.Length; j++)
-                        arr2[j] = int.Parse(arr[j]);
-                    result[i] = arr2;
+                    string[] indexTexts = s.Split(new char[] { ' ' });
+                    var rowIndexes = new int[indexTexts.Length];
+                    for (int j = 0; j < rowIndexes.Length; j++)
+                        rowIndexes[j] = int.Parse(indexTexts[j]);
+                    result[i] = rowIndexes;
                 }
             }
             return result;

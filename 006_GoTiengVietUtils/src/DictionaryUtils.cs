@@ -10,7 +10,7 @@ namespace GoTiengViet.Utils
 {
     public sealed class DictionaryUtils : DictionaryLoader
     {
-        private WordDictionary _tudien;
+        private WordDictionary _dictionary;
         readonly List<object> _clients = new List<object>();
 
         public DictionaryUtils()
@@ -19,8 +19,8 @@ namespace GoTiengViet.Utils
         }
         public WordDictionary Dictionary
         {
-            get { return _tudien; }
-            private set { _tudien = value; }
+            get { return _dictionary; }
+            private set { _dictionary = value; }
         }
 
         /// <summary>
@@ -38,8 +38,8 @@ namespace GoTiengViet.Utils
                     string[] lines;
                     using (StreamReader sr = new StreamReader(sourceFile))
                     {
-                        int sl = int.Parse(sr.ReadLine());
-                        lines = new string[sl];
+                        int lineCount = int.Parse(sr.ReadLine());
+                        lines = new string[lineCount];
                         for (int i = 0; i < lines.Length; i++)
                             lines[i] = sr.ReadLine();
                     }

@@ -91,20 +91,20 @@ namespace GoTiengViet.Utils
 
             foreach (var line in source)
             {
-                string kyTu = (string)line.Value;
-                object kyTu2 = null;
+                string functionText = (string)line.Value;
+                object basicFunction = null;
                 try
                 {
                     // A value naming a BasicKeyFunction becomes that basic function; any other
                     // string is kept as a literal KeyFunctionValue.
-                    kyTu2 = Enum.Parse(typeof(BasicKeyFunction), kyTu, false);
+                    basicFunction = Enum.Parse(typeof(BasicKeyFunction), functionText, false);
                 }
                 catch (ArgumentException) { }
 
-                if (kyTu2 == null)
-                    result.Add(line.Name[0], new KeyFunctionValue(kyTu));
+                if (basicFunction == null)
+                    result.Add(line.Name[0], new KeyFunctionValue(functionText));
                 else
-                    result.Add(line.Name[0], new KeyFunctionValue((BasicKeyFunction)kyTu2));
+                    result.Add(line.Name[0], new KeyFunctionValue((BasicKeyFunction)basicFunction));
             }
             return result;
         }

@@ -18,10 +18,10 @@ namespace GoTiengViet.Utils
 
         public static EditableKeyMappingStorage GetKeyMappingStorage(string path)
         {
-            EditableKeyMappingStorage km = new EditableKeyMappingStorage();
-            km.DefaultSettingTree = treeReader.GetDirectory(CP.KieuGo);
-            km.CustomSettingTree = treeReader.GetSettingTree(path);
-            return km;
+            EditableKeyMappingStorage keyMappingStorage = new EditableKeyMappingStorage();
+            keyMappingStorage.DefaultSettingTree = treeReader.GetDirectory(CP.KieuGo);
+            keyMappingStorage.CustomSettingTree = treeReader.GetSettingTree(path);
+            return keyMappingStorage;
         }
 
         /// <summary>
