@@ -15,7 +15,7 @@ namespace GoTiengViet.Utils
         public static BangMaMutable GetBangMaStorage(string customConfig)
         {
             BangMaMutable result = new BangMaMutable();
-            result.DefaultSettingTree = stReader.GetDirectory(CP.BangMa);
+            result.DefaultSettingTree = stReader.GetNode(CP.BangMa);
             result.CustomSettingTree = stReader.GetSettingTree(customConfig);
             return result;
         }

@@ -10,7 +10,7 @@ namespace GoTiengViet.Utils
         public static SyllableRules Read()
         {
             SettingTreeReader treeReader = new SettingTreeReader(SettingTreeReader.SettingFile.CacPhuongAnGhepVan);
-            Node file = treeReader.GetDirectory(CP.GhepVan);
+            Node file = treeReader.GetNode(CP.GhepVan);
             return Read(file);
         }
 

@@ -19,7 +19,7 @@ namespace GoTiengViet.Utils
         public static EditableKeyMappingStorage GetKeyMappingStorage(string path)
         {
             EditableKeyMappingStorage keyMappingStorage = new EditableKeyMappingStorage();
-            keyMappingStorage.DefaultSettingTree = treeReader.GetDirectory(CP.KieuGo);
+            keyMappingStorage.DefaultSettingTree = treeReader.GetNode(CP.KieuGo);
             keyMappingStorage.CustomSettingTree = treeReader.GetSettingTree(path);
             return keyMappingStorage;
         }

@@ -29,7 +29,7 @@ namespace GoTiengViet.Utils
             path = Path.Combine(AppPath.GetDirectory(), "Data", file + ".ini");
         }
 
-        public Node GetDirectory(string name)
+        public Node GetNode(string name)
         {
             if (tree == null)
                 tree = ini.Load(path);
