@@ -2,6 +2,7 @@ using System.Text;
 using System.CodeDom.Compiler;
 using System.ComponentModel;
 using System.Diagnostics;
+using System.Globalization;
 using System.Reflection;
 using System.Resources;
 using System.Runtime.CompilerServices;
@@ -18,9 +19,9 @@ namespace GoTiengViet.Utils {
     internal sealed class CP
     {
         
-        private static global::System.Resources.ResourceManager resourceMan;
+        private static ResourceManager resourceMan;
         
-        private static global::System.Globalization.CultureInfo resourceCulture;
+        private static CultureInfo resourceCulture;
         
         internal CP() {
         }
@@ -29,11 +30,10 @@ namespace GoTiengViet.Utils {
         ///   Trả về thể hiện ResourceManager được lưu trong bộ đệm của lớp này.
         /// </summary>
         [EditorBrowsableAttribute(EditorBrowsableState.Advanced)]
-        internal static global::System.Resources.ResourceManager ResourceManager {
+        internal static ResourceManager ResourceManager {
             get {
                 if (object.ReferenceEquals(resourceMan, null)) {
-                    global::System.Resources.ResourceManager temp = new global::System.Resources.ResourceManager("GoTiengViet.Utils.CP", typeof(CP).Assembly);
-                    resourceMan = temp;
+                    resourceMan = new ResourceManager("GoTiengViet.Utils.CP", typeof(CP).Assembly);
                 }
                 return resourceMan;
             }
@@ -44,7 +44,7 @@ namespace GoTiengViet.Utils {
         ///   các tra cứu tài nguyên bằng cách sử dụng lớp tài nguyên được định kiểu mạnh này.
         /// </summary>
         [EditorBrowsableAttribute(EditorBrowsableState.Advanced)]
-        internal static global::System.Globalization.CultureInfo Culture {
+        internal static CultureInfo Culture {
             get {
                 return resourceCulture;
             }
