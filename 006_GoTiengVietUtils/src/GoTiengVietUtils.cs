@@ -42,7 +42,7 @@ namespace GoTiengViet.Utils
             return result.ToString();
         }
 
-        public static void InputMethodsStringToFile(string path, Node settingTree)
+        public static void SaveInputMethods(string path, Node settingTree)
         {
             treeReader.Write(settingTree, path, false);
         }

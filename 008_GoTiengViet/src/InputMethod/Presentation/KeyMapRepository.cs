@@ -54,7 +54,7 @@ namespace InputMethod.Presentation
                 }
 
                 // Only the custom tree is written to the file.
-                GoTiengVietUtils.InputMethodsStringToFile(path, this._keyMapStorage.CustomSettingTree);
+                GoTiengVietUtils.SaveInputMethods(path, this._keyMapStorage.CustomSettingTree);
             }
             catch (UnauthorizedAccessException)
             {
