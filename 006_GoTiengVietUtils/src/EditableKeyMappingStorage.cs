@@ -91,20 +91,20 @@ namespace GoTiengViet.Utils
 
             foreach (var line in source)
             {
-                string kyTu = (string)line.Value;
-                object kyTu2 = null;
+                string functionText = (string)line.Value;
+                object basicFunction = null;
                 try
                 {
                     // A value naming a BasicKeyFunction becomes that basic function; any other
                     // string is kept as a literal KeyFunctionValue.
-                    kyTu2 = Enum.Parse(typeof(BasicKeyFunction), kyTu, false);
+                    basicFunction = Enum.Parse(typeof(BasicKeyFunction), functionText, false);
                 }
                 catch (ArgumentException) { }
 
-                if (kyTu2 == null)
-                    result.Add(line.Name[0], new KeyFunctionValue(kyTu));
+                if (basicFunction == null)
+                    result.Add(line.Name[0], new KeyFunctionValue(functionText));
                 else
-                    result.Add(line.Name[0], new KeyFunctionValue((BasicKeyFunction)kyTu2));
+                    result.Add(line.Name[0], new KeyFunctionValue((BasicKeyFunction)basicFunction));
             }
             return result;
         }
@@ -125,18 +125,5 @@ namespace GoTiengViet.Utils
                     node.SetValue(kvp.Key.ToString(), kvp.Value.GetValue().ToString());
             }
         }
-    }
-
-    /// <summary>
-    /// Flags: the values are powers of two so they can be combined.
-    /// </summary>
-    [Flags]
-    public enum UpperLowerCase
-    {
-        None = 0,
-        LowerCase = 1,
-        UpperCase = 2,
-        Sentense = 4,
-        FirstWord = 8
     }
 }

@@ -18,10 +18,10 @@ namespace GoTiengViet.Utils
 
         public static EditableKeyMappingStorage GetKeyMappingStorage(string path)
         {
-            EditableKeyMappingStorage km = new EditableKeyMappingStorage();
-            km.DefaultSettingTree = treeReader.GetDirectory(CP.KieuGo);
-            km.CustomSettingTree = treeReader.GetSettingTree(path);
-            return km;
+            EditableKeyMappingStorage keyMappingStorage = new EditableKeyMappingStorage();
+            keyMappingStorage.DefaultSettingTree = treeReader.GetNode(CP.KieuGo);
+            keyMappingStorage.CustomSettingTree = treeReader.GetSettingTree(path);
+            return keyMappingStorage;
         }
 
         /// <summary>
@@ -42,7 +42,7 @@ namespace GoTiengViet.Utils
             return result.ToString();
         }
 
-        public static void InputMethodsStringToFile(string path, Node settingTree)
+        public static void SaveInputMethods(string path, Node settingTree)
         {
             treeReader.Write(settingTree, path, false);
         }
