@@ -4,14 +4,13 @@ using MineLor;
 using System;
 using System.ComponentModel;
 using System.Linq;
-using System.Threading;
 
 namespace VietnameseInput
 {
     public sealed class SuggestionService : ISuggestionService, INotifyPropertyChanged
     {
         readonly ISystemInputService _systemInputService;
-        EventHandler<SuggestionAcceptedEventArgs> _insertTextEvent;
+        public event EventHandler<SuggestionAcceptedEventArgs> InsertTextEvent;
         readonly IUsedKeywordsStore _usedKeywordsStorage;
         bool _isSuggestionEnabled;
         bool _suspendSuggestion;
@@ -46,37 +45,6 @@ namespace VietnameseInput
         public Boolean IsNull
         {
             get { return false; }
-        }
-
-        public event EventHandler<SuggestionAcceptedEventArgs> InsertTextEvent
-        {
-            add
-            {
-                // Lock-free add and remove: Delegate.Combine/Remove builds a new list and
-                // CompareExchange publishes it only if no other thread changed the field
-                // meanwhile; otherwise the loop retries with the fresh value.
-                var instance = this._insertTextEvent;
-                EventHandler<SuggestionAcceptedEventArgs> comparand;
-                do
-                {
-                    comparand = instance;
-                    var handlers = (EventHandler<SuggestionAcceptedEventArgs>)Delegate.Combine(comparand, value);
-                    instance = Interlocked.CompareExchange(ref this._insertTextEvent, handlers, comparand);
-                }
-                while (instance != comparand);
-            }
-            remove
-            {
-                var instance = this._insertTextEvent;
-                EventHandler<SuggestionAcceptedEventArgs> comparand;
-                do
-                {
-                    comparand = instance;
-                    var handlers = (EventHandler<SuggestionAcceptedEventArgs>)Delegate.Remove(comparand, value);
-                    instance = Interlocked.CompareExchange(ref this._insertTextEvent, handlers, comparand);
-                }
-                while (instance != comparand);
-            }
         }
 
         public DictionaryLoader CompoundWordDictionaryProvider
@@ -414,9 +382,9 @@ namespace VietnameseInput
             {
                 SuggestionProcessor.RememberKeyword(pickedFilter.ToLower(), SuggestionProcessor.Results[selectedIndex]);
             }
-            if (_insertTextEvent != null)
+            if (InsertTextEvent != null)
             {
-                _insertTextEvent(this, new SuggestionAcceptedEventArgs(pickedFilter, pickedText));
+                InsertTextEvent(this, new SuggestionAcceptedEventArgs(pickedFilter, pickedText));
             }
         }
 
