@@ -41,7 +41,7 @@ namespace GoTiengViet
         /// one space between two words".
         /// </summary>
         private int workingDigitsLength;                                            // Chiều dài của các ký số đang gõ dở
-        private bool canAcceptInput = false;
+        private bool hasInput = false;
         /// <summary>
         /// Set when a Thoat key is pressed once; the next key is then appended as a
         /// plain letter instead of being taken as a command.
@@ -89,7 +89,7 @@ namespace GoTiengViet
 
         #region Constructor
 
-        public WordProcessor(DictionaryLoader loader, SyllableRules composer, ITextProvider macroExpander)
+        public WordProcessor(DictionaryLoader loader, SyllableRules composer, ITextProvider clipboardProvider)
         {
             replaceMacroDictionary = new Dictionary<string, string>();
             dynamicMacroDictionary = new Dictionary<string, string>();
@@ -102,7 +102,7 @@ namespace GoTiengViet
 
             macroContext = new SmartString();
             dictionaryLoader = loader;
-            expander = macroExpander;
+            clipboardTextProvider = clipboardProvider;
             // Set through the backing field, which is false until now; the setter has no side
             // effects.
             RestoreMisspelledWord = true;
@@ -121,7 +121,7 @@ namespace GoTiengViet
         /// <summary>
         /// True once any input has been taken since the last Reset.
         /// </summary>
-        public bool IsKeyHandled { get { return canAcceptInput; } }
+        public bool IsKeyHandled { get { return hasInput; } }
 
         [SettingProperty]
         [SettingMember]
@@ -130,7 +130,7 @@ namespace GoTiengViet
             get { return syllableComposer; }
         }
         private readonly SmartString macroContext;
-        private ITextProvider expander;
+        private ITextProvider clipboardTextProvider;
         private bool useAlternativeTonePlacing;
         private bool allowContinuousWords;
         private bool checkSpellingUsingDictionary;
@@ -432,9 +432,9 @@ namespace GoTiengViet
         /// </summary>
         public void Reset()
         {
-            if (!canAcceptInput) return;
+            if (!hasInput) return;
 
-            canAcceptInput = false;
+            hasInput = false;
             flushedWords.Clear();
             workingWord = null;
             markedPositions.Clear();
@@ -464,7 +464,7 @@ namespace GoTiengViet
         {
             if (workingWord == null) return;
 
-            // The word's Letters is what is added to letters; GetLastFlushedWord removes the same
+            // The word's Letters is what is added to letters; ReopenLastFlushedWord removes the same
             // Letters length, so the two must use the same text.
             letters.Append(workingWord.Letters.ToString());
             flushedWords.Add(workingWord);
@@ -476,7 +476,7 @@ namespace GoTiengViet
         /// Inverse of FlushCurrentWord: moves the last flushed word back to workingWord and cuts
         /// its Letters off letters. Does nothing when no word is flushed.
         /// </summary>
-        private void GetLastFlushedWord()
+        private void ReopenLastFlushedWord()
         {
             if (flushedWords.Count > 0)
             {
@@ -487,7 +487,7 @@ namespace GoTiengViet
             }
         }
 
-        private void GetLastMarkedPosition()
+        private void PopMarkedPosition()
         {
             if (markedPositions.Count > 0)
             {
@@ -496,7 +496,7 @@ namespace GoTiengViet
                 // A saved run length of 0 means no characters lay between this word and the one
                 // before, so that word becomes the working word again.
                 if (workingDigitsLength == 0)
-                    GetLastFlushedWord();
+                    ReopenLastFlushedWord();
             }
         }
 
@@ -530,7 +530,7 @@ namespace GoTiengViet
 
         public bool HandleChar(char key, bool isControlKeyPressed)
         {
-            canAcceptInput = true;
+            hasInput = true;
             return ProcessChar(key, isControlKeyPressed);
         }
 
@@ -540,7 +540,7 @@ namespace GoTiengViet
         /// </summary>
         public bool TryReadChar(char key, bool isControlKeyPressed)
         {
-            canAcceptInput = true;
+            hasInput = true;
             if (char.IsLetterOrDigit(key))
             {
                 workingDigitsLength++;
@@ -669,14 +669,14 @@ namespace GoTiengViet
                     // in letters, keeping the trailing run that follows it.
                     if (lastFlushedWord.IsTransformed())
                     {
-                        var p1 = letters.ToString(letters.Length - workingDigitsLength, workingDigitsLength);
-                        var p2 = lastFlushedWord + p1;
+                        var trailingRun = letters.ToString(letters.Length - workingDigitsLength, workingDigitsLength);
+                        var shapedText = lastFlushedWord + trailingRun;
                         lastFlushedWord.Restore();
-                        var p3 = lastFlushedWord + p1;
-                        CreateUndo(p2, p3);
-                        var removeLength = p2.Length;
+                        var restoredText = lastFlushedWord + trailingRun;
+                        CreateUndo(shapedText, restoredText);
+                        var removeLength = shapedText.Length;
                         letters.Remove(letters.Length - removeLength, removeLength);
-                        letters.Append(p3);
+                        letters.Append(restoredText);
                     }
                 }
             }
@@ -752,14 +752,14 @@ namespace GoTiengViet
                 }
                 if (workingWord == null)
                 {
-                    GetLastFlushedWord();
+                    ReopenLastFlushedWord();
                 }
                 if (workingWord != null)
                 {
                     numChars -= workingWord.Letters.Length;
                     workingWord = null;
                     lastRestoringWord = null;
-                    GetLastMarkedPosition();
+                    PopMarkedPosition();
                 }
             }
         }
@@ -799,7 +799,7 @@ namespace GoTiengViet
                 workingWord = CreateSyllable(s.Substring(lastBreakIndex, s.Length - lastBreakIndex));
                 letters.Append(s.Remove(lastBreakIndex));
             }
-            canAcceptInput = true;
+            hasInput = true;
         }
 
         /// <summary>
@@ -814,12 +814,12 @@ namespace GoTiengViet
                 workingDigitsLength--;
                 letters.Length--;
                 if (workingDigitsLength == 0)
-                    GetLastFlushedWord();
+                    ReopenLastFlushedWord();
             }
             else
             {
                 if (workingWord == null)
-                    GetLastFlushedWord();
+                    ReopenLastFlushedWord();
                 if (workingWord != null)
                 {
                     // An edited word leaves no key restore for ClearLastMacro to undo.
@@ -830,7 +830,7 @@ namespace GoTiengViet
                     if (workingWord.Backspace())
                     {
                         workingWord = null;
-                        GetLastMarkedPosition();
+                        PopMarkedPosition();
                         // An undo of 1 with no value tells the display to delete one character.
                         CreateUndo(1, null);
                     }
@@ -1029,14 +1029,14 @@ namespace GoTiengViet
             return workingWord.CommitPending();
         }
 
-        private bool ProcessKey(KeyFunctionValue dataItem)
+        private bool ProcessKey(KeyFunctionValue keyFunction)
         {
 
             // Tone functions DauSac..DauNang must stay in the same order as Tone, since the tone is
             // the offset from DauSac.
-            if (dataItem.UseStringValue)
-                return workingWord.TryAppend(dataItem.StringValue);
-            var basicFunc = dataItem.BasicKeyFunction;
+            if (keyFunction.UseStringValue)
+                return workingWord.TryAppend(keyFunction.StringValue);
+            var basicFunc = keyFunction.BasicKeyFunction;
             if (basicFunc >= BasicKeyFunction.DauSac &&
                 basicFunc <= BasicKeyFunction.DauNang)
                 return workingWord.ApplyTone((Tone)(basicFunc - BasicKeyFunction.DauSac));
@@ -1117,7 +1117,7 @@ namespace GoTiengViet
             if (workingWord != null && workingWord.Letters.Length == 0)
             {
                 workingWord = null;
-                GetLastMarkedPosition();
+                PopMarkedPosition();
             }
             if (IsAdvancedMacroEnabled && HandleMacro())
                 isExpanded = true;
@@ -1131,7 +1131,7 @@ namespace GoTiengViet
                 if (matchedMacro == null)
                 {
                     if (workingDigitsLength == 0)
-                        GetLastFlushedWord();
+                        ReopenLastFlushedWord();
                 }
                 else
                 {
@@ -1149,13 +1149,13 @@ namespace GoTiengViet
             }
             if (!isExpanded && workingWord != null)
             {
-                Syllable usingWord = null;
+                Syllable previousWord = null;
                 if (flushedWords.Count > 0)
-                    usingWord = flushedWords[flushedWords.Count - 1];
+                    previousWord = flushedWords[flushedWords.Count - 1];
                 lastWorkingWord = workingWord.Clone();
                 Syllable prevWord = null;
-                if (usingWord != null)
-                    prevWord = usingWord.Clone();
+                if (previousWord != null)
+                    prevWord = previousWord.Clone();
                 // Auto-correct
                 if (flushedWords.Count > 0)
                     for (var i = Math.Max(flushedWords.Count - 2, 0); i < flushedWords.Count; i++)
@@ -1167,7 +1167,7 @@ namespace GoTiengViet
                     AutoCorrectFinalSyllable(workingWord);
                     if (TuThemDauSac && workingWord.Tone == Tone.None && workingWord.FinalLength > 0 && VietnameseChars.IsStopFinal(workingWord.GetFinal()))
                         workingWord.ApplyTone(Tone.Sac);
-                    AutoCorrectCompoundWord(workingWord,usingWord);
+                    AutoCorrectCompoundWord(workingWord,previousWord);
                 }
                 // Raw keys come back when the word has a tone error or, with dictionary checking
                 // on, is not in the dictionary. lastRestoringWord keeps the shaped word so
@@ -1178,16 +1178,16 @@ namespace GoTiengViet
                     lastRestoringWord = lastWorkingWord;
                     UpdateCurrentWord();
                 }
-                else if (usingWord != null && usingWord.ModifiedPosition >= 0)
+                else if (previousWord != null && previousWord.ModifiedPosition >= 0)
                 {
                     var replace = prevWord + " " + lastWorkingWord;
-                    var by = usingWord + " " + workingWord;
+                    var by = previousWord + " " + workingWord;
                     CreateUndo(replace, by);
                     undoMacroStack.Push(new ReplaceRule(replace, by));
 
                     var removeLength = prevWord.Letters.Length + 1;
                     letters.Remove(letters.Length - removeLength, removeLength);
-                    letters.Append(usingWord.ToString());
+                    letters.Append(previousWord.ToString());
                     letters.Append(' ');
                 }
                 else if (workingWord.ModifiedPosition >= 0)
@@ -1203,7 +1203,7 @@ namespace GoTiengViet
             {
                 if (workingWord == null)
                     if (workingDigitsLength == 0)
-                        GetLastFlushedWord();
+                        ReopenLastFlushedWord();
             }
             else
             {
@@ -1445,40 +1445,40 @@ namespace GoTiengViet
         }
 
         /// <summary>
-        /// Same three tries for the Hoi&lt;-&gt;Nga tone on each word's toned vowel. b1 and
-        /// b2 are only filled when their tone is in the list, and the last test needs both filled.
+        /// Same three tries for the Hoi&lt;-&gt;Nga tone on each word's toned vowel. swappedCurrent and
+        /// swappedPrev are only filled when their tone is in the list, and the last test needs both filled.
         /// </summary>
         private bool SwapTone(Syllable prevWord)
         {
             var dictionary = dictionaryLoader.Dictionary;
-            var b1 = new StringBuilder();
-            var b2 = new StringBuilder();
-            var index2 = Array.IndexOf(restoreSourceTones, workingWord.Tone);
-            if (index2 >= 0)
+            var swappedCurrent = new StringBuilder();
+            var swappedPrev = new StringBuilder();
+            var currentToneIndex = Array.IndexOf(restoreSourceTones, workingWord.Tone);
+            if (currentToneIndex >= 0)
             {
-                b1.Append(workingWord.LowerLetters.ToString());
-                b1[workingWord.TonePosition] = VietnameseChars.ApplyTone(workingWord.AccentedLetter, restoreTargetTones[index2]);
-                if (dictionary.Contains(string.Format("{0} {1}", prevWord, b1)))
+                swappedCurrent.Append(workingWord.LowerLetters.ToString());
+                swappedCurrent[workingWord.TonePosition] = VietnameseChars.ApplyTone(workingWord.AccentedLetter, restoreTargetTones[currentToneIndex]);
+                if (dictionary.Contains(string.Format("{0} {1}", prevWord, swappedCurrent)))
                 {
-                    workingWord.ChangeTone(restoreTargetTones[index2]);
+                    workingWord.ChangeTone(restoreTargetTones[currentToneIndex]);
                     return true;
                 }
             }
-            var index = Array.IndexOf(restoreSourceTones, prevWord.Tone);
-            if (index >= 0)
+            var prevToneIndex = Array.IndexOf(restoreSourceTones, prevWord.Tone);
+            if (prevToneIndex >= 0)
             {
-                b2.Append(prevWord.LowerLetters.ToString());
-                b2[prevWord.TonePosition] = VietnameseChars.ApplyTone(prevWord.AccentedLetter, restoreTargetTones[index]);
-                if (dictionary.Contains(string.Format("{0} {1}", b2, workingWord)))
+                swappedPrev.Append(prevWord.LowerLetters.ToString());
+                swappedPrev[prevWord.TonePosition] = VietnameseChars.ApplyTone(prevWord.AccentedLetter, restoreTargetTones[prevToneIndex]);
+                if (dictionary.Contains(string.Format("{0} {1}", swappedPrev, workingWord)))
                 {
-                    prevWord.ChangeTone(restoreTargetTones[index]);
+                    prevWord.ChangeTone(restoreTargetTones[prevToneIndex]);
                     return true;
                 }
             }
-            if (index2 >= 0 && index >= 0 && dictionary.Contains(string.Format("{0} {1}", b2, b1)))
+            if (currentToneIndex >= 0 && prevToneIndex >= 0 && dictionary.Contains(string.Format("{0} {1}", swappedPrev, swappedCurrent)))
             {
-                workingWord.ChangeTone(restoreTargetTones[index2]);
-                prevWord.ChangeTone(restoreTargetTones[index]);
+                workingWord.ChangeTone(restoreTargetTones[currentToneIndex]);
+                prevWord.ChangeTone(restoreTargetTones[prevToneIndex]);
                 return true;
             }
             return false;
@@ -1550,7 +1550,7 @@ namespace GoTiengViet
             if (workingWord != null && workingWord.Letters.Length == 0)
             {
                 workingWord = null;
-                GetLastMarkedPosition();
+                PopMarkedPosition();
             }
             FlushCurrentWord();
 
@@ -1575,8 +1575,8 @@ namespace GoTiengViet
             }
             if (findString != null)
             {
-                var line = -1;
-                var expandedRule = new ReplaceRule(findString, UseDynamicMacros(by, ref line));
+                var caretIndex = -1;
+                var expandedRule = new ReplaceRule(findString, UseDynamicMacros(by, ref caretIndex));
                 undoMacroStack.Push(expandedRule);
 
                 CreateUndo(expandedRule.Replace, expandedRule.By);
@@ -1584,11 +1584,11 @@ namespace GoTiengViet
                 ProcessString(expandedRule.By);
                 // Example: By "ab\r\ncd" with the %| mark at 2 gives 6 - 2 - 1 = 3 characters
                 // after the mark, not counting '\r'.
-                if (line >= 0) macroContext.Count = expandedRule.By.Length - line - expandedRule.By.Substring(line).CountOf('\r');
+                if (caretIndex >= 0) macroContext.Count = expandedRule.By.Length - caretIndex - expandedRule.By.Substring(caretIndex).CountOf('\r');
                 return true;
             }
             if (workingDigitsLength == 0)
-                GetLastFlushedWord();
+                ReopenLastFlushedWord();
             return false;
         }
 
@@ -1598,7 +1598,7 @@ namespace GoTiengViet
         /// the shortest matching key; with no match only the % is dropped. A % as the last
         /// character is kept as-is.
         /// </summary>
-        private string UseDynamicMacros(string s, ref int line)
+        private string UseDynamicMacros(string s, ref int caretIndex)
         {
             var builder = new StringBuilder();
             for (var i = 0; i < s.Length; i++)
@@ -1613,16 +1613,16 @@ namespace GoTiengViet
                             break;
                         case 'c':
                             {
-                                if (expander == null) break;
+                                if (clipboardTextProvider == null) break;
                                 
-                                var clipboardText = expander.GetText();
+                                var clipboardText = clipboardTextProvider.GetText();
                                 if (string.IsNullOrEmpty(clipboardText)) break;
 
                                 builder.Append(clipboardText);
                                 break;
                             }
                         case '|':
-                            line = builder.Length;
+                            caretIndex = builder.Length;
                             break;
                         case 't':
                             builder.Append(DateTime.Now.ToString("t"));
