@@ -2,8 +2,8 @@ namespace A
 {
 public enum Choice
 {
-    First,
-    Second,
-    Third,
+    Initial,
+    Middle,
+    Final,
 }
 }

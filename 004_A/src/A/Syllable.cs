@@ -91,7 +91,7 @@ namespace A
             }
             bool parsed = false;
             string initial;
-            if (this.region == Choice.First)
+            if (this.region == Choice.Initial)
             {
                 int length;
                 if (this.InitialLength > 0)
@@ -109,7 +109,7 @@ namespace A
                 }
                 if (initial.Length > 0)
                 {
-                    this.region = Choice.First;
+                    this.region = Choice.Initial;
                     if (this.rules.IsInitial(initial))
                     {
                         this.initialLength = initial.Length;
@@ -141,7 +141,7 @@ namespace A
             }
             string middle;
             bool hasMarks = false;
-            if (parsed || this.region == Choice.Second)
+            if (parsed || this.region == Choice.Middle)
             {
                 if (this.MiddleLength > 0)
                 {
@@ -224,7 +224,7 @@ namespace A
                     }
                     if (this.MiddleLength > 0)
                     {
-                        this.region = Choice.Second;
+                        this.region = Choice.Middle;
                     }
                     if (tonedIndex >= 0)
                     {
@@ -257,7 +257,7 @@ namespace A
             {
                 return;
             }
-            if (parsed || this.region == Choice.Third)
+            if (parsed || this.region == Choice.Final)
             {
                 if (this.FinalLength > 0)
                 {
@@ -304,7 +304,7 @@ namespace A
                     }
                     if (this.FinalLength > 0)
                     {
-                        this.region = Choice.Third;
+                        this.region = Choice.Final;
                     }
                 }
             }
@@ -400,7 +400,7 @@ namespace A
             {
                 switch (this.region)
                 {
-                    case Choice.First:
+                    case Choice.Initial:
                         if (this.InitialLength == 1 && this.LowerLetters[0] == 'q' && this.pendingLower == 'u')
                         {
                             this.initialLength = 2;
@@ -412,7 +412,7 @@ namespace A
                             if (this.rules.CanCombineInitialVowel(this.LowerLetters.ToString(0, this.InitialLength), this.pendingLower.ToString()))
                             {
                                 this.middleLength = 1;
-                                this.region = Choice.Second;
+                                this.region = Choice.Middle;
                                 break;
                             }
                             invalid = true;
@@ -421,10 +421,10 @@ namespace A
                         else
                         {
                             this.middleLength = 1;
-                            this.region = Choice.Second;
+                            this.region = Choice.Middle;
                             break;
                         }
-                    case Choice.Second:
+                    case Choice.Middle:
                         if (this.MiddleLength == 3)
                         {
                             invalid = true;
@@ -537,7 +537,7 @@ namespace A
                                 }
                             }
                         }
-                    case Choice.Third:
+                    case Choice.Final:
                         invalid = true;
                         break;
                     default:
@@ -548,7 +548,7 @@ namespace A
             {
                 switch (this.region)
                 {
-                    case Choice.First:
+                    case Choice.Initial:
                         if (this.InitialLength == 0 && this.pendingLower == 'q')
                         {
                             this.initialLength = 1;
@@ -565,7 +565,7 @@ namespace A
                             }
                         }
                         break;
-                    case Choice.Second:
+                    case Choice.Middle:
                         finalHornFix = 0;
                         if (!this.rules.IsFinal(this.pendingLower.ToString()))
                         {
@@ -609,7 +609,7 @@ namespace A
                         }
                         if (finalAllowed)
                         {
-                            this.region = Choice.Third;
+                            this.region = Choice.Final;
                             if (finalHornFix > 0)
                             {
                                 if (finalHornFix == 1)
@@ -647,7 +647,7 @@ namespace A
                             invalid = true;
                             break;
                         }
-                    case Choice.Third:
+                    case Choice.Final:
                         currentMiddle = this.GetMiddle();
                         if (this.signPosition >= 0)
                         {
@@ -914,7 +914,7 @@ namespace A
 
         public bool ApplyW()
         {
-            if (this.region != Choice.Second || this.raw.Length < 3 || char.ToLower(this.raw[this.raw.Length - 3]) != 'u')
+            if (this.region != Choice.Middle || this.raw.Length < 3 || char.ToLower(this.raw[this.raw.Length - 3]) != 'u')
             {
                 if (this.TryAppend("ư"))
                 {
@@ -989,7 +989,7 @@ namespace A
                 this.finalLength = this.FinalLength - 1;
                 if (this.FinalLength == 0)
                 {
-                    this.region = Choice.Second;
+                    this.region = Choice.Middle;
                     if (this.TonePosition >= 0 && this.signPosition < 0)
                     {
                         int position = this.GetTonePosition();
@@ -1025,12 +1025,12 @@ namespace A
                     }
                     if (this.MiddleLength == 0)
                     {
-                        this.region = Choice.First;
+                        this.region = Choice.Initial;
                         if (this.InitialLength == 2 && this.LowerLetters.ToString() == "gi")
                         {
                             this.initialLength = 1;
                             this.middleLength = 1;
-                            this.region = Choice.Second;
+                            this.region = Choice.Middle;
                         }
                     }
                     else
@@ -1075,18 +1075,18 @@ namespace A
         {
             switch (this.region)
             {
-                case Choice.Second:
+                case Choice.Middle:
                     if (this.MiddleLength == 1)
                     {
                         return VietnameseChars.RequiresFinal(this.GetMiddle());
                     }
                     string middle = this.GetMiddle();
                     return VietnameseChars.RequiresFinal(middle) || !this.IsValidMiddle(middle, true);
-                case Choice.Third:
+                case Choice.Final:
                     {
                         bool invalid = false;
                         string finalPart = this.LowerLetters.ToString(this.InitialLength + this.MiddleLength, this.FinalLength);
-                        if ((int)this.Tone > -1 && (int)this.Tone > 0 & (int)this.Tone < 4)
+                        if (this.Tone > Tone.None && this.Tone > Tone.Sac & this.Tone < Tone.Nang)
                         {
                             invalid = VietnameseChars.IsStopFinal(finalPart);
                         }
@@ -1319,7 +1319,7 @@ namespace A
                 else
                 {
                     string finalPart;
-                    if (this.FinalLength > 0 & (int)newTone > 0 & (int)newTone < 4)
+                    if (this.FinalLength > 0 & newTone > Tone.Sac & newTone < Tone.Nang)
                     {
                         finalPart = this.LowerLetters.ToString(this.InitialLength + this.MiddleLength, this.FinalLength);
                         if (VietnameseChars.IsStopFinal(finalPart))
@@ -1654,7 +1654,7 @@ namespace A
             this.middleLength = 0;
             this.finalLength = 0;
             this.invalidLength = 0;
-            this.region = Choice.First;
+            this.region = Choice.Initial;
             this.signPosition = -1;
             this.tone = Tone.None;
             this.tonePosition = -1;
