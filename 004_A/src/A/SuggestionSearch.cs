@@ -106,10 +106,10 @@ namespace A
         /// <summary>
         /// Readies the dictionary. The dictionary should not be changed or dictionaryInitialSound and dictionaryPlainTextMarkedDict also have to change consistence
         /// </summary>
-        public void SetDictionary(WordDictionary scriptSource)
+        public void SetDictionary(WordDictionary wordDictionary)
         {
-            this.dictionarySource = scriptSource;
-            this.dictionaryPlainText = scriptSource.Words;
+            this.dictionarySource = wordDictionary;
+            this.dictionaryPlainText = wordDictionary.Words;
             this.dictionaryPlainTextMarkedDict = new BitArray(this.dictionaryPlainText.Length);
             //Initial
             this.dictionaryInitialSound = new string[dictionaryPlainText.Length];
@@ -307,18 +307,18 @@ namespace A
                 foreach (int mostUsedIndex in UsedKeywords[filter])
                     if (AddResult(resultList, mostUsedIndex)) return;
             var filterLength = filter.Length;
-            int indexX;
-            int indexN;
-            // Narrows the scan to the range indexX..indexN picked by the first character; if there
+            int rangeFirst;
+            int rangeLast;
+            // Narrows the scan to the range rangeFirst..rangeLast picked by the first character; if there
             // is no range, nothing is searched beyond the remembered picks.
-            if (!dictionarySource.TryGetRange(filter[0], out indexX, out indexN))
+            if (!dictionarySource.TryGetRange(filter[0], out rangeFirst, out rangeLast))
                 return;
             if (!VietnameseChars.HasMarks(filter))
             {
                 if (filter.IndexOf(' ') == -1)
                 {
                     //Initial search part1
-                    for (int i = indexX; i <= indexN; i++)
+                    for (int i = rangeFirst; i <= rangeLast; i++)
                     {
                         // Items shorter than the filter are marked up front so the initials passes
                         // skip them; these marks are not results and later passes skip the items
@@ -329,7 +329,7 @@ namespace A
                     //Initial search part2
                     if (filterLength <= 4)
                     {
-                        for (int i = indexX; i <= indexN; i++)
+                        for (int i = rangeFirst; i <= rangeLast; i++)
                         {
                             // Example: filter "bc" matches "ba con", whose initials are "bc".
                             if (!this.dictionaryPlainTextMarkedDict[i] && this.dictionaryInitialSound[i] == filter)
@@ -339,7 +339,7 @@ namespace A
                     //Spelling search
                     if (filterLength > 2)
                     {
-                        SpellingSearch(resultList, filter, indexX, indexN);
+                        SpellingSearch(resultList, filter, rangeFirst, rangeLast);
                         if (this.dictionaryHasResultLimit)
                         {
                             if (resultList.Count == MaxNumberOfResults)
@@ -349,7 +349,7 @@ namespace A
                     //First word sound search
                     if (filterLength < 4)
                     {
-                        for (int i = indexX; i <= indexN; i++)
+                        for (int i = rangeFirst; i <= rangeLast; i++)
                         {
                             // Initials that merely start with a short filter come after the exact
                             // initials, so exact matches rank first.
@@ -360,7 +360,7 @@ namespace A
                 }
                 else
                 {
-                    for (int i = indexX; i <= indexN; i++)
+                    for (int i = rangeFirst; i <= rangeLast; i++)
                     {
                         if (!this.dictionaryPlainTextMarkedDict[i] && StartsWithIgnoreMarks(this.dictionaryPlainText[i], filter))
                             if (AddResult(resultList, i)) return;
@@ -380,7 +380,7 @@ namespace A
                 // ignores case but keeps marks is enough.
                 if (spaceCount == 0 || lastMarkedWord == spaceCount)
                 {
-                    for (int i = indexX; i <= indexN; i++)
+                    for (int i = rangeFirst; i <= rangeLast; i++)
                     {
                         if (!this.dictionaryPlainTextMarkedDict[i] && this.dictionaryPlainText[i].StartsWith(filter, StringComparison.CurrentCultureIgnoreCase) && this.AddResult(resultList, i))
                             return;
@@ -393,7 +393,7 @@ namespace A
                     // Example: with "bà con" the marked part "bà" must match with its marks, while
                     // " con" is compared ignoring marks.
                     var restPart = filter.Substring(markedPart.Length);
-                    for (int i = indexX; i <= indexN; i++)
+                    for (int i = rangeFirst; i <= rangeLast; i++)
                     {
                         if (!this.dictionaryPlainTextMarkedDict[i] && this.dictionaryPlainText[i].StartsWith(markedPart, StringComparison.CurrentCultureIgnoreCase))
                         {
@@ -405,7 +405,7 @@ namespace A
                 }
             }
         }
-        private void SpellingSearch(List<int> resultList, string filter, int indexX, int indexN)
+        private void SpellingSearch(List<int> resultList, string filter, int rangeFirst, int rangeLast)
         {
             var filterLength = filter.Length;
             #region Cases one
@@ -413,14 +413,14 @@ namespace A
             if (filterLength < 8)
             {
                 //First word search
-                for (int i = indexX; i <= indexN; i++)
+                for (int i = rangeFirst; i <= rangeLast; i++)
                 {
                     if (!this.dictionaryPlainTextMarkedDict[i] && FirstWordEquals(this.dictionaryPlainText[i], filter))
                         if (AddResult(resultList, i)) return;
                 }
             }
             #endregion
-            for (int i = indexX; i <= indexN; i++)
+            for (int i = rangeFirst; i <= rangeLast; i++)
             {
                 if (!this.dictionaryPlainTextMarkedDict[i] && filter.StartsWith(this.dictionaryInitialSound[i]))
                 {
@@ -431,7 +431,7 @@ namespace A
                         if (AddResult(resultList, i)) return;
                 }
             }
-            for (int i = indexX; i <= indexN; i++)
+            for (int i = rangeFirst; i <= rangeLast; i++)
             {
                 if (!this.dictionaryPlainTextMarkedDict[i] && filter.StartsWith(this.dictionaryInitialSound[i]))
                 {
@@ -444,7 +444,7 @@ namespace A
                         if (AddResult(resultList, i)) return;
                 }
             }
-            for (int i = indexX; i <= indexN; i++)
+            for (int i = rangeFirst; i <= rangeLast; i++)
             {
                 if (!this.dictionaryPlainTextMarkedDict[i])
                     for (int j = 2; j <= Math.Min(filterLength - 1, 7); j++)
@@ -461,7 +461,7 @@ namespace A
                         }
                     }
             }
-            for (int i = indexX; i <= indexN; i++)
+            for (int i = rangeFirst; i <= rangeLast; i++)
             {
                 if (!this.dictionaryPlainTextMarkedDict[i])
                 {
@@ -544,10 +544,10 @@ namespace A
         {
             if (source.Length >= expectation.Length)
             {
-                var ct = source.Length - expectation.Length;
+                var tailStart = source.Length - expectation.Length;
                 for (int i = 0; i < expectation.Length; i++)
                 {
-                    if (!CharEquals(source[ct + i], expectation[i]))
+                    if (!CharEquals(source[tailStart + i], expectation[i]))
                         return false;
                 }
                 return true;
@@ -576,11 +576,11 @@ namespace A
         /// </summary>
         static bool FirstWordEquals(string source, string expectation)
         {
-            var x = source.IndexOf(' ');
+            var firstSpace = source.IndexOf(' ');
             // A source with no space gives -1 here, so single-word items never match.
-            if (x == expectation.Length)
+            if (firstSpace == expectation.Length)
             {
-                return StartsWithLength(source, expectation, x);
+                return StartsWithLength(source, expectation, firstSpace);
             }
             return false;
         }
@@ -589,12 +589,12 @@ namespace A
         /// </summary>
         static bool AfterFirstWordEquals(string source, string expectation)
         {
-            var record = source.IndexOf(' ') + 1;
-            if (source.Length - record == expectation.Length)
+            var restStart = source.IndexOf(' ') + 1;
+            if (source.Length - restStart == expectation.Length)
             {
                 for (int i = 0; i < expectation.Length; i++)
                 {
-                    if (!CharEquals(source[i + record], expectation[i]))
+                    if (!CharEquals(source[i + restStart], expectation[i]))
                         return false;
                 }
                 return true;
@@ -606,13 +606,13 @@ namespace A
         /// </summary>
         static bool AfterFirstWordStartsWith(string source, string filter)
         {
-            // With no space c is 0, so the whole source is compared.
-            var c = source.IndexOf(' ') + 1;
-            if (source.Length - c >= filter.Length)
+            // With no space restStart is 0, so the whole source is compared.
+            var restStart = source.IndexOf(' ') + 1;
+            if (source.Length - restStart >= filter.Length)
             {
                 for (int i = 0; i < filter.Length; i++)
                 {
-                    if (!CharEquals(source[i + c], filter[i]))
+                    if (!CharEquals(source[i + restStart], filter[i]))
                         return false;
                 }
                 return true;
@@ -622,18 +622,18 @@ namespace A
         /// <summary>
         /// Gets the index of the last word holding a marked character, -1 if none.
         /// </summary>
-        static int LastMarkedWordIndex(string that)
+        static int LastMarkedWordIndex(string filter)
         {
-            var a = -1;
-            int b = 0;
-            foreach (char c in that)
+            var lastMarked = -1;
+            int wordIndex = 0;
+            foreach (char c in filter)
             {
                 // Counts words by spaces, so doubled spaces count as extra words.
-                if (c == ' ') { b += 1; continue; }
+                if (c == ' ') { wordIndex += 1; continue; }
                 if (VietnameseChars.IsMarked(c))
-                    a = b;
+                    lastMarked = wordIndex;
             }
-            return a;
+            return lastMarked;
         }
         /// <summary>
         /// Gets the leading part of the source up to the space found by index.
