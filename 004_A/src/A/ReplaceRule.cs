@@ -6,9 +6,9 @@ public sealed class ReplaceRule
     {
     }
 
-    public ReplaceRule(string guessReplacing, string value)
+    public ReplaceRule(string replaceText, string value)
     {
-        Replace = guessReplacing;
+        Replace = replaceText;
         By = value;
     }
 

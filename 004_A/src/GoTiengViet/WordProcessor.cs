@@ -389,15 +389,15 @@ namespace GoTiengViet
         #region Methods
 
         /// <summary>
-        /// Returns letters followed by the working word. With no working word and withWorkingWord
+        /// Returns letters followed by the working word. With no working word and withoutTrailingRun
         /// true, the trailing non-word run (workingDigitsLength characters) is cut off instead.
         /// </summary>
-        public string ToString(bool withWorkingWord)
+        public string ToString(bool withoutTrailingRun)
         {
             var fullText = letters.ToString();
             if (workingWord == null)
             {
-                if (withWorkingWord)
+                if (withoutTrailingRun)
                     fullText = fullText.Remove(fullText.Length - workingDigitsLength);
             }
             else
@@ -709,28 +709,28 @@ namespace GoTiengViet
             if (string.IsNullOrEmpty(s)) return string.Empty;
 
             var isLetterOrDigit = false;
-            var l = 0;
+            var tailLength = 0;
             int i;
             for (i = s.Length - 1; i >= 0; i--)
             {
-                l++;
+                tailLength++;
                 if (s[i] != ' ')
                 {
                     isLetterOrDigit = char.IsLetterOrDigit(s[i]);
                     break;
                 }
             }
-            // If only index 0 was non-space, the loop below is skipped and l already counts it.
+            // If only index 0 was non-space, the loop below is skipped and tailLength already counts it.
             if (i > 0)
             {
                 i--;
                 for (; i >= 0; i--)
                 {
                     if (s[i] == ' ' || isLetterOrDigit != char.IsLetterOrDigit(s[i])) break;
-                    l++;
+                    tailLength++;
                 }
             }
-            if (l != 0) return s.Substring(s.Length - l);
+            if (tailLength != 0) return s.Substring(s.Length - tailLength);
 
             return string.Empty;
         }
@@ -1678,13 +1678,13 @@ namespace GoTiengViet
             return by;
         }
 
-        private string GetLastString(int x)
+        private string GetLastString(int count)
         {
             if (lastWorkingWord != null)
-                return lastWorkingWord.Letters.ToString(lastWorkingWord.Letters.Length - x, x);
+                return lastWorkingWord.Letters.ToString(lastWorkingWord.Letters.Length - count, count);
             if (workingWord != null)
-                return workingWord.Letters.ToString(workingWord.Letters.Length - x, x);
-            return letters.ToString(letters.Length - x, x);
+                return workingWord.Letters.ToString(workingWord.Letters.Length - count, count);
+            return letters.ToString(letters.Length - count, count);
         }
         #endregion
     }
