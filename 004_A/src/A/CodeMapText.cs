@@ -54,13 +54,13 @@ namespace A
         public static int GetConvertedLength(Dictionary<char, string> dictionary, IEnumerable<char> value)
         {
             var sum = 0;
-            string value2;
+            string mappedText;
             foreach (char c in value)
             {
                 // Gives the length Convert would return without building the string: e.g. with 'x'
                 // mapped to "abc", "xy" measures 3 + 1 = 4.
-                if (dictionary.TryGetValue(c, out value2))
-                    sum += value2.Length;
+                if (dictionary.TryGetValue(c, out mappedText))
+                    sum += mappedText.Length;
                 else
                     sum++;
             }

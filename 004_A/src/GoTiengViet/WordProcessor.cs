@@ -1153,9 +1153,9 @@ namespace GoTiengViet
                 if (flushedWords.Count > 0)
                     previousWord = flushedWords[flushedWords.Count - 1];
                 lastWorkingWord = workingWord.Clone();
-                Syllable prevWord = null;
+                Syllable uncorrectedPrevious = null;
                 if (previousWord != null)
-                    prevWord = previousWord.Clone();
+                    uncorrectedPrevious = previousWord.Clone();
                 // Auto-correct
                 if (flushedWords.Count > 0)
                     for (var i = Math.Max(flushedWords.Count - 2, 0); i < flushedWords.Count; i++)
@@ -1180,12 +1180,12 @@ namespace GoTiengViet
                 }
                 else if (previousWord != null && previousWord.ModifiedPosition >= 0)
                 {
-                    var replace = prevWord + " " + lastWorkingWord;
+                    var replace = uncorrectedPrevious + " " + lastWorkingWord;
                     var by = previousWord + " " + workingWord;
                     CreateUndo(replace, by);
                     undoMacroStack.Push(new ReplaceRule(replace, by));
 
-                    var removeLength = prevWord.Letters.Length + 1;
+                    var removeLength = uncorrectedPrevious.Letters.Length + 1;
                     letters.Remove(letters.Length - removeLength, removeLength);
                     letters.Append(previousWord.ToString());
                     letters.Append(' ');
