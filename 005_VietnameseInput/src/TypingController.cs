@@ -419,7 +419,7 @@ namespace VietnameseInput
         {
             // Returning true cancels the hot-key keystroke, because the deletion has already been
             // applied as output.
-            InputProcessor.RestoreLastWord();
+            InputProcessor.RemoveLastWord();
             ApplyOutput();
             return true;
         }

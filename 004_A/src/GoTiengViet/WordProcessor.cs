@@ -691,7 +691,7 @@ namespace GoTiengViet
         /// Removes the last run of the text, skipping trailing spaces. The run is all word
         /// characters or all other characters; the undo then replaces it with an empty string.
         /// </summary>
-        public void RestoreLastWord()
+        public void RemoveLastWord()
         {
             var currentWord = FilterSpace(ToString(false));
             if (currentWord.Length <= 0) return;
